@@ -1,0 +1,401 @@
+Imports AcadApplication = Bricscad.ApplicationServices.Application
+Imports AcadDocument = Bricscad.ApplicationServices.Document
+Imports BrimeBex.AutoCAD_Select
+
+Namespace BrimeBex
+Partial Public Class frmDSTPublish
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Returns Nothing if the form is disposed, and an empty list when no title block name is set
+    ''' or the drawing failed to open. Substring(1, Length - 2) removes exactly one character from
+    ''' each end of the layout name. With a six-character layout name, the middle four characters
+    ''' are compared.
+    ''' </summary>
+    Private Function LoadMatchingBrefs(ByVal dstpath As String, ByVal subSetName As String) As List(Of BrefData)
+        If Me.IsDisposed Then Return Nothing
+        Dim mList As New List(Of BrefData)
+        If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Return mList
+
+        Dim docBdef As DwgData = DwgData.LoadDrawing(
+            dstpath, {TxTitleBlockName.Text}, True, False, False, Nothing, Nothing)
+
+        ' The subset name is uppercased once here, so the layout comparison below is
+        ' case-insensitive.
+        subSetName = subSetName.ToUpper
+
+        If Not docBdef.errorOpen Then
+            For Each b As BdefData In docBdef
+                If b.matched Then
+                    For Each br As BrefData In b
+                        If br.layout.StartsWith(Resources.LabelStrings.LayoutPrefix) AndAlso
+                      br.layout.EndsWith(Resources.LabelStrings.LayoutSuffix) AndAlso
+                      br.layout.Substring(1, br.layout.Length - 2).ToUpper = subSetName Then
+                            mList.Add(br)
+                        End If
+                    Next
+                End If
+            Next
+        End If
+
+        Return mList
+    End Function
+
+    Private Sub ProcessSheetSet(ByVal ss As AutoCAD_SheetSet.SheetSet)
+        If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Exit Sub
+        ' Items that are not sheets are skipped. XTagObject is cleared before reloading, so an
+        ' exception leaves Nothing rather than the previous list.
+        For Each item As Object In CType(ss.AllItems, Dictionary(Of String, Object)).Values
+            Dim res As AutoCAD_SheetSet.Sheet = TryCast(item, AutoCAD_SheetSet.Sheet)
+            If res Is Nothing Then Continue For
+            res.XTagObject = Nothing
+            Dim xList As List(Of BrefData) = LoadMatchingBrefs(res.FilePath, res.LayoutName)
+            res.XTagObject = xList
+            TreeviewAcadSelect.GetNodeFromObject(res)
+
+        Next
+        UpdateCountLabel()
+    End Sub
+
+    Private Sub ProcessDsdSet(ByVal dsdSet As AutoCAD_SheetSet.dsdSet)
+        ' The count label is refreshed after each drawing's sheets, not once at the end.
+        For Each resl As List(Of AutoCAD_SheetSet.dsdSheet) In dsdSet.Drawings.Values
+            For Each res As AutoCAD_SheetSet.dsdSheet In resl
+                res.XTagObject = Nothing
+                Dim xList As List(Of BrefData) = LoadMatchingBrefs(res.Path, res.Name)
+                res.XTagObject = xList
+                TreeviewAcadSelect.GetNodeFromObject(res)
+            Next
+            UpdateCountLabel()
+        Next
+    End Sub
+    Private Sub ProcessDrawingObject(ByVal res As AutoCAD_Select.DrawingObject, ByVal mNode As TreeNode)
+        ' Title blocks are reloaded only for the configured object type. Other objects keep
+        ' whatever XTagObject they already had.
+        If TreeviewAcadSelect.selectOpts.ObjectTypeName = Resources.LabelStrings.SelectObjectTypeName() Then
+            With res
+                .XTagObject = Nothing
+                Dim xList As List(Of BrefData) = LoadMatchingBrefs(
+                    .Parent.Path, .Name)
+                .XTagObject = xList
+            End With
+        End If
+        mNode.Text = res.Name
+        ' hasXref stays False unless preview is on, so nodes turn red only in preview mode.
+        Dim hasXref As Boolean
+        If PreviewFilenameCheckBox.Checked Then
+            Dim sText As String = ResolveDrawingObjectName(res, FormulaTextBox.Text, hasXref)
+            mNode.Text = sText
+        End If
+
+        If hasXref Then
+            mNode.ForeColor = Color.Red
+        Else
+            mNode.ForeColor = Color.Black
+        End If
+        UpdateCountLabel()
+    End Sub
+    Private Sub BoldPrimeNodes()
+        TreeviewAcadSelect.SetPrimeNodesBold()
+    End Sub
+    Private Sub OnBrowseSheetSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim s() As String = Nothing
+        If Not TreeviewAcadSelect.BrowseSheetSet(True, s) Then Exit Sub
+        OnDrawingsLoaded()
+        BoldPrimeNodes()
+        For Each ss As AutoCAD_SheetSet.SheetSet In TreeviewAcadSelect.SheetSets
+            ' Only the first browsed path s(0) is compared, ignoring case. A non-blank output
+            ' folder on the matching sheet set becomes the target folder.
+            If ss.Path.ToUpper = s(0).ToUpper Then
+                If Not ss.OutputFolderPath = Resources.LabelStrings.Blank Then
+                    SetFolderPath(ss.OutputFolderPath)
+                End If
+            End If
+        Next
+    End Sub
+    Private Sub OnActivateDocumentClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If sender Is AddCurrentMenuItem Then
+            Dim doc As AcadDocument = Commons1.ThisDocument()
+            If doc Is Nothing Then
+                AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.NoActiveDocument)
+                Exit Sub
+            End If
+            ' The current drawing is added only when its Name is an existing file. Otherwise the
+            ' not-saved message is shown.
+            If IO.File.Exists(doc.Name) Then
+                TreeviewAcadSelect.ShowDwg(doc.Name, Resources.LabelStrings.Blank, True)
+                OnDrawingsLoaded()
+                Exit Sub
+            End If
+            AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.DocumentNotSaved)
+            Exit Sub
+        End If
+        ' Open documents without an existing file are skipped without a message.
+        For Each openDoc As AcadDocument In AcadApplication.DocumentManager
+            If IO.File.Exists(openDoc.Name) Then
+                TreeviewAcadSelect.ShowDwg(openDoc.Name, Resources.LabelStrings.Blank, True)
+            End If
+        Next
+        OnDrawingsLoaded()
+    End Sub
+    Private Sub OnBrowseDrawingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim s() As String = Nothing
+
+        Dim strActiveFmt As String = Resources.LabelStrings.DrawingFileFormat
+        Dim blnPickdwgs As Boolean = TreeviewAcadSelect.BrowseDrawings(True, s, strActiveFmt)
+
+        If blnPickdwgs Then
+            OnDrawingsLoaded()
+        End If
+    End Sub
+
+    Private Sub OnBrowseFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim dlgTitles As String() = {Resources.LabelStrings.FolderDialogTitle, Resources.LabelStrings.FolderDialogDescription}
+
+        Dim mPath As String = Resources.LabelStrings.Blank
+        If TreeviewAcadSelect.BrowseFolder(mPath, dlgTitles) Then
+            OnDrawingsLoaded()
+            BoldPrimeNodes()
+        End If
+    End Sub
+
+    Private Sub OnBrowseDsdSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim s() As String = Nothing
+        If Not TreeviewAcadSelect.BrowseDsdSet(True, s) Then Exit Sub
+        OnDrawingsLoaded()
+        BoldPrimeNodes()
+    End Sub
+
+    Private Sub OnRemoveNodeClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        TreeviewAcadSelect.Remove(DstTreeView.SelectedNode, False)
+        UpdateSelectionSummary()
+        UpdateCountLabel()
+    End Sub
+
+    ''' <summary>
+    ''' With no title block name, the label stays blank and the count is 0. In title-block mode,
+    ''' only drawing objects with a non-Nothing XTagObject are counted. Otherwise, any drawing
+    ''' object, sheet or DSD sheet whose list is not Nothing counts, including an empty list. Only
+    ''' Teigha exceptions are caught and shown for each item, and the loop continues after them.
+    ''' </summary>
+    Private Sub UpdateCountLabel()
+        _drawingObjectCount = 0
+        LbDesc.Text = Resources.LabelStrings.Blank
+        If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Exit Sub
+        For Each e As Object In TreeviewAcadSelect.AllItems(False)
+            Try
+                Dim o As DrawingObject = TryCast(e, DrawingObject)
+                If ChPlotTitleBlock.Checked Then
+                    If Not o Is Nothing AndAlso Not o.XTagObject Is Nothing Then
+                        _drawingObjectCount += 1
+                    End If
+                Else
+                    Dim g As List(Of BrefData) = Nothing
+                    If Not o Is Nothing Then
+                        g = CType(o.XTagObject, List(Of BrefData))
+                    Else
+                        Dim s As AutoCAD_SheetSet.Sheet = TryCast(e, AutoCAD_SheetSet.Sheet)
+                        If Not s Is Nothing Then
+                            g = CType(s.XTagObject, List(Of BrefData))
+                        Else
+                            Dim ds As AutoCAD_SheetSet.dsdSheet = TryCast(e, AutoCAD_SheetSet.dsdSheet)
+                            If Not ds Is Nothing Then
+                                g = CType(ds.XTagObject, List(Of BrefData))
+                            End If
+                        End If
+                    End If
+                    If Not g Is Nothing Then
+                        _drawingObjectCount += 1
+                    End If
+                End If
+            Catch ex As Teigha.Runtime.Exception
+                Toolbox.MessageBoxX.Show(ex.Message, True, False, False)
+            End Try
+        Next
+        If _drawingObjectCount = 0 Then
+            LbDesc.Text = Resources.LabelStrings.NoItemsSelected
+            Exit Sub
+        End If
+        If ChPlotTitleBlock.Checked Then
+            LbDesc.Text = _drawingObjectCount.ToString & Resources.LabelStrings.TitleBlockCountSuffix
+        Else
+            LbDesc.Text = _drawingObjectCount.ToString & Resources.LabelStrings.SheetCountSuffix
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Remove is enabled only for top-level nodes. Open folder is enabled for any selected node.
+    ''' Open drawing stays enabled for sheets, drawing files, drawing objects, DSD sheets and DSD
+    ''' sheet lists, and is disabled for everything else.
+    ''' </summary>
+    Private Sub UpdateMenuState(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        Dim selectedNode As TreeNode = DstTreeView.SelectedNode
+        If selectedNode Is Nothing Then
+            OpenDrawingFolderMenuItem.Enabled = False
+            OpenDrawingMenuItem.Enabled = False
+            RemoveSelectedMenuItem.Enabled = False
+            Exit Sub
+        End If
+        RemoveSelectedMenuItem.Enabled = selectedNode.Parent Is Nothing
+        OpenDrawingFolderMenuItem.Enabled = True
+
+        OpenDrawingMenuItem.Enabled = True
+        If Not TryCast(selectedNode.Tag, AutoCAD_SheetSet.Sheet) Is Nothing OrElse Not TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile) Is Nothing _
+            OrElse Not TryCast(selectedNode.Tag, DrawingObject) Is Nothing OrElse Not TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSheet) Is Nothing Then
+            Exit Sub
+        End If
+        If TryCast(selectedNode.Tag, List(Of AutoCAD_SheetSet.dsdSheet)) Is Nothing Then
+            OpenDrawingMenuItem.Enabled = False
+        Else
+            Exit Sub
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Resolves a folder from the node's Tag type. Sheet sets and subsets use the folder of the
+    ''' owning sheet set file, and a DSD sheet list uses its first sheet. An unmatched Tag leaves
+    ''' the path blank, which leads to the not-found message.
+    ''' </summary>
+    Private Sub OnOpenFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim dwgdirectory = Resources.LabelStrings.Blank
+        Dim selectedNode As TreeNode = DstTreeView.SelectedNode
+        If Not selectedNode Is Nothing Then
+            Dim mSheetSet As AutoCAD_SheetSet.SheetSet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.SheetSet)
+            If Not mSheetSet Is Nothing Then
+                dwgdirectory = System.IO.Path.GetDirectoryName(mSheetSet.Path)
+            Else
+                Dim mSubSet As AutoCAD_SheetSet.SubSet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.SubSet)
+                If Not mSubSet Is Nothing Then
+                    mSheetSet = mSubSet.Owner
+                    dwgdirectory = System.IO.Path.GetDirectoryName(mSheetSet.Path)
+                Else
+                    Dim mDwgFolder As AutoCAD_Select.DrawingFolder = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFolder)
+                    If Not mDwgFolder Is Nothing Then
+                        dwgdirectory = mDwgFolder.Path
+                    Else
+                        Dim mdsd As AutoCAD_SheetSet.dsdSet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSet)
+                        If Not mdsd Is Nothing Then
+                            dwgdirectory = System.IO.Path.GetDirectoryName(mdsd.Path)
+                        Else
+                            Dim mShet As AutoCAD_SheetSet.Sheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.Sheet)
+                            If Not mShet Is Nothing Then
+                                dwgdirectory = System.IO.Path.GetDirectoryName(mShet.FoundFilePath(True))
+                            Else
+                                Dim fi As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
+                                If Not fi Is Nothing Then
+                                    dwgdirectory = System.IO.Path.GetDirectoryName(fi.Path)
+                                Else
+                                    Dim ob As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
+                                    If Not ob Is Nothing Then
+                                        fi = ob.Parent
+                                        dwgdirectory = System.IO.Path.GetDirectoryName(fi.Path)
+                                    Else
+                                        Dim cdsheet As AutoCAD_SheetSet.dsdSheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSheet)
+                                        If Not cdsheet Is Nothing Then
+                                            dwgdirectory = System.IO.Path.GetDirectoryName(cdsheet.Path)
+                                        Else
+                                            Dim dssheetlist As List(Of AutoCAD_SheetSet.dsdSheet) = TryCast(selectedNode.Tag, List(Of AutoCAD_SheetSet.dsdSheet))
+                                            If Not dssheetlist Is Nothing Then
+                                                cdsheet = dssheetlist(0)
+                                                dwgdirectory = System.IO.Path.GetDirectoryName(cdsheet.Path)
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                            End If
+                        End If
+                    End If
+                End If
+            End If
+        End If
+        ' Shell execution of a directory path opens it in the system file browser.
+        If Not dwgdirectory = Resources.LabelStrings.Blank AndAlso System.IO.Directory.Exists(dwgdirectory) Then
+            Dim startInfo As New ProcessStartInfo()
+            startInfo.FileName = dwgdirectory
+            startInfo.UseShellExecute = True
+            System.Diagnostics.Process.Start(startInfo)
+            Exit Sub
+        End If
+        AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.FolderNotFoundPrefix & dwgdirectory & Resources.LabelStrings.FolderNotFoundSuffix)
+    End Sub
+
+    ''' <summary>
+    ''' The new state is the opposite of the first root node's state. Checking loads every drawing
+    ''' first, and if LoadAllDrawings reports it did nothing, no node is changed. Only root nodes
+    ''' are set here.
+    ''' </summary>
+    Private Sub OnToggleAllCheckedClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If DstTreeView.Nodes.Count = 0 Then Exit Sub
+        Dim mNewCheck As Boolean = Not DstTreeView.Nodes(0).Checked
+        Dim mDidnothing As Boolean
+        If mNewCheck Then
+            ' we need to make sure all drawings are loaded - or we only check the
+            '   ones that are loaded.
+            TreeviewAcadSelect.LoadAllDrawings(mDidnothing)
+        End If
+        If Not mDidnothing Then
+            For Each q As TreeNode In DstTreeView.Nodes
+                q.Checked = mNewCheck
+            Next
+        End If
+
+    End Sub
+
+    Private Sub RefreshTree()
+        OnDrawingsLoaded()
+    End Sub
+
+    ''' <summary>
+    ''' Uses the same Tag resolution as the open-folder command, but takes the file path. A missing
+    ''' file shows a message, and any exception while opening is reported rather than thrown.
+    ''' </summary>
+    Private Sub OnOpenSelectedDrawingClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim dwgsheetname As String = Resources.LabelStrings.Blank
+        Dim selectedNode As TreeNode = DstTreeView.SelectedNode
+        If Not selectedNode Is Nothing Then
+            Try
+                Dim thissheetssheet As AutoCAD_SheetSet.Sheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.Sheet)
+                If Not thissheetssheet Is Nothing Then
+                    dwgsheetname = thissheetssheet.FoundFilePath(True)
+                Else
+                    Dim fi As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
+                    If Not fi Is Nothing Then
+                        dwgsheetname = fi.Path
+                    Else
+                        Dim ob As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
+                        If Not ob Is Nothing Then
+                            fi = ob.Parent
+                            dwgsheetname = fi.Path
+                        Else
+                            Dim cdsheet As AutoCAD_SheetSet.dsdSheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSheet)
+                            If Not cdsheet Is Nothing Then
+                                dwgsheetname = cdsheet.Path
+                            Else
+                                Dim dssheetlist As List(Of AutoCAD_SheetSet.dsdSheet) = TryCast(selectedNode.Tag, List(Of AutoCAD_SheetSet.dsdSheet))
+                                If Not dssheetlist Is Nothing Then
+                                    cdsheet = dssheetlist(0)
+                                    dwgsheetname = cdsheet.Path
+                                End If
+                            End If
+                        End If
+                    End If
+                End If
+
+                If Not IO.File.Exists(dwgsheetname) Then
+                    AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.FileNotFound & dwgsheetname)
+                    Exit Sub
+                End If
+                Dim x As AcadDocument = AutoCAD_API.GetOrOpenDocument(dwgsheetname, False, False, False, Resources.LabelStrings.Blank)
+
+                ' Makes the opened or reused drawing the active document.
+                AcadApplication.DocumentManager.MdiActiveDocument = x
+
+            Catch ex As System.Exception
+                AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.OpenDrawingError & ex.Message)
+
+            End Try
+        End If
+    End Sub
+
+End Class
+End Namespace
