@@ -1,0 +1,435 @@
+// Stand-in for the outside library "_7cadAppForm" (project documents: New/Open/Save/Save As/Close
+// with file dialogs, an editor binding, JSON files). Written from the add-in's callers only.
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Newtonsoft.Json;
+
+namespace _7cadAppForm
+{
+    /// <summary>A document kept in a file. Subclasses read and write the file.</summary>
+    public class Document0
+    {
+        /// <summary>
+        /// Makes a document for <paramref name="filepath"/>. When that file exists it is read at once
+        /// through <see cref="Read"/>; otherwise the document is new (untitled).
+        /// </summary>
+        public Document0(string filepath, object parent, bool lockFile)
+        {
+            FilePath = filepath ?? "";
+            Parent = parent;
+            Locked = lockFile;
+            if (FilePath.Length > 0 && File.Exists(FilePath))
+            {
+                if (!Read(FilePath)) throw new IOException("The file could not be read: " + FilePath);
+                IsUntitled = false;
+            }
+            else
+            {
+                IsUntitled = true;
+            }
+            Modified = false;
+        }
+
+        public string FilePath { get; private set; }
+        public string FileName => Path.GetFileName(FilePath);
+        public object Parent { get; }
+        public bool Locked { get; }
+
+        /// <summary>True until the document has been read from or written to a file.</summary>
+        public bool IsUntitled { get; private set; }
+
+        public bool Modified { get; set; }
+
+        /// <summary>Reads the document from <paramref name="filepath"/>; False when it could not.</summary>
+        protected virtual bool Read(string filepath) => true;
+
+        /// <summary>Writes the document to <paramref name="newfilelocation"/>; False when it could not.</summary>
+        protected virtual bool Write(string newfilelocation) => false;
+
+        /// <summary>Writes to <paramref name="path"/> and, on success, makes it the document's file.</summary>
+        internal bool WriteTo(string path)
+        {
+            var folder = Path.GetDirectoryName(Path.GetFullPath(path));
+            if (!string.IsNullOrEmpty(folder)) Directory.CreateDirectory(folder);
+            if (!Write(path)) return false;
+            FilePath = path;
+            IsUntitled = false;
+            Modified = false;
+            return true;
+        }
+    }
+
+    /// <summary>
+    /// The open documents of one kind and the file commands on them. The file dialogs use the
+    /// filters given to the constructor.
+    /// </summary>
+    public class Document0s<T> where T : Document0
+    {
+        private readonly List<T> _documents = new List<T>();
+        private T _active;
+        private int _untitledCount;
+
+        /// <param name="singleDocument">True: opening or making a document closes the one open.</param>
+        /// <param name="fileFilters">Dialog filters such as "Project|*.prj"; the first gives the extension.</param>
+        /// <param name="lockFiles">Passed on to <see cref="NewDoc0"/> for every document.</param>
+        public Document0s(bool singleDocument, string[] fileFilters, bool lockFiles)
+        {
+            SingleDocument = singleDocument;
+            FileFilters = (fileFilters ?? new string[0]).Where(f => !string.IsNullOrEmpty(f)).ToArray();
+            LockFiles = lockFiles;
+        }
+
+        public bool SingleDocument { get; }
+        public string[] FileFilters { get; }
+        public bool LockFiles { get; }
+        public IReadOnlyList<T> Documents => _documents;
+
+        /// <summary>The filter string for the file dialogs.</summary>
+        public string DialogFilter
+        {
+            get
+            {
+                var parts = new List<string>(FileFilters);
+                parts.Add("All files|*.*");
+                return string.Join("|", parts);
+            }
+        }
+
+        /// <summary>Extension (with the dot) of the first filter, or "".</summary>
+        public string DefaultExtension
+        {
+            get
+            {
+                if (FileFilters.Length == 0) return "";
+                var pattern = FileFilters[0].Split('|').Skip(1).FirstOrDefault() ?? "";
+                pattern = pattern.Split(';')[0].Trim();
+                var ext = Path.GetExtension(pattern);
+                return ext.Contains("*") ? "" : ext;
+            }
+        }
+
+        public T ActiveDocument
+        {
+            get => _active;
+            set
+            {
+                if (value != null && !_documents.Contains(value)) _documents.Add(value);
+                _active = value;
+            }
+        }
+
+        /// <summary>True when any open document has unsaved changes.</summary>
+        public bool Modified => _documents.Any(d => d.Modified);
+
+        /// <summary>Makes the document object for a path; by default through T's (path, parent, lock) constructor.</summary>
+        protected virtual T NewDoc0(string filepath, Document0s<T> parent, bool @lock = false)
+        {
+            return (T)Activator.CreateInstance(typeof(T), filepath, parent, @lock);
+        }
+
+        /// <summary>Adds a new untitled document and makes it active.</summary>
+        public T New()
+        {
+            _untitledCount++;
+            var doc = NewDoc0("Untitled" + _untitledCount + DefaultExtension, this, LockFiles);
+            doc.Modified = false;
+            ActiveDocument = doc;
+            return doc;
+        }
+
+        /// <summary>Opens <paramref name="path"/> (or activates it when already open) and makes it active.</summary>
+        public T Open(string path)
+        {
+            var full = Path.GetFullPath(path);
+            var open = _documents.FirstOrDefault(d => !d.IsUntitled &&
+                string.Equals(Path.GetFullPath(d.FilePath), full, StringComparison.OrdinalIgnoreCase));
+            if (open != null)
+            {
+                ActiveDocument = open;
+                return open;
+            }
+            if (!File.Exists(full)) throw new FileNotFoundException("File not found: " + full, full);
+            var doc = NewDoc0(full, this, LockFiles);
+            doc.Modified = false;
+            ActiveDocument = doc;
+            return doc;
+        }
+
+        /// <summary>Asks for a file with the open dialog; Nothing when cancelled.</summary>
+        public string AskOpenPath(IWin32Window owner = null)
+        {
+            using (var dialog = new OpenFileDialog())
+            {
+                dialog.Filter = DialogFilter;
+                dialog.CheckFileExists = true;
+                dialog.Multiselect = false;
+                var r = owner == null ? dialog.ShowDialog() : dialog.ShowDialog(owner);
+                return r == DialogResult.OK ? dialog.FileName : null;
+            }
+        }
+
+        /// <summary>Asks for a file name with the save dialog; Nothing when cancelled.</summary>
+        public string AskSavePath(T doc, IWin32Window owner = null)
+        {
+            using (var dialog = new SaveFileDialog())
+            {
+                dialog.Filter = DialogFilter;
+                dialog.AddExtension = true;
+                dialog.OverwritePrompt = true;
+                var ext = DefaultExtension;
+                if (ext.Length > 0) dialog.DefaultExt = ext.TrimStart('.');
+                if (doc != null)
+                {
+                    dialog.FileName = doc.FileName;
+                    if (!doc.IsUntitled)
+                    {
+                        var folder = Path.GetDirectoryName(doc.FilePath);
+                        if (!string.IsNullOrEmpty(folder)) dialog.InitialDirectory = folder;
+                    }
+                }
+                var r = owner == null ? dialog.ShowDialog() : dialog.ShowDialog(owner);
+                return r == DialogResult.OK ? dialog.FileName : null;
+            }
+        }
+
+        /// <summary>Writes a document to its own file. An untitled one cannot be saved this way.</summary>
+        public bool Save(T doc)
+        {
+            if (doc == null) return false;
+            if (doc.IsUntitled) return false;
+            if (!doc.Modified && File.Exists(doc.FilePath)) return true;
+            return doc.WriteTo(doc.FilePath);
+        }
+
+        /// <summary>Writes a document to <paramref name="path"/>, which becomes its file.</summary>
+        public bool SaveAs(T doc, string path)
+        {
+            if (doc == null || string.IsNullOrEmpty(path)) return false;
+            return doc.WriteTo(Path.GetFullPath(path));
+        }
+
+        /// <summary>Removes a document (without saving).</summary>
+        public void Close(T doc)
+        {
+            if (doc == null) return;
+            _documents.Remove(doc);
+            if (ReferenceEquals(_active, doc)) _active = _documents.LastOrDefault();
+        }
+    }
+
+    /// <summary>
+    /// Binds a <see cref="Document0s{T}"/> to an editor (a form): the file commands, the buttons or
+    /// menu items that run them, and the transfer between editor and document. Before a save the
+    /// editor is loaded into the document; after New or Open the document is loaded into the editor.
+    /// </summary>
+    public class Document0Controls<T> where T : Document0
+    {
+        public Document0s<T> mDocument0s;
+
+        /// <summary>Save modified documents without asking when they are closed.</summary>
+        public bool AutoSave { get; set; }
+
+        /// <summary>Owner of the dialogs (may be Nothing).</summary>
+        public Form OwnerForm { get; set; }
+
+        /// <summary>
+        /// Each command may be a button (any Control) or a menu item (any ToolStripItem); Nothing leaves
+        /// it unbound. The owner form owns the dialogs.
+        /// </summary>
+        public Document0Controls(Document0s<T> documents,
+                                 Component newCommand, Component openCommand, Component saveCommand,
+                                 Component saveAsCommand, Component closeCommand,
+                                 Component newMenuItem, Component openMenuItem, Component saveMenuItem,
+                                 Component saveAsMenuItem, Component closeMenuItem,
+                                 Form ownerForm)
+        {
+            mDocument0s = documents ?? throw new ArgumentNullException(nameof(documents));
+            OwnerForm = ownerForm;
+            Bind(newCommand, ClickNew);
+            Bind(openCommand, ClickOpen);
+            Bind(saveCommand, ClickSave);
+            Bind(saveAsCommand, ClickSaveAs);
+            Bind(closeCommand, ClickClose);
+            Bind(newMenuItem, ClickNew);
+            Bind(openMenuItem, ClickOpen);
+            Bind(saveMenuItem, ClickSave);
+            Bind(saveAsMenuItem, ClickSaveAs);
+            Bind(closeMenuItem, ClickClose);
+        }
+
+        private static void Bind(Component command, Action action)
+        {
+            if (command is Control control) control.Click += (s, e) => action();
+            else if (command is ToolStripItem item) item.Click += (s, e) => action();
+        }
+
+        public T ActiveDocument
+        {
+            get => mDocument0s.ActiveDocument;
+            set => mDocument0s.ActiveDocument = value;
+        }
+
+        /// <summary>Copies the editor's state into the document.</summary>
+        public virtual void LoadEditorToDocument(T doc = null) { }
+
+        /// <summary>Shows the document's state in the editor.</summary>
+        public virtual void LoadDocumentToEditor(T doc = null) { }
+
+        /// <summary>Closes what must be closed (asking to save changes), then makes a new document.</summary>
+        public void ClickNew()
+        {
+            if (mDocument0s.SingleDocument && !CloseAll()) return;
+            var doc = mDocument0s.New();
+            LoadDocumentToEditor(doc);
+        }
+
+        /// <summary>Asks for a file, opens it and shows it in the editor.</summary>
+        public void ClickOpen()
+        {
+            var path = mDocument0s.AskOpenPath(OwnerForm);
+            if (path == null) return;
+            if (mDocument0s.SingleDocument && !CloseAll()) return;
+            T doc;
+            try
+            {
+                doc = mDocument0s.Open(path);
+            }
+            catch (Exception ex)
+            {
+                ShowError("The file could not be opened: " + path + Environment.NewLine + ex.Message);
+                return;
+            }
+            LoadDocumentToEditor(doc);
+        }
+
+        /// <summary>Saves the active document (asking for a name when it has none yet).</summary>
+        public void ClickSave()
+        {
+            var doc = ActiveDocument;
+            if (doc == null) return;
+            LoadEditorToDocument(doc);
+            if (doc.IsUntitled) { SaveAsAfterLoad(doc); return; }
+            try
+            {
+                if (!mDocument0s.Save(doc)) ShowError("The file could not be saved: " + doc.FilePath);
+            }
+            catch (Exception ex)
+            {
+                ShowError("The file could not be saved: " + doc.FilePath + Environment.NewLine + ex.Message);
+            }
+        }
+
+        /// <summary>Saves the active document under a name asked for.</summary>
+        public void ClickSaveAs()
+        {
+            var doc = ActiveDocument;
+            if (doc == null) return;
+            LoadEditorToDocument(doc);
+            SaveAsAfterLoad(doc);
+        }
+
+        private bool SaveAsAfterLoad(T doc)
+        {
+            var path = mDocument0s.AskSavePath(doc, OwnerForm);
+            if (path == null) return false;
+            try
+            {
+                if (mDocument0s.SaveAs(doc, path)) return true;
+                ShowError("The file could not be saved: " + path);
+            }
+            catch (Exception ex)
+            {
+                ShowError("The file could not be saved: " + path + Environment.NewLine + ex.Message);
+            }
+            return false;
+        }
+
+        /// <summary>Closes the active document (asking to save changes).</summary>
+        public void ClickClose()
+        {
+            var doc = ActiveDocument;
+            if (doc != null && CloseOne(doc)) LoadDocumentToEditor(ActiveDocument);
+        }
+
+        /// <summary>
+        /// Closes every document. A modified one is saved first when <see cref="AutoSave"/> is on,
+        /// otherwise the user is asked. Returns False when the user cancelled.
+        /// </summary>
+        public bool CloseAll()
+        {
+            foreach (var doc in mDocument0s.Documents.ToList())
+            {
+                if (!CloseOne(doc)) return false;
+            }
+            return true;
+        }
+
+        private bool CloseOne(T doc)
+        {
+            if (doc.Modified)
+            {
+                var previous = ActiveDocument;
+                mDocument0s.ActiveDocument = doc;
+                DialogResult answer;
+                if (AutoSave) answer = DialogResult.Yes;
+                else if (Toolbox.Commons1.suppressedUI) answer = DialogResult.No;
+                else
+                {
+                    var text = "Save changes to " + doc.FileName + "?";
+                    answer = OwnerForm == null
+                        ? MessageBox.Show(text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+                        : MessageBox.Show(OwnerForm, text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
+                }
+                if (answer == DialogResult.Cancel) { mDocument0s.ActiveDocument = previous; return false; }
+                if (answer == DialogResult.Yes)
+                {
+                    LoadEditorToDocument(doc);
+                    bool saved;
+                    try { saved = doc.IsUntitled ? SaveAsAfterLoad(doc) : mDocument0s.Save(doc); }
+                    catch (Exception ex) { ShowError(ex.Message); saved = false; }
+                    if (!saved) { mDocument0s.ActiveDocument = previous; return false; }
+                }
+                mDocument0s.ActiveDocument = previous;
+            }
+            mDocument0s.Close(doc);
+            return true;
+        }
+
+        private void ShowError(string text)
+        {
+            if (Toolbox.Commons1.suppressedUI) { Console.Error.WriteLine(text); return; }
+            if (OwnerForm == null) MessageBox.Show(text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.OK, MessageBoxIcon.Error);
+            else MessageBox.Show(OwnerForm, text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.OK, MessageBoxIcon.Error);
+        }
+    }
+
+    /// <summary>JSON files (Newtonsoft.Json).</summary>
+    public static class Json
+    {
+        /// <summary>
+        /// Reads a new object of <paramref name="type"/> from the JSON file <paramref name="path"/>.
+        /// Returns Nothing when the file is missing or empty; invalid JSON throws.
+        /// </summary>
+        public static object JsonSerialize_New(Type type, string path, JsonSerializerSettings settings = null)
+        {
+            if (string.IsNullOrEmpty(path) || !File.Exists(path)) return null;
+            var text = File.ReadAllText(path);
+            if (string.IsNullOrWhiteSpace(text)) return null;
+            return JsonConvert.DeserializeObject(text, type, settings ?? new JsonSerializerSettings());
+        }
+
+        /// <summary>Writes <paramref name="obj"/> as <paramref name="type"/> to the JSON file <paramref name="path"/>.</summary>
+        public static void JasonSerialize_ToFile(object obj, Type type, string path, bool indented = true)
+        {
+            var folder = Path.GetDirectoryName(Path.GetFullPath(path));
+            if (!string.IsNullOrEmpty(folder)) Directory.CreateDirectory(folder);
+            var text = JsonConvert.SerializeObject(obj, type, indented ? Formatting.Indented : Formatting.None,
+                                                   new JsonSerializerSettings { ReferenceLoopHandling = ReferenceLoopHandling.Ignore });
+            File.WriteAllText(path, text);
+        }
+    }
+}
