@@ -6,6 +6,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Internal;
 using Autodesk.AutoCAD.Runtime;
 using Microsoft.VisualBasic.CompilerServices;
+using Exception = System.Exception;
 using System.IO;
 using EncodedStrings;
 

@@ -1,0 +1,189 @@
+// Stand-in for the CAD system's .NET API (Autodesk.AutoCAD.ApplicationServices, EditorInput, Windows):
+// the application, its open documents, their editors (messages go to standard output) and windows.
+// Works in-process without the host program: tests open drawings with DocumentManager.Open.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Windows.Forms;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+using AcRx = Autodesk.AutoCAD.Runtime;
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public static class Application
+    {
+        public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
+        public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
+        public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);
+        public static Windows.Window MainWindow { get; } = new Windows.Window();
+        /// <summary>The host's automation object: a plain object whose Path is the host program's folder.</summary>
+        public static object AcadApplication { get; } = new HostApplicationObject();
+
+        public static DialogResult ShowModalDialog(Form form) => form.ShowDialog();
+        /// <summary>Shows the form; it runs in the host program's message loop.</summary>
+        public static void ShowModelessDialog(Form form) { form.Show(); }
+    }
+
+    public sealed class HostApplicationObject
+    {
+        public string Path => System.IO.Path.GetDirectoryName(typeof(Application).Assembly.Location);
+    }
+
+    public sealed class DocumentLock : IDisposable { public void Dispose() { } }
+
+    public sealed class Document
+    {
+        internal Document(Database db, string name, bool readOnly) { Database = db; Name = name; IsReadOnly = readOnly; Editor = new Editor(this); }
+        public string Name { get; }
+        public Database Database { get; }
+        public Editor Editor { get; }
+        public bool IsReadOnly { get; }
+        public DocumentLock LockDocument() => new DocumentLock();
+
+        /// <summary>Queues a command or lisp expression (several when separated by newlines) to run
+        /// after the current command; the host program runs the queue.</summary>
+        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
+        {
+            if (activate) Core.Application.DocumentManager.MdiActiveDocument = this;
+            foreach (string part in command.Replace("\r", "\n").Split('\n'))
+            {
+                string line = part.Replace("\x1b", "").Replace("\x03", "").Trim();
+                if (line != "") Internal.CommandQueue.Enqueue(line);
+            }
+        }
+
+        public void CloseAndDiscard() { Core.Application.DocumentManager.Close(this); }
+        public void CloseAndSave(string fileName) { Database.SaveAs(fileName, DwgVersion.Current); Core.Application.DocumentManager.Close(this); }
+    }
+
+    public class DocumentCollectionEventArgs : EventArgs
+    {
+        public DocumentCollectionEventArgs(Document doc) { Document = doc; }
+        public Document Document { get; }
+    }
+    public class DocumentDestroyedEventArgs : EventArgs
+    {
+        public DocumentDestroyedEventArgs(string fileName) { FileName = fileName; }
+        public string FileName { get; }
+    }
+    public delegate void DocumentCollectionEventHandler(object sender, DocumentCollectionEventArgs e);
+    public delegate void DocumentDestroyedEventHandler(object sender, DocumentDestroyedEventArgs e);
+
+    /// <summary>The open documents; the active one is MdiActiveDocument.</summary>
+    public sealed class DocumentCollection : IEnumerable
+    {
+        readonly List<Document> docs = new List<Document>();
+        Document active;
+        public event DocumentCollectionEventHandler DocumentActivated;
+        public event DocumentCollectionEventHandler DocumentBecameCurrent;
+        public event DocumentDestroyedEventHandler DocumentDestroyed;
+
+        public int Count => docs.Count;
+        public Document MdiActiveDocument
+        {
+            get => active;
+            set
+            {
+                if (value == active || (value != null && !docs.Contains(value))) return;
+                active = value;
+                HostApplicationServices.WorkingDatabase = value?.Database;
+                DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(value));
+                DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(value));
+            }
+        }
+
+        /// <summary>Opens a stand-in drawing and makes it active; an already open drawing is just activated.</summary>
+        public Document Open(string fileName, bool forReadOnly)
+        {
+            string path = Path.GetFullPath(DrawingFile.ResolvePath(fileName));
+            Document doc = docs.Find(d => string.Equals(d.Name, path, StringComparison.OrdinalIgnoreCase));
+            if (doc == null)
+            {
+                var db = new Database(false, false);
+                db.ReadDwgFile(path, FileShare.Read, true, "");
+                doc = new Document(db, db.Filename, forReadOnly);
+                docs.Add(doc);
+            }
+            MdiActiveDocument = doc;
+            return doc;
+        }
+
+        internal void Close(Document doc)
+        {
+            if (!docs.Remove(doc)) return;
+            if (HostApplicationServices.WorkingDatabase == doc.Database) HostApplicationServices.WorkingDatabase = null;
+            if (active == doc) { active = null; MdiActiveDocument = docs.Count > 0 ? docs[docs.Count - 1] : null; }
+            DocumentDestroyed?.Invoke(this, new DocumentDestroyedEventArgs(doc.Name));
+            if (active == null) DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(null));
+        }
+
+        /// <summary>Closes every document without saving (used by tests and the host at exit).</summary>
+        public void CloseAll() { foreach (Document d in docs.ToArray()) Close(d); }
+
+        public IEnumerator GetEnumerator() => docs.ToArray().GetEnumerator();
+    }
+}
+
+namespace Autodesk.AutoCAD.ApplicationServices.Core
+{
+    public static class Application
+    {
+        public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
+        static readonly Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
+        {
+            ["ACADVER"] = "24.1s (stand-in)", ["_VERNUM"] = "24.1.0.0 (stand-in)", ["PRODUCT"] = "CadHost",
+            ["CMDECHO"] = (short)1, ["FILEDIA"] = (short)1, ["BACKGROUNDPLOT"] = (short)0,
+        };
+
+        /// <summary>Version variables, PSTYLEMODE, CTAB, DWGNAME, DWGPREFIX of the active drawing,
+        /// and whatever was set; an unknown name throws.</summary>
+        public static object GetSystemVariable(string name)
+        {
+            Database db = DocumentManager.MdiActiveDocument?.Database;
+            switch (name.ToUpperInvariant())
+            {
+                case "PSTYLEMODE": return (short)(db == null || db.PlotStyleMode ? 1 : 0);
+                case "CTAB": return db?.CurrentLayoutName ?? "Model";
+                case "DWGNAME": return db == null ? "Drawing1.dwg" : System.IO.Path.GetFileName(db.Filename);
+                case "DWGPREFIX": return db == null ? "" : System.IO.Path.GetDirectoryName(db.Filename) + System.IO.Path.DirectorySeparatorChar;
+            }
+            if (vars.TryGetValue(name, out object v)) return v;
+            throw new AcRx.Exception(AcRx.ErrorStatus.InvalidInput, "Unknown system variable: " + name);
+        }
+
+        public static void SetSystemVariable(string name, object value)
+        {
+            if (name.Equals("CTAB", StringComparison.OrdinalIgnoreCase)) { LayoutManager.Current.CurrentLayout = value.ToString(); return; }
+            vars[name] = value;
+        }
+    }
+}
+
+namespace Autodesk.AutoCAD.EditorInput
+{
+    /// <summary>The command line of a document: messages are written to standard output (Console.Out at the time of the call).</summary>
+    public sealed class Editor
+    {
+        internal Editor(ApplicationServices.Document doc) { }
+        public ViewTableRecord CurrentView { get; private set; } = new ViewTableRecord();
+        public void WriteMessage(string message, params object[] parameter)
+        {
+            Console.Out.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));
+            Console.Out.Flush();
+        }
+        public void SetCurrentView(ViewTableRecord value) { CurrentView = value; }
+    }
+}
+
+namespace Autodesk.AutoCAD.Windows
+{
+    /// <summary>The host's main window; the host program sets its form, in-process use has none.</summary>
+    public sealed class Window
+    {
+        public Form Form { get; internal set; }
+        public IntPtr Handle => Form != null && Form.IsHandleCreated ? Form.Handle : IntPtr.Zero;
+        public void Focus() { Form?.Focus(); }
+    }
+}
