@@ -25,5 +25,5 @@ Public Class clsRunData
     Public plotStamp As Boolean
     Public lispfilepath As String
     Public treeviewFileList As String
-    Public Run As clsRun
+    Public Run As Object
 End Class

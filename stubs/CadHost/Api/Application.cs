@@ -68,6 +68,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public DocumentDestroyedEventArgs(string fileName) { FileName = fileName; }
         public string FileName { get; }
     }
+    public class DocumentActivationChangedEventArgs : EventArgs { }
     public delegate void DocumentCollectionEventHandler(object sender, DocumentCollectionEventArgs e);
     public delegate void DocumentDestroyedEventHandler(object sender, DocumentDestroyedEventArgs e);
 

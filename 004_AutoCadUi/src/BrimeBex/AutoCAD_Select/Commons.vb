@@ -26,8 +26,8 @@ Public Class Commons
 
     <LispFunction("l+SelectDrawingObjects")> _
     Public Shared Function SelectObject(ByVal args As ResultBuffer) As ResultBuffer
-        Core.Commons.Activate("<ACTIVATION_KEY>")
-        ToolBox.Commons.Activate("<ACTIVATION_KEY>")
+        Commons1.Activate("<ACTIVATION_KEY>")
+        ToolBox.Commons1.Activate("<ACTIVATION_KEY>")
         Dim setOpts As New SelectDwgObjectOptions
 
         ' These defaults are applied before parsing, so any argument passed from Lisp overrides
@@ -42,7 +42,7 @@ Public Class Commons
         Try
             Args_To_SelectDwgObjectOptions(args, setOpts)
         Catch ex As System.Exception
-            Core.Commons.ThisEditor.WriteMessage(" *bad arguments* (folderpath objecttype namewildcard [multi] [nosubfolder] [noemptyfolder] [opendrawinglater] [nobrowse] [noeditwildcard])")
+            Commons1.ThisEditor.WriteMessage(" *bad arguments* (folderpath objecttype namewildcard [multi] [nosubfolder] [noemptyfolder] [opendrawinglater] [nobrowse] [noeditwildcard])")
             Return Nothing
         End Try
 
@@ -255,7 +255,7 @@ Public Class Commons
     End Sub
     Public Shared Sub FindLayouts(ByVal sheetset As SheetSet)
         AutoCAD_SheetSet.SheetSet.Activate("<ACTIVATION_KEY>", "")
-        Core.Commons.Activate("<ACTIVATION_KEY>")
+        Commons1.Activate("<ACTIVATION_KEY>")
 
         Dim NowProcesseds As New List(Of Sheet)
         For Each subset As SubSet In sheetset.Root.SubSets
@@ -264,7 +264,7 @@ Public Class Commons
                 ' handled.
                 If Not NowProcesseds.Contains(sheet) Then
                     Dim openedByIt As Document = Nothing
-                    Dim tdb As Database = Core.Commons.OpenDwgAsHiddenDatabase(sheet.FilePath, openedByIt)
+                    Dim tdb As Database = Commons1.OpenDwgAsHiddenDatabase(sheet.FilePath, openedByIt)
                     Dim twg As Transaction = tdb.TransactionManager.StartTransaction
                     ' The transaction is disposed without a commit, so the drawing is only read.
                     Using twg
