@@ -160,6 +160,8 @@ namespace BrimeBex
         public AcadDrawing(Database db, Transaction tran) { Database = db; Transaction = tran; }
         public Database Database { get; }
         public Transaction Transaction { get; }
+        /// <summary>The open document of this database, or null for a side database.</summary>
+        public Autodesk.AutoCAD.ApplicationServices.Document Document => Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Cast<Autodesk.AutoCAD.ApplicationServices.Document>().FirstOrDefault(d => d.Database == Database);
         public DBDictionary Layouts(OpenMode mode) => (DBDictionary)Transaction.GetObject(Database.LayoutDictionaryId, mode);
         public BlockTable Blocks(OpenMode mode) => (BlockTable)Transaction.GetObject(Database.BlockTableId, mode);
         public LayerTable Layers(OpenMode mode) => (LayerTable)Transaction.GetObject(Database.LayerTableId, mode);

@@ -42,7 +42,7 @@ Friend Class LicenseStartup
         ops.ProductName = GetAssemblyInfo().ProductName
         ops.ProductVersion = GetAssemblyInfo().Version
 
-        ops.AcadAppCOM = Bricscad.ApplicationServices.Application.AcadApplication
+        ops.AcadAppCOM = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
         ops.SpecialKey = Resources.LabelStrings.LicenseSpecialKey
         ops.TrialMode = FENROTOR_World.License.TrialMode.ONLY_ONE_DAY
         ops.TrialLimit = 30

@@ -1,5 +1,5 @@
 Imports FENROTOR_API
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports comn1 = BrimeBex.Commons1
 
 Namespace BrimeBex
@@ -21,13 +21,13 @@ Public Class AutoCAD_API
                                        ByVal isReadOnly As Boolean,
                                        Optional ByRef returnValue As Boolean = False,
                                        Optional ByVal createTempTitle As Boolean = False,
-                                       Optional ByVal tempFolder As String = "") As Bricscad.ApplicationServices.Document
-        Dim docToReturn As Bricscad.ApplicationServices.Document = Nothing
+                                       Optional ByVal tempFolder As String = "") As Autodesk.AutoCAD.ApplicationServices.Document
+        Dim docToReturn As Autodesk.AutoCAD.ApplicationServices.Document = Nothing
         Dim cadWatcher As AppMsgWatcher = Nothing
         ' The uppercased path is used both for the match and for opening, so matching open
         ' documents ignores case.
         dwgPath = dwgPath.ToUpper
-        For Each doc As Bricscad.ApplicationServices.Document In Bricscad.ApplicationServices.Application.DocumentManager
+        For Each doc As Autodesk.AutoCAD.ApplicationServices.Document In Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
             If doc.Name.ToUpper = dwgPath Then
                 docToReturn = doc
                 ' Only ever set to True; a caller's variable keeps its prior value when the

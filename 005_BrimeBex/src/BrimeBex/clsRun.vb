@@ -1,10 +1,10 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports Toolbox
-Imports Teigha.Geometry
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.Geometry
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports PdfSharp.Pdf
 Imports System.IO
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 
 Namespace BrimeBex
 Public Class clsRun
@@ -25,7 +25,7 @@ Public Class clsRun
     Public async_done As Boolean
     Private subPsList As Generic.List(Of Object)
     Private onlyUI As Boolean = False
-    Private acdoc As Bricscad.ApplicationServices.Document
+    Private acdoc As Autodesk.AutoCAD.ApplicationServices.Document
     Public Sub RunStarts()
         ' Hides the echo of the (load ...) and "-async" strings that are sent to the command line.
         SetVar("CMDECHO", 0)
@@ -34,7 +34,7 @@ Public Class clsRun
         ' plotting in sync mode.
         MessageBoxX.StartProgressionBarX(My.Application.Info.ProductName, "", dwgs.Count * 2, -1, -1, Nothing)
         MessageBoxX.mProgBar.DisplayForm.StartPosition = FormStartPosition.CenterScreen
-        Bricscad.ApplicationServices.Application.ShowModelessDialog(MessageBoxX.mProgBar.DisplayForm)
+        Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(MessageBoxX.mProgBar.DisplayForm)
     End Sub
 
     Public Sub RunEnds()
@@ -55,7 +55,7 @@ Public Class clsRun
                     oLog.Status = "Errors!"
                 End If
             End If
-        Catch ex As Teigha.Runtime.Exception
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
             orrLog.AddContent("ERROR: " & ex.Message, False)
         End Try
     End Sub
@@ -72,7 +72,7 @@ Public Class clsRun
             doneloadlisp = False
             async_done = False
             RunStarts()
-            async_clsRun = Me
+            md_Commands.async_clsRun = Me
             RunDwgNext()
         Else 'not async
             Run0()
@@ -105,7 +105,7 @@ Public Class clsRun
             async_done = True
             ' All drawings are done. One more "-async" with async_done set lets the final step run
             ' from the command line.
-            ThisDocument.SendStringToExecute("-async" & vbLf, True, False, True)
+            ThisDocument.SendStringToExecute("JTBBATCHPUBLISH" & vbLf, True, False, True)
             Exit Sub
         End If
 
@@ -118,7 +118,7 @@ Public Class clsRun
                 errCount = 0 'reset error log
                 orrLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
 
-                oLog = mLogs.Add(IO.Path.GetFileName(dwg.Key), "", False)
+                oLog = mLogs.Add(System.IO.Path.GetFileName(dwg.Key), "", False)
                 Run1(dwg)
                 ' Run1 has changed the active document, so the load goes to the drawing just
                 ' opened.
@@ -132,7 +132,7 @@ Public Class clsRun
                 Try
                     Run2(dwg)
                     oLog.AddSectionBreak()
-                Catch ex As Teigha.Runtime.Exception
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
                     oLog.AddSectionBreak()
                 End Try
@@ -159,8 +159,8 @@ Public Class clsRun
             ' The script may have closed the drawing. Another open document is activated so the
             ' next "-async" has a target; if none is left, the run ends here.
             If adoc Is Nothing Then 'drawing was closed
-                If Bricscad.ApplicationServices.Application.DocumentManager.Count > 0 Then
-                    Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument = Bricscad.ApplicationServices.Application.DocumentManager.Cast(Of Object).ElementAtOrDefault(0)
+                If Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Count > 0 Then
+                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Cast(Of Object).ElementAtOrDefault(0)
                     adoc = ThisDocument()
                 Else   'force quit next doccument (if any)
                     async_done = True
@@ -168,23 +168,23 @@ Public Class clsRun
                     If mLogs IsNot Nothing AndAlso Toolbox.Commons1.suppressedUI = False Then mLogs.Show(My.Application.Info.ProductName & " - Notice:", False)
                     oLog.AddContent("Notice: Execution was ended prematurely due to drawing file being closed.", False)
                     oLog.Status = "Cacelled!"
-                    async_clsRun = Nothing
+                    md_Commands.async_clsRun = Nothing
                     Exit Sub
                 End If
             End If
-            adoc.SendStringToExecute("-async" & vbLf, True, False, True)
+            adoc.SendStringToExecute("JTBBATCHPUBLISH" & vbLf, True, False, True)
 
         Else 'sync run
             MessageBoxX.NextStepForward(1, dwg.Key)
             errCount = 0 'reset error log
             orrLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
 
-            oLog = mLogs.Add(IO.Path.GetFileName(dwg.Key), "", False)
+            oLog = mLogs.Add(System.IO.Path.GetFileName(dwg.Key), "", False)
             Try
                 Run1(dwg)
                 Run2(dwg)
                 oLog.AddSectionBreak()
-            Catch ex As Teigha.Runtime.Exception
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
                 oLog.AddSectionBreak()
             End Try
@@ -209,7 +209,7 @@ Public Class clsRun
         Dim filename As String = dwg.Key.ToUpper
         subPsList = dwg.Value
         onlyUI = False
-        Dim adoc As Bricscad.ApplicationServices.Document
+        Dim adoc As Autodesk.AutoCAD.ApplicationServices.Document
         Try
             adoc = AutoCAD_API.GetOrOpenDocument(filename, True, onlyUI, True, "")
         Catch ex As System.Exception
@@ -217,7 +217,7 @@ Public Class clsRun
             errCount += 1
             Exit Sub
         End Try
-        Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument = adoc
+        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = adoc
     End Sub
 
     Private Sub Run2(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
@@ -247,7 +247,7 @@ Public Class clsRun
             ' In async mode the next step is sent to the command line of the active document.
             ' Closing the only open drawing would leave nothing to send it to, so that drawing is
             ' kept in acdoc and closed in RunEnds.
-            If [async] AndAlso Bricscad.ApplicationServices.Application.DocumentManager.Count = 1 Then
+            If [async] AndAlso Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Count = 1 Then
                 acdoc = acad_doc
                 Exit Sub
             End If
@@ -328,7 +328,7 @@ Public Class clsRun
                 savename = aSelectObj.Tag
             End If
             ' An invalid name skips the plot and returns False, so it is counted as an error.
-            validFileName = CheckValidFileName(savename)
+            validFileName = md_Commands.CheckValidFileName(savename)
         End If
         If validFileName Then
             If is_file Then
@@ -357,7 +357,7 @@ Public Class clsRun
                         End Try
                         ' Only the root's own folder name is kept, so the output becomes
                         ' OutputFolder\A\B\C.
-                        root = IO.Path.GetFileName(root)
+                        root = System.IO.Path.GetFileName(root)
                         If sub_root = "" Then
                             ofol = Path.Combine(ofol, root)
                         Else
@@ -366,9 +366,9 @@ Public Class clsRun
                     End If
                 End If
                 oLog.AddContent(My.Resources.MSG19 & ofol, False)
-                If Not IO.Directory.Exists(ofol) Then
+                If Not System.IO.Directory.Exists(ofol) Then
                     ' CreateDirectory also creates any missing parent folders.
-                    IO.Directory.CreateDirectory(ofol)
+                    System.IO.Directory.CreateDirectory(ofol)
                 End If
                 savename = Path.Combine(ofol, savename)
                 savename = savename.Replace("/", "\")
@@ -450,7 +450,7 @@ Public Class clsRun
         view.Width = max2d.X - min2d.X
         Try
             ThisEditor().SetCurrentView(view)
-        Catch ex As Teigha.Runtime.Exception
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
         End Try
     End Sub
 
@@ -540,11 +540,11 @@ Public Class clsRun
                             ' existing target is deleted first because File.Move fails when the
                             ' destination exists.
                             If list.Item(0).ToLower <> pdffile.ToLower Then
-                                If IO.File.Exists(pdffile) Then
+                                If System.IO.File.Exists(pdffile) Then
                                     oLog.AddContent(My.Resources.MSG24, False)
-                                    IO.File.Delete(pdffile)
+                                    System.IO.File.Delete(pdffile)
                                 End If
-                                IO.File.Move(list.Item(0), pdffile)
+                                System.IO.File.Move(list.Item(0), pdffile)
                             End If
                         Catch ex As System.Exception
                             errCount += 1
@@ -613,7 +613,7 @@ Public Class clsRun
                             oLog.AddContent("Invalid file: " & inputPDFFile & ". ERROR: " & ex.Message, False)
                             inputPDFDoc = Nothing
                         End Try
-                        Dim bookmark = IO.Path.GetFileNameWithoutExtension(inputPDFFile)
+                        Dim bookmark = System.IO.Path.GetFileNameWithoutExtension(inputPDFFile)
                         If inputPDFDoc IsNot Nothing Then
                             Try
                                 Using inputPDFDoc
@@ -633,7 +633,7 @@ Public Class clsRun
                             ' pages failed.
                             If deleteSourceFiles Then
                                 Try
-                                    IO.File.Delete(inputPDFFile)
+                                    System.IO.File.Delete(inputPDFFile)
                                 Catch ex As System.Exception
                                     oLog.AddContent("Could not delete input file: " & inputPDFFile & ". ERROR: " & ex.Message, False)
                                 End Try

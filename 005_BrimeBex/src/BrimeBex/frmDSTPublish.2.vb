@@ -75,7 +75,7 @@ Partial Public Class frmDSTPublish
         AddHandler treeviewAcadSelect.DrawingObjectAdded, AddressOf ProcessDrawingObject
         AddHandler treeviewAcadSelect.SheetSetAdded, AddressOf ProcessSheetSet
         AddHandler treeviewAcadSelect.DSDSetAdded, AddressOf ProcessDsdSet
-        AddHandler AutoCAD_Select.DrawingFile.DrawingDataIsGoingToClose, AddressOf LoadDwgData
+        AddHandler AutoCAD_Select.DrawingFile.DrawingDataIsGoingToClose, AddressOf LoadDrawingFromDatabase
 
         Toolbox.MessageBoxX.Title = My.Application.Info.ProductName
 
@@ -147,7 +147,7 @@ Partial Public Class frmDSTPublish
             WriteLog(Resources.LabelStrings.MsgUpdatePlottingUI())
         End If
 
-        Dim db As Teigha.DatabaseServices.Database
+        Dim db As Autodesk.AutoCAD.DatabaseServices.Database
         ' Index 0 is the current drawing and may be Nothing when no drawing is open. Any other
         ' entry is a drawing path opened as a hidden database.
         If DwgForPageSetupComboBox.SelectedIndex = 0 Then
@@ -315,7 +315,7 @@ Partial Public Class frmDSTPublish
         If PreviewFilenameCheckBox.InvokeRequired Then
             Try
                 Me.Invoke(New AddInBridge.VoidCallback(Sub() UpdateTreeNodeText(Nothing, Nothing)))
-            Catch ex As Teigha.Runtime.Exception
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
             End Try
         ElseIf treeviewAcadSelect.CountDrawings() <> 0 Then
             DstTreeView.SuspendLayout()
@@ -617,17 +617,17 @@ Partial Public Class frmDSTPublish
                     ' With merging on, pdfDestination picks the merged file for each item. Either
                     ' one named file for everything, or for sheet set sheets the sheet set, subset
                     ' or drawing name, or for drawing objects the folder or drawing name.
-                    If _documentContext.ActiveDocument.PublishForm.mergePDF Then
-                        If _documentContext.ActiveDocument.PublishForm.op1PDF Then
-                            plotItem.pdfDestination = _documentContext.ActiveDocument.PublishForm.op1PDFName & Resources.LabelStrings.PdfExtension()
+                    If _documentContext.ActiveDocument.RunData.mergePDF Then
+                        If _documentContext.ActiveDocument.RunData.op1PDF Then
+                            plotItem.pdfDestination = _documentContext.ActiveDocument.RunData.op1PDFName & Resources.LabelStrings.PdfExtension()
                         ElseIf drawingItem Is Nothing Then
-                            If _documentContext.ActiveDocument.PublishForm.groupSheetUnderSheetSet Then
+                            If _documentContext.ActiveDocument.RunData.groupSheetUnderSheetSet Then
                                 If sheetItem IsNot Nothing Then
                                     plotItem.pdfDestination = sheetItem.Owner.Name & Resources.LabelStrings.PdfExtension()
                                 ElseIf dsdItem IsNot Nothing Then
                                     plotItem.pdfDestination = dsdItem.Parent.Title
                                 End If
-                            ElseIf _documentContext.ActiveDocument.PublishForm.groupSheetUnderSubSet Then
+                            ElseIf _documentContext.ActiveDocument.RunData.groupSheetUnderSubSet Then
                                 If sheetItem IsNot Nothing Then
                                     ' A sheet that is not inside a subset falls back to the sheet
                                     ' set name.
@@ -645,14 +645,14 @@ Partial Public Class frmDSTPublish
                                 ' extension.
                                 plotItem.pdfDestination = Path.GetFileNameWithoutExtension(request.drawingpath) & Resources.LabelStrings.PdfExtension()
                             End If
-                        ElseIf _documentContext.ActiveDocument.PublishForm.groupLayoutUnderFolder Then
+                        ElseIf _documentContext.ActiveDocument.RunData.groupLayoutUnderFolder Then
                             ' Drawings are grouped by the name of their containing folder.
                             ' Example: C:\Proj\Arch\A1.dwg goes into Arch plus the PDF extension.
                             plotItem.pdfDestination = Path.GetFileName(Path.GetDirectoryName(request.drawingpath)) & Resources.LabelStrings.PdfExtension()
                         Else
                             plotItem.pdfDestination = Path.GetFileNameWithoutExtension(request.drawingpath) & Resources.LabelStrings.PdfExtension()
                         End If
-                    ElseIf _documentContext.ActiveDocument.PublishForm.createSubSetFolder Then
+                    ElseIf _documentContext.ActiveDocument.RunData.createSubSetFolder Then
                         If sheetItem IsNot Nothing Then
                             plotItem.subfolders = sheetItem.SubSetPath(True)
                         ElseIf dsdItem IsNot Nothing Then

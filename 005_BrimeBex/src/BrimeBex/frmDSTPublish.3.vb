@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports Bricscad.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports Toolbox
 Namespace BrimeBex
 Partial Public Class frmDSTPublish
@@ -62,8 +62,8 @@ Partial Public Class frmDSTPublish
 
         ' The file name is checked only when all sheets are merged into one PDF.
         If MergePdfCheckBox.Checked AndAlso OpAllInOne.Checked Then
-            If Not CheckValidFileName(TxAllInOneFileName.Text) Then
-                MessageBoxShow(Resources.LabelStrings.InvalidFileNameMessage)
+            If Not md_Commands.CheckValidFileName(TxAllInOneFileName.Text) Then
+                md_Commands.MessageBoxShow(Resources.LabelStrings.InvalidFileNameMessage)
                 Return
             End If
 
@@ -145,7 +145,7 @@ Partial Public Class frmDSTPublish
             ElseIf _outputFolder = Resources.LabelStrings.EachDrawingFolderOption Then
             End If
 
-            For Each core In requests
+            For Each core As clsRun2Core In requests
                 core.accoreconsole = consolePath
                 ' For the per-drawing option, each sheet goes next to its own drawing. Subfolders
                 ' are cleared so the output lands directly in that folder.
@@ -162,7 +162,7 @@ Partial Public Class frmDSTPublish
                 End If
             Next
 
-            For Each core In requests
+            For Each core As clsRun2Core In requests
                 core.PDFSHX = ChPDFSHX.Checked
                 core.PlotStamp = PlotStampCheckBox.Checked
                 ' Index 0 in each of these combo boxes means no override, and the drawing's own
@@ -215,7 +215,7 @@ Partial Public Class frmDSTPublish
             ' log.
             _isPublishing = False
             Show()
-            If _logTexts IsNot Nothing AndAlso Not Commons1.suppressedUI Then
+            If _logTexts IsNot Nothing AndAlso Not Toolbox.Commons1.suppressedUI Then
                 _logTexts.Show(My.Application.Info.ProductName + Resources.LabelStrings.LogTitleSuffix, False)
             End If
         End If
@@ -384,19 +384,19 @@ Partial Public Class frmDSTPublish
         Try
             UnsubscribeDocumentEvents()
             _plotSettingUi.Dispose()
-        Catch ex As Teigha.Runtime.Exception
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
         End Try
 
         Try
             ResetSession()
-        Catch ex As Teigha.Runtime.Exception
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
         End Try
 
         RemoveHandler AutoCAD_Select.DrawingFile.GetCustomDrawingObjects, AddressOf CollectDrawingObjects
         RemoveHandler DwgForPageSetupComboBox.SelectedIndexChanged, AddressOf OnPageSetupIndexChanged
         RemoveHandler TreeviewAcadSelect.DragDropped, AddressOf RefreshTree
         RemoveHandler TreeviewAcadSelect.DrawingObjectAdded, AddressOf ProcessDrawingObject
-        RemoveHandler AutoCAD_Select.DrawingFile.DrawingDataIsGoingToClose, AddressOf LoadDwgData
+        RemoveHandler AutoCAD_Select.DrawingFile.DrawingDataIsGoingToClose, AddressOf LoadDrawingFromDatabase
     End Sub
 
     Private Sub WriteLog(message As String)

@@ -1,5 +1,5 @@
-Imports AcadApplication = Bricscad.ApplicationServices.Application
-Imports AcadDocument = Bricscad.ApplicationServices.Document
+Imports AcadApplication = Autodesk.AutoCAD.ApplicationServices.Application
+Imports AcadDocument = Autodesk.AutoCAD.ApplicationServices.Document
 Imports BrimeBex.AutoCAD_Select
 
 Namespace BrimeBex
@@ -208,7 +208,7 @@ Partial Public Class frmDSTPublish
                         _drawingObjectCount += 1
                     End If
                 End If
-            Catch ex As Teigha.Runtime.Exception
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 Toolbox.MessageBoxX.Show(ex.Message, True, False, False)
             End Try
         Next

@@ -1,5 +1,5 @@
 Imports Autodesk.AutoCAD.Runtime
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports BrimeBex.Toolbox
 Imports System.Drawing.Printing
 Imports BrimeBex.SheetSet

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Reflection
-Imports Teigha.Runtime
-Imports BrxApp = Bricscad.ApplicationServices.Application
+Imports Autodesk.AutoCAD.Runtime
+Imports BrxApp = Autodesk.AutoCAD.ApplicationServices.Application
 
 Namespace BrimeBex
 Public Class md_Commands
@@ -16,7 +16,7 @@ Public Class md_Commands
     ''' </summary>
     Public Shared Function ValidCadVersion(ByVal maxversion As Double) As Boolean
         ValidCadVersion = False
-        Dim oSysVar As Object = Bricscad.ApplicationServices.Application.GetSystemVariable(Resources.LabelStrings.VersionVariable)
+        Dim oSysVar As Object = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable(Resources.LabelStrings.VersionVariable)
         If Not oSysVar Is Nothing Then
             Dim version = oSysVar.ToString.Substring(0, 4)
             Dim dVersion As Double

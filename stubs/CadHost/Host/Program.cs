@@ -70,12 +70,12 @@ namespace CadHost
             }
             Console.SetOut(output);
             Console.WriteLine("CadHost (stand-in for the CAD host program)");
-            foreach (string dll in loads) NetLoad(dll);
 
             if (console)
             {
                 if (consoleDwg == null || script == null) { Console.Error.WriteLine("Usage: CadHost.exe /console /i <drawing> /s <script>"); return 2; }
                 Open(consoleDwg);
+                foreach (string dll in loads) NetLoad(dll);
                 foreach (string line in File.ReadAllLines(script).Concat(lines)) { if (quit) break; Submit(line); }
                 Shutdown();
                 return 0;
@@ -85,7 +85,9 @@ namespace CadHost
             IntPtr handle = mainForm.Handle;   // created but never shown: it only carries marshalled input
             Autodesk.AutoCAD.ApplicationServices.Application.MainWindow.Form = mainForm;
             loop = new ApplicationContext();
+            // Add-ins load once the drawings are open, as the CAD system loads them into a session.
             foreach (string dwg in drawings) mainForm.BeginInvoke(new Action(() => Open(dwg)));
+            foreach (string dll in loads) mainForm.BeginInvoke(new Action(() => NetLoad(dll)));
             foreach (string line in lines) mainForm.BeginInvoke(new Action(() => Submit(line)));
             var reader = new Thread(() =>
             {
