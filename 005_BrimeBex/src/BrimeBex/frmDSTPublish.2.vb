@@ -196,7 +196,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnBrowseDwgClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseDwgClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowsePageSetupsButton.Click
         Dim dlg As OpenFileDialog
         dlg = New OpenFileDialog()
         dlg.Filter = Resources.LabelStrings.DrawingFilesFilter()
@@ -229,7 +229,7 @@ Partial Public Class frmDSTPublish
     End Sub
 
     'select a folder or create a folder
-    Private Sub OnBrowseFolderClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowseOutFolderButton.Click
         Dim outputDir As String = GetSelectedFolder()
         Dim selectedDir As String
         ' The marker strings and missing folders are not directories, so the browser then opens
@@ -307,7 +307,7 @@ Partial Public Class frmDSTPublish
 
 #End Region
 
-    Private Sub UpdateTreeNodeText(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub UpdateTreeNodeText(ByVal sender As Object, ByVal e As System.EventArgs) Handles PreviewFilenameCheckBox.CheckedChanged
         Dim nodeList As Collection
         Dim count As Integer
         ' Calls from another thread are re-run on the UI thread. Teigha exceptions raised during
@@ -383,7 +383,7 @@ Partial Public Class frmDSTPublish
         Return nodeList
     End Function
 
-    Private Sub OnTreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub OnTreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DstTreeView.AfterSelect
         _handlingTreeSelect = True
 
         Dim obj As Object

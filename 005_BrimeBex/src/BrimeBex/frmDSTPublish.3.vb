@@ -25,13 +25,13 @@ Partial Public Class frmDSTPublish
         Return name
     End Function
 
-    Private Sub SyncOptionStates(sender As Object, e As EventArgs)
+    Private Sub SyncOptionStates(sender As Object, e As EventArgs) Handles OpAllInOne.CheckedChanged, OpCustom.CheckedChanged
         GrDrawingsOptions.Enabled = OpCustom.Checked
         GrSheetSetOptions.Enabled = OpCustom.Checked
         TxAllInOneFileName.Enabled = OpAllInOne.Checked
     End Sub
 
-    Private Sub OnPublishClick(sender As Object, e As EventArgs)
+    Private Sub OnPublishClick(sender As Object, e As EventArgs) Handles PublishButton.Click
         OnBeforePublish(ChPDFSHX, Nothing)
         If TreeviewAcadSelect.CountDrawings = 0 Or _drawingPath = Resources.LabelStrings.EmptyValue Then
             AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.NoDrawingsMessage)
@@ -236,7 +236,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnFilenameTextChanged(sender As Object, e As EventArgs)
+    Private Sub OnFilenameTextChanged(sender As Object, e As EventArgs) Handles FormulaTextBox.TextChanged
         If PreviewFilenameCheckBox.Checked Then
             ' The comparison is against the upper-cased text, so a change of letter case alone
             ' does not restart the refresh.
@@ -254,7 +254,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnShowLogClick(sender As Object, e As EventArgs)
+    Private Sub OnShowLogClick(sender As Object, e As EventArgs) Handles PreLogButton.Click
         If _logTexts Is Nothing Then
             AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.NoLogMessage)
             PreLogButton.Enabled = False
@@ -412,7 +412,7 @@ Partial Public Class frmDSTPublish
         writer.Close()
     End Sub
 
-    Private Sub UpdateActivationVisibility(sender As Object, e As EventArgs)
+    Private Sub UpdateActivationVisibility(sender As Object, e As EventArgs) Handles ActivateButton.Click
         ' The activation button stays visible unless the license call returns ActivatedResult.
         ActivateButton.Visible = (Global.AddInBridge.LicenseStartup.License.EnterActivationKey(Resources.LabelStrings.EmptyValue, 0) <> Resources.LabelStrings.ActivatedResult)
     End Sub
@@ -421,7 +421,7 @@ Partial Public Class frmDSTPublish
         Return IO.File.Exists(doc.Name)
     End Function
 
-    Private Sub OnOpenFolderClick(sender As Object, e As EventArgs)
+    Private Sub OnOpenFolderClick(sender As Object, e As EventArgs) Handles OpenOutputButton.Click
         Dim folder = GetSelectedFolder()
 
         If folder = Resources.LabelStrings.EachDrawingFolderOption Or folder = Resources.LabelStrings.FirstDrawingFolderOption Then
@@ -465,7 +465,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnSendCommandClick(sender As Object, e As EventArgs)
+    Private Sub OnSendCommandClick(sender As Object, e As EventArgs) Handles CmdPlotStamp.Click
         Dim doc = Commons1.ThisDocument
 
         If doc IsNot Nothing Then
@@ -475,20 +475,20 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnDocumentCheck(sender As Object, e As EventArgs)
+    Private Sub OnDocumentCheck(sender As Object, e As EventArgs) Handles Me.Shown
         If Commons1.ThisDocument Is Nothing Then
             NoAcadDocMode = True
         End If
     End Sub
 
-    Private Sub UpdateMergeOptions(sender As Object, e As EventArgs)
+    Private Sub UpdateMergeOptions(sender As Object, e As EventArgs) Handles MergePdfCheckBox.CheckedChanged
         GrMergePDF.Enabled = MergePdfCheckBox.Checked
     End Sub
 
     Private Sub OnSubSetFolderChanged(sender As Object, e As EventArgs) Handles Me.Disposed
     End Sub
 
-    Private Sub OnTreeNodeMouseClick(sender As Object, e As EventArgs)
+    Private Sub OnTreeNodeMouseClick(sender As Object, e As EventArgs) Handles DstTreeView.NodeMouseClick
         Dim node = DstTreeView.GetNodeAt(DstTreeView.PointToClient(Control.MousePosition))
         ' Holding Ctrl or Shift alone toggles the check box of the clicked node.
         If node IsNot Nothing AndAlso (Control.ModifierKeys = Keys.Control Or Control.ModifierKeys = Keys.Shift) Then
@@ -499,7 +499,7 @@ Partial Public Class frmDSTPublish
     Private Sub OnTreeViewSelect(sender As Object, e As TreeViewEventArgs)
     End Sub
 
-    Private Sub OnBrowseLispClick(sender As Object, e As EventArgs)
+    Private Sub OnBrowseLispClick(sender As Object, e As EventArgs) Handles CmdLoadLisp.Click
         ' This toggles the file. With none chosen it opens a picker, and with one chosen it clears
         ' it.
         If _lastPublishedFile = Resources.LabelStrings.EmptyValue Then
@@ -534,7 +534,7 @@ Partial Public Class frmDSTPublish
 
     End Sub
 
-    Private Sub OnStartUpSessionChanged(sender As Object, e As EventArgs)
+    Private Sub OnStartUpSessionChanged(sender As Object, e As EventArgs) Handles ChStartUp.CheckedChanged
         My.Settings.StartUpNewSession = ChStartUp.Checked
     End Sub
 
@@ -542,7 +542,7 @@ Partial Public Class frmDSTPublish
 
     End Sub
 
-    Private Sub OnOutputFolderChanged(sender As Object, e As EventArgs)
+    Private Sub OnOutputFolderChanged(sender As Object, e As EventArgs) Handles OutputFolderComboBox.SelectedIndexChanged
         _toolTip2.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
     End Sub
 
@@ -577,7 +577,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnNewClick(sender As Object, e As EventArgs)
+    Private Sub OnNewClick(sender As Object, e As EventArgs) Handles BtnNew.Click
 
         ' A local reference to the context is taken before ResetSession runs, and ClickNew is
         ' called on it.
@@ -597,23 +597,23 @@ Partial Public Class frmDSTPublish
         LoadSettings()
     End Sub
 
-    Private Sub OnOpenClick(sender As Object, e As EventArgs)
+    Private Sub OnOpenClick(sender As Object, e As EventArgs) Handles BtnOpen.Click
         _documentContext.ActiveDocument.Modified = False
         _documentContext.ClickOpen()
     End Sub
 
-    Private Sub OnSaveClick(sender As Object, e As EventArgs)
+    Private Sub OnSaveClick(sender As Object, e As EventArgs) Handles BtnSave.Click
         _documentContext.ActiveDocument.Modified = True
         _documentContext.ClickSave()
         Text = My.Application.Info.ProductName + Resources.LabelStrings.TitleSeparator + _documentContext.ActiveDocument.FilePath
     End Sub
 
-    Private Sub OnSaveAsClick(sender As Object, e As EventArgs)
+    Private Sub OnSaveAsClick(sender As Object, e As EventArgs) Handles BtnSaveAs.Click
         _documentContext.ClickSaveAs()
         Text = My.Application.Info.ProductName + Resources.LabelStrings.TitleSeparator + _documentContext.ActiveDocument.FilePath
     End Sub
 
-    Private Sub OnCloseClick(sender As Object, e As EventArgs)
+    Private Sub OnCloseClick(sender As Object, e As EventArgs) Handles BtnCloseWithoutSave.Click
         _documentContext.AutoSave = False
         If _documentContext.ActiveDocument IsNot Nothing Then
             _documentContext.ActiveDocument.Modified = False

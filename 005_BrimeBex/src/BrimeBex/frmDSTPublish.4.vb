@@ -367,7 +367,7 @@ Partial Public Class frmDSTPublish
         blnError = Not md_Commands.CheckValidFileName(fullFileName)
     End Sub
 
-    Private Sub UpdateCursor(sender As Object, e As MouseEventArgs)
+    Private Sub UpdateCursor(sender As Object, e As MouseEventArgs) Handles TxProperties.MouseMove
         Dim item = GetItemAtCursor()
         If item Is Nothing Then
             TxProperties.Cursor = Cursors.Default
@@ -398,7 +398,7 @@ Partial Public Class frmDSTPublish
         Return Nothing
     End Function
 
-    Private Sub InsertClickedField(sender As Object, e As EventArgs)
+    Private Sub InsertClickedField(sender As Object, e As EventArgs) Handles TxProperties.Click
         If TxProperties.Cursor <> Cursors.Hand Then Exit Sub
         Dim item = GetItemAtCursor()
         If item Is Nothing Then Exit Sub
@@ -406,7 +406,7 @@ Partial Public Class frmDSTPublish
         _fieldTextBox.InsertFieldToTextBox(selecteditem, True)
     End Sub
 
-    Private Sub ShowContextMenu(sender As Object, e As EventArgs)
+    Private Sub ShowContextMenu(sender As Object, e As EventArgs) Handles OpenButton.Click
         Dim mPosition As New Point
         mPosition = Control.MousePosition
         mPosition.Offset(0, 5)
@@ -440,7 +440,7 @@ Partial Public Class frmDSTPublish
         Next
     End Sub
 
-    Private Sub ExpandOrCollapseAll(sender As Object, e As EventArgs)
+    Private Sub ExpandOrCollapseAll(sender As Object, e As EventArgs) Handles TsmExpandAll.Click, TsmCollapseAll.Click
         Dim node As TreeNode = DstTreeView.SelectedNode
         DstTreeView.SuspendLayout()
         Dim cancelled As Boolean = False
@@ -466,7 +466,7 @@ Partial Public Class frmDSTPublish
         OnTreeNodeSelected(DstTreeView, Nothing)
     End Sub
 
-    Private Sub OnSourceChanged(sender As Object, e As EventArgs)
+    Private Sub OnSourceChanged(sender As Object, e As EventArgs) Handles ChPlotTitleBlock.CheckedChanged
         If _isPublishing Then Exit Sub
 
         'control the selection options
@@ -493,7 +493,7 @@ Partial Public Class frmDSTPublish
         OnTreeNodeSelected(DstTreeView, Nothing)
     End Sub
 
-    Private Sub MarkChanged(sender As Object, e As EventArgs)
+    Private Sub MarkChanged(sender As Object, e As EventArgs) Handles TxTitleBlockName.TextChanged
         _isInitialLoad = True
     End Sub
 
@@ -526,8 +526,8 @@ Partial Public Class frmDSTPublish
         _isInitialLoad = False
     End Sub
 
-    Private Sub HandleEnterKey(sender As Object, e As KeyPressEventArgs)
-        If e.KeyChar = vbCrLf Then
+    Private Sub HandleEnterKey(sender As Object, e As KeyPressEventArgs) Handles TxTitleBlockName.KeyPress
+        If e.KeyChar = vbCr Then
             OnSearchTextChanged(sender, Nothing)
         End If
     End Sub

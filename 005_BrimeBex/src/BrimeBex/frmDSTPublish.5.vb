@@ -98,7 +98,7 @@ Partial Public Class frmDSTPublish
     Private Sub BoldPrimeNodes()
         TreeviewAcadSelect.SetPrimeNodesBold()
     End Sub
-    Private Sub OnBrowseSheetSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseSheetSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddSheetSetMenuItem.Click
         Dim s() As String = Nothing
         If Not TreeviewAcadSelect.BrowseSheetSet(True, s) Then Exit Sub
         OnDrawingsLoaded()
@@ -113,7 +113,7 @@ Partial Public Class frmDSTPublish
             End If
         Next
     End Sub
-    Private Sub OnActivateDocumentClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnActivateDocumentClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddCurrentMenuItem.Click, AddAllCurrentDwgsMenuItem.Click
         If sender Is AddCurrentMenuItem Then
             Dim doc As AcadDocument = Commons1.ThisDocument()
             If doc Is Nothing Then
@@ -138,7 +138,7 @@ Partial Public Class frmDSTPublish
         Next
         OnDrawingsLoaded()
     End Sub
-    Private Sub OnBrowseDrawingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseDrawingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddDwgsMenuItem.Click
         Dim s() As String = Nothing
 
         Dim strActiveFmt As String = Resources.LabelStrings.DrawingFileFormat
@@ -149,7 +149,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnBrowseFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddFolderMenuItem.Click
         Dim dlgTitles As String() = {Resources.LabelStrings.FolderDialogTitle, Resources.LabelStrings.FolderDialogDescription}
 
         Dim mPath As String = Resources.LabelStrings.Blank
@@ -159,14 +159,14 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnBrowseDsdSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnBrowseDsdSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddDsdMenuItem.Click
         Dim s() As String = Nothing
         If Not TreeviewAcadSelect.BrowseDsdSet(True, s) Then Exit Sub
         OnDrawingsLoaded()
         BoldPrimeNodes()
     End Sub
 
-    Private Sub OnRemoveNodeClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnRemoveNodeClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveSelectedMenuItem.Click
         TreeviewAcadSelect.Remove(DstTreeView.SelectedNode, False)
         UpdateSelectionSummary()
         UpdateCountLabel()
@@ -228,7 +228,7 @@ Partial Public Class frmDSTPublish
     ''' Open drawing stays enabled for sheets, drawing files, drawing objects, DSD sheets and DSD
     ''' sheet lists, and is disabled for everything else.
     ''' </summary>
-    Private Sub UpdateMenuState(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub UpdateMenuState(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TreeContextMenu.Opening
         Dim selectedNode As TreeNode = DstTreeView.SelectedNode
         If selectedNode Is Nothing Then
             OpenDrawingFolderMenuItem.Enabled = False
@@ -256,7 +256,7 @@ Partial Public Class frmDSTPublish
     ''' owning sheet set file, and a DSD sheet list uses its first sheet. An unmatched Tag leaves
     ''' the path blank, which leads to the not-found message.
     ''' </summary>
-    Private Sub OnOpenFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnOpenFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenDrawingFolderMenuItem.Click
         Dim dwgdirectory = Resources.LabelStrings.Blank
         Dim selectedNode As TreeNode = DstTreeView.SelectedNode
         If Not selectedNode Is Nothing Then
@@ -324,7 +324,7 @@ Partial Public Class frmDSTPublish
     ''' first, and if LoadAllDrawings reports it did nothing, no node is changed. Only root nodes
     ''' are set here.
     ''' </summary>
-    Private Sub OnToggleAllCheckedClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnToggleAllCheckedClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckUncheckAllMenuItem.Click
         If DstTreeView.Nodes.Count = 0 Then Exit Sub
         Dim mNewCheck As Boolean = Not DstTreeView.Nodes(0).Checked
         Dim mDidnothing As Boolean
@@ -349,7 +349,7 @@ Partial Public Class frmDSTPublish
     ''' Uses the same Tag resolution as the open-folder command, but takes the file path. A missing
     ''' file shows a message, and any exception while opening is reported rather than thrown.
     ''' </summary>
-    Private Sub OnOpenSelectedDrawingClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnOpenSelectedDrawingClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenDrawingMenuItem.Click
         Dim dwgsheetname As String = Resources.LabelStrings.Blank
         Dim selectedNode As TreeNode = DstTreeView.SelectedNode
         If Not selectedNode Is Nothing Then

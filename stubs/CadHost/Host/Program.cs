@@ -64,7 +64,7 @@ namespace CadHost
                     case "/i": consoleDwg = next; i++; break;
                     case "/s": script = next; i++; break;
                     default:
-                        if (a.StartsWith("/")) { Console.Error.WriteLine("Unknown option " + a); return 2; }
+                        if (a.StartsWith("/") && !File.Exists(a)) { Console.Error.WriteLine("Unknown option " + a); return 2; }
                         drawings.Add(a); break;
                 }
             }
