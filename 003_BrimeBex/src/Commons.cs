@@ -127,31 +127,6 @@ namespace BrimeBex
                 else c.Text = f[1];
             }
         }
-
-        /// <summary>
-        /// Reads, or when setNewPath is given replaces, the sheet set path stored in the drawing's named
-        /// object dictionary (AcSheetSetData / ShSetFileName). Returns the old path, "" when none is stored.
-        /// </summary>
-        public static string GetAssociatedSheetSetPath(Database db, string setNewPath)
-        {
-            if (db == null) return "";
-            using (Transaction tr = db.TransactionManager.StartTransaction())
-            {
-                var nod = (DBDictionary)tr.GetObject(db.NamedObjectsDictionaryId, OpenMode.ForRead);
-                if (!nod.Contains("AcSheetSetData")) return "";
-                var data = (DBDictionary)tr.GetObject(nod.GetAt("AcSheetSetData"), OpenMode.ForRead);
-                if (!data.Contains("ShSetFileName")) return "";
-                var xrec = (Xrecord)tr.GetObject(data.GetAt("ShSetFileName"), OpenMode.ForRead);
-                TypedValue old = xrec.Data.FirstOrDefault(v => v.TypeCode == (short)DxfCode.Text);
-                if (!string.IsNullOrEmpty(setNewPath))
-                {
-                    xrec.UpgradeOpen();
-                    xrec.Data = new ResultBuffer(new TypedValue((int)DxfCode.Text, setNewPath));
-                    tr.Commit();
-                }
-                return old.Value as string ?? "";
-            }
-        }
     }
 
     /// <summary>A database with the transaction it is read in, and shortcuts to its tables.</summary>
