@@ -98,7 +98,7 @@ Partial Public Class frmDSTPublish
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub LoadSheetSetFromDatabase()
-        Dim sheetSetFilePath As String = Commons2.GetAssociatedSheetSetPath(Commons1.ThisDatabase(), Nothing)
+        Dim sheetSetFilePath As String = AutoCAD_Select.Commons.GetAssociatedSheetSetPath(Commons1.ThisDatabase(), Nothing)
 
         ' Nothing happens when the current drawing has no associated sheet set. A path that no
         ' longer exists is reported together with the path.
