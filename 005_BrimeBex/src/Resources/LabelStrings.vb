@@ -79,7 +79,8 @@ Public Module LabelStrings
     Public Const ProductVersionVariable As String = "_VERNUM"
     ' Late-bound property of the host application object that holds its program folder.
     Public Const AppFolderPropertyName As String = "Path"
-    Public Const ConsoleFileName As String = "accoreconsole.exe"
+    ' The console program in that folder (the host stand-in's, which runs a script with /i and /s).
+    Public Const ConsoleFileName As String = "CadHost.exe"
     Public Const CommandString As String = "_PLOTSTAMP" & vbLf
     Public Const LogFileName As String = "BatchPublish.log"
     Public Const ProjectFileFilter As String = "Batch publish project (*.bpp)|*.bpp"

@@ -1,6 +1,6 @@
 // Stand-in for the CAD host program. Command line:
 //   CadHost.exe [/load <add-in.dll>]... [<drawing.dwg>]... [/c "<command or (lisp call)>"]...
-//   CadHost.exe [/load <add-in.dll>]... /console /i <drawing.dwg> /s <script file>
+//   CadHost.exe [/load <add-in.dll>]... /i <drawing.dwg> /s <script file>   (console mode; /console may stand before /i)
 // It loads add-ins like the CAD system does, opens the drawings, runs the /c lines, then each line typed
 // on standard input (and whatever SendStringToExecute queued, after the current command). Windows run in
 // its WinForms message loop; at the end of standard input it exits once no window is open. /console runs
@@ -61,7 +61,7 @@ namespace CadHost
                     case "/load": loads.Add(next); i++; break;
                     case "/c": lines.Add(next); i++; break;
                     case "/console": console = true; break;
-                    case "/i": consoleDwg = next; i++; break;
+                    case "/i": consoleDwg = next; console = true; i++; break;
                     case "/s": script = next; i++; break;
                     default:
                         if (a.StartsWith("/") && !File.Exists(a)) { Console.Error.WriteLine("Unknown option " + a); return 2; }
@@ -97,8 +97,11 @@ namespace CadHost
             }) { IsBackground = true };
             reader.Start();
             var timer = new System.Windows.Forms.Timer { Interval = 250 };
-            timer.Tick += (s, e) => CheckExit();
+            // Strings sent with SendStringToExecute from a window (no command running) run once the host is idle.
+            timer.Tick += (s, e) => { if (!busy && CommandQueue.Count > 0) Submit(""); CheckExit(); };
             timer.Start();
+            // An exception in a window's event reaches the command line, as the CAD system reports it, and the session goes on.
+            System.Windows.Forms.Application.ThreadException += (s, e) => Console.WriteLine("; error: " + e.Exception.Message);
             System.Windows.Forms.Application.Run(loop);
             timer.Stop();
             Shutdown();
