@@ -7,7 +7,7 @@ Partial Public Class frmDSTPublish
 
     Private WithEvents treeviewAcadSelect As AutoCAD_Select.AutoCADSelectTreeView
 
-    Private Sub OnCloseClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.FormClosing, Me.Closing
+    Private Sub OnCloseClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles AbortButton.Click
         Me.Close()
     End Sub
 
@@ -88,7 +88,6 @@ Partial Public Class frmDSTPublish
 
         Ookii.Dialogs.VistaFolderBrowserDialog.skipsendkeys_tofix_setfilename_issue = True
 
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.ResumeLayout()
 
     End Sub

@@ -583,7 +583,7 @@ Partial Public Class frmDSTPublish
         ' called on it.
         Dim editor = _documentContext
 
-        ResetSession()
+        ResetSession(_documentContext.ActiveDocument IsNot Nothing)
 
         If _documentContext.ActiveDocument IsNot Nothing Then
             _documentContext.ActiveDocument.Modified = False
@@ -703,6 +703,7 @@ Partial Public Class frmDSTPublish
             _lastPublishedFile = .lispfilepath
             UpdateLispLabel()
             _isPublishing = True
+            TreeviewAcadSelect.Clear()
             TreeviewAcadSelect.FromString(.treeviewFileList, Resources.LabelStrings.EmptyValue)
             OnDrawingsLoaded()
             ' The flag is cleared only after the tree has been rebuilt. A later page setup change

@@ -363,7 +363,7 @@ Partial Public Class frmDSTPublish
 
         ' Validity is judged on the full path in the selected folder with the extension added, so
         ' folder length counts too. The name is still returned when blnError is set.
-        Dim fullFileName As String = Path.Combine(GetSelectedFolder(), strLyt & Commons2.DwfExtension)
+        Dim fullFileName As String = GetSelectedFolder() & Path.DirectorySeparatorChar & strLyt & Commons2.DwfExtension
         blnError = Not md_Commands.CheckValidFileName(fullFileName)
     End Sub
 

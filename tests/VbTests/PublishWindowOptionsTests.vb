@@ -1,0 +1,400 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports BrimeBex
+Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
+
+''' <summary>
+''' The publish window's options (jobs 10, 11, 12 and 16 to 20: page setup, output folder, merge
+''' options, project files, previous log, settings, activation, plot stamp), driven through the window
+''' as the command shows it, once the licence check has passed. The drawings of tests/data/drawings
+''' are copied to a temp folder (A.dwg: named page setups and a sheet set entry whose file is missing;
+''' B.dwg: named plot styles, no sheet set). The user settings the tests touch are put back.
+''' </summary>
+Public Class PublishWindowOptionsTests
+    Implements IDisposable
+
+    Private ReadOnly temp As String = Path.Combine(Path.GetTempPath(), "PublishWindowOptionsTests-" & Guid.NewGuid().ToString("N"))
+    Private frm As frmDSTPublish
+    Private failure As System.Exception
+    Private ReadOnly onError As Threading.ThreadExceptionEventHandler = Sub(s, e) failure = e.Exception
+    Private ReadOnly savedSettings As New Dictionary(Of String, Object)
+    Private Shared ReadOnly gate As FieldInfo = GetType(BrimeBex.Plot).GetField("IsActivated", BindingFlags.NonPublic Or BindingFlags.Static)
+
+    Shared Sub New()
+        ' Closing the window saves the user settings; they go to a temp folder, not the home folder.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "VbTests-settings"))
+    End Sub
+
+    Public Sub New()
+        AddInBridge.LicenseStartup.Initialize()
+        gate.SetValue(Nothing, True)
+        Directory.CreateDirectory(temp)
+        For Each f As String In Directory.GetFiles(DataPath("drawings"))
+            File.Copy(f, Path.Combine(temp, Path.GetFileName(f)))
+        Next
+        For Each p As System.Configuration.SettingsProperty In Settings.Properties
+            savedSettings(p.Name) = Settings.Item(p.Name)
+        Next
+        Settings.StartUpNewSession = True
+        ' The window opens at its designed size with empty recent lists, whatever an earlier run left.
+        Settings.MainForm2Text = "" : Settings.OutputFolders = "" : Settings.DrawingPathForPageSetup = ""
+        AddHandler System.Windows.Forms.Application.ThreadException, onError
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If frm IsNot Nothing AndAlso Not frm.IsDisposed Then
+            frm.Close()
+            frm.Dispose()
+        End If
+        For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToArray()
+            f.Close()
+        Next
+        frmDSTPublish._logTexts = Nothing
+        gate.SetValue(Nothing, False)
+        For Each pair As KeyValuePair(Of String, Object) In savedSettings
+            Settings.Item(pair.Key) = pair.Value
+        Next
+        Settings.Save()
+        RemoveHandler System.Windows.Forms.Application.ThreadException, onError
+        AcApp.DocumentManager.CloseAll()
+        Autodesk.AutoCAD.Internal.CommandQueue.Clear()
+        AutoCAD_Select.DrawingFile.ClearSavedDrawingFiles()
+        Directory.Delete(temp, True)
+        If failure IsNot Nothing Then Throw New System.Exception("A window event failed", failure)
+    End Sub
+
+    Private Shared ReadOnly Property Settings As BrimeBex.My.MySettings
+        Get
+            Return BrimeBex.My.MySettings.Default
+        End Get
+    End Property
+
+    ' Walks up from the test assembly's folder to the first folder holding tests/data.
+    Private Shared Function DataPath(ByVal relativePath As String) As String
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(dir.FullName, "tests", "data"))
+            dir = dir.Parent
+        Loop
+        Return Path.Combine(dir.FullName, "tests", "data", relativePath)
+    End Function
+
+    Private Function Dwg(ByVal name As String) As String
+        Return Path.Combine(temp, name)
+    End Function
+
+    ' Opens the drawings (the last one is current) and shows the window as JTBBATCHPUBLISH does,
+    ' answering the messages of its start.
+    Private Sub OpenWindow(ByVal messages As List(Of String), ParamArray drawings As String())
+        For Each d As String In drawings
+            AcApp.DocumentManager.Open(Dwg(d), False)
+        Next
+        Answering({}, messages, Sub()
+                                   frm = New frmDSTPublish
+                                   AcApp.ShowModelessDialog(frm)
+                               End Sub)
+        System.Windows.Forms.Application.DoEvents()
+    End Sub
+
+    Private Shared Function Member(ByVal obj As Object, ByVal name As String, Optional ByVal type As Type = Nothing) As Object
+        Return If(type, obj.GetType()).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
+    End Function
+
+    Private Function CallForm(ByVal name As String, ParamArray args As Object()) As Object
+        Return GetType(frmDSTPublish).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, args)
+    End Function
+
+    ' Raises a control's Click as a click on it does, also where the control is hidden or disabled.
+    Private Shared Sub RaiseClick(ByVal c As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Items(ByVal combo As ComboBox) As String()
+        Return combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
+    End Function
+
+    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
+        For Each n As TreeNode In nodes
+            If n.Text = text Then Return n
+            Dim f As TreeNode = FindNode(n.Nodes, text)
+            If f IsNot Nothing Then Return f
+        Next
+        Return Nothing
+    End Function
+
+    ' Answers the modal dialogs in turn from a timer ticking in their message loops: a file dialog gets
+    ' the next path and Open/Save, a folder dialog the next folder and OK; a message box is read into
+    ' messages and closed.
+    Private Shared Sub Answering(ByVal answers As String(), ByVal messages As List(Of String), ByVal action As Action)
+        Dim queue As New Queue(Of String)(answers)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToArray()
+                    If Not f.Visible Then Continue For
+                    If f.GetType().Name = "MessageBoxForm" Then
+                        messages.Add(CStr(Member(f, "msgbox_text")))
+                        f.Close()
+                    ElseIf f.GetType().Name = "DialogForm" Then
+                        Dim dialog As Object = Member(f, "owner")
+                        If TypeOf dialog Is FolderBrowserDialog Then
+                            CType(dialog, FolderBrowserDialog).SelectedPath = queue.Dequeue()
+                            f.DialogResult = DialogResult.OK
+                        Else
+                            CType(Member(dialog, "fileNameComboBox", GetType(FileDialog)), ComboBox).Text = queue.Dequeue()
+                            CType(Member(dialog, "openSaveButton", GetType(FileDialog)), Button).PerformClick()
+                        End If
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+    End Sub
+
+    ' Job 10.
+    <Fact>
+    Public Sub PageSetupsComeFromTheCurrentOrABrowsedDrawingAndAPlotterRefillsThePapers()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg", "A.dwg")
+        Assert.Contains("PDF A3", Items(frm.PageSetupComboBox))
+
+        Answering({Dwg("B.dwg")}, messages, Sub() frm.BrowsePageSetupsButton.PerformClick())
+
+        Assert.Equal(Dwg("B.dwg"), frm.DwgForPageSetupComboBox.Text)
+        Assert.Contains("(L3)", Items(frm.PageSetupComboBox))
+        Assert.DoesNotContain("PDF A3", Items(frm.PageSetupComboBox))
+        Assert.Contains("monochrome.stb", Items(frm.PlotStyleComboBox))
+        Assert.Equal(Dwg("B.dwg") & "|", Settings.DrawingPathForPageSetup)
+        frm.PlottersComboBox.SelectedItem = "DWG To PDF.pc3"
+        Assert.DoesNotContain("Letter (8.5 x 11 in)", Items(frm.PaperSizeComboBox))
+        frm.PlottersComboBox.SelectedItem = "Office Printer"
+        Assert.Contains("Letter (8.5 x 11 in)", Items(frm.PaperSizeComboBox))
+    End Sub
+
+    ' Job 11: each browsed folder goes on top of the recent list, which keeps nine in the settings.
+    <Fact>
+    Public Sub BrowsedOutputFoldersLeadTheRecentListOfWhichNineAreKept()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        Dim folders As String() = Enumerable.Range(0, 10).Select(Function(i) Directory.CreateDirectory(Path.Combine(temp, "out" & i)).FullName).ToArray()
+
+        Answering(folders, messages, Sub()
+                                         For i As Integer = 1 To folders.Length
+                                             frm.BrowseOutFolderButton.PerformClick()
+                                         Next
+                                     End Sub)
+
+        Assert.Equal(folders(9), frm.OutputFolderComboBox.Text)
+        Assert.Equal({"Current Drawing Folder", "Same As Drawing", "First Drawing Folder"}, Items(frm.OutputFolderComboBox).Take(3).ToArray())
+        Assert.Equal(folders.Reverse().ToArray(), Items(frm.OutputFolderComboBox).Skip(3).ToArray())
+        Assert.Equal(String.Join("|", folders.Reverse().Take(9)) & "|", Settings.OutputFolders)
+    End Sub
+
+    ' Job 11, the mistake the code checks: the current drawing's folder without a drawing open.
+    <Fact>
+    Public Sub OpenFolderOfTheCurrentDrawingWithoutOneOpenShowsTheCodesMessage()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        AcApp.DocumentManager.MdiActiveDocument.CloseAndDiscard()
+
+        Answering({}, messages, Sub() frm.OpenOutputButton.PerformClick())
+
+        Assert.Equal({Resources.LabelStrings.InvalidFolderOpenMessage}, messages.ToArray())
+    End Sub
+
+    ' Job 12.
+    <Fact>
+    Public Sub MergeEnablesItsGroupAndTheNameBoxOnlyWithAllInOne()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        Assert.False(frm.GrMergePDF.Enabled)
+
+        frm.MergePdfCheckBox.Checked = True
+        frm.OpAllInOne.PerformClick()
+        Assert.True(frm.GrMergePDF.Enabled)
+        Assert.True(frm.TxAllInOneFileName.Enabled)
+        Assert.False(frm.GrSheetSetOptions.Enabled)
+
+        frm.OpCustom.PerformClick()
+        Assert.False(frm.TxAllInOneFileName.Enabled)
+        Assert.True(frm.GrSheetSetOptions.Enabled)
+        Assert.True(frm.GrDrawingsOptions.Enabled)
+    End Sub
+
+    ' Job 16.
+    <Fact>
+    Public Sub SaveAsWritesTheProjectNewClearsOpenRestoresTreeAndChecksCloseStartsANewOne()
+        Dim messages As New List(Of String)
+        Dim project As String = Path.Combine(temp, "p1.bpp")
+        OpenWindow(messages, "B.dwg")
+        frm.AddCurrentMenuItem.PerformClick()
+        FindNode(frm.DstTreeView.Nodes, "L3").Checked = True
+        frm.MergePdfCheckBox.Checked = True
+
+        Answering({project}, messages, Sub() frm.BtnSaveAs.PerformClick())
+        Dim saved As clsRunData = CType(_7cadAppForm.Json.JsonSerialize_New(GetType(clsRunData), project), clsRunData)
+        Assert.True(saved.mergePDF)
+        Assert.Contains("5|" & Dwg("B.dwg") & "|L3", saved.treeviewFileList)
+
+        frm.BtnNew.PerformClick()
+        Assert.Equal(0, frm.DstTreeView.Nodes.Count)
+        Assert.False(frm.MergePdfCheckBox.Checked)
+
+        Answering({project}, messages, Sub() frm.BtnOpen.PerformClick())
+        Assert.True(FindNode(frm.DstTreeView.Nodes, "L3").Checked)
+        Assert.True(frm.MergePdfCheckBox.Checked)
+        Assert.EndsWith(project, frm.Text)
+
+        ' The close button is hidden in the window's layout; its click is raised as a click would.
+        RaiseClick(frm.BtnCloseWithoutSave)
+        Assert.Equal(0, frm.DstTreeView.Nodes.Count)
+        Assert.DoesNotContain(project, frm.Text)
+        Assert.Empty(messages)
+    End Sub
+
+    ' Job 17.
+    <Fact>
+    Public Sub PreviousLogShowsTheLastLogOrTheCodesMessageWhenThereIsNone()
+        Dim messages As New List(Of String)
+        frmDSTPublish._logTexts = New Toolbox.LogTexts("Last run")
+        frmDSTPublish._logTexts.Add("B.dwg", "Done")
+        OpenWindow(messages, "B.dwg")
+
+        frm.PreLogButton.PerformClick()
+        Assert.Contains(System.Windows.Forms.Application.OpenForms.Cast(Of Form)(), Function(f) f.Visible AndAlso f IsNot frm)
+
+        frmDSTPublish._logTexts = Nothing
+        Answering({}, messages, Sub() frm.PreLogButton.PerformClick())
+        Assert.Equal({Resources.LabelStrings.NoLogMessage}, messages.ToArray())
+        Assert.False(frm.PreLogButton.Enabled)
+    End Sub
+
+    ' Job 18: closing saves to the user settings file (read back as a restarted host would) and the
+    ' reopened window shows them again.
+    <Fact>
+    Public Sub SettingsSurviveClosingAndReopeningTheWindow()
+        Dim messages As New List(Of String)
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(temp, "out")).FullName
+        Settings.SavedFormulas = "{A}" & vbLf & "{B}" : Settings.OutputFolders = folder & "|"
+        OpenWindow(messages, "B.dwg")
+        Assert.Contains(folder, Items(frm.OutputFolderComboBox))
+        frm.AddCurrentMenuItem.PerformClick()
+        Answering({Dwg("A.dwg")}, messages, Sub() frm.BrowsePageSetupsButton.PerformClick())
+        frm.PlottersComboBox.SelectedItem = "DWG To PDF.pc3"
+        frm.ChStartUp.Checked = False
+        Dim size As Drawing.Size = frm.Size
+        ' Cleared here, so only the close can write them back.
+        Settings.SavedFormulas = "" : Settings.OutputFolders = "" : Settings.DrawingPathForPageSetup = ""
+
+        frm.AbortButton.PerformClick()
+        Dim stored As New BrimeBex.My.MySettings()
+        stored.Reload()
+
+        Assert.True(frm.IsDisposed)
+        Assert.Equal("{A}" & vbLf & "{B}", stored.SavedFormulas)
+        Assert.Equal(folder & "|", stored.OutputFolders)
+        Assert.Equal(Dwg("A.dwg") & "|", stored.DrawingPathForPageSetup)
+        Assert.False(stored.StartUpNewSession)
+        Assert.Contains("PlottersComboBox" & vbTab & "DWG To PDF.pc3", stored.MainForm2Text)
+
+        OpenWindow(messages)
+        Assert.False(frm.ChStartUp.Checked)
+        Assert.Equal("DWG To PDF.pc3", frm.PlottersComboBox.Text)
+        Assert.Contains(folder, Items(frm.OutputFolderComboBox))
+        Assert.Contains(Dwg("A.dwg"), Items(frm.DwgForPageSetupComboBox))
+        Assert.Equal({"{A}", "{B}"}, CType(Member(frm, "_fieldTextBox"), FieldTextBox).mSavedTexts.ToArray())
+        Assert.Equal(size, frm.Size)
+        Assert.Empty(messages)
+    End Sub
+
+    ' Job 19.
+    <Fact>
+    Public Sub ActivateButtonStaysVisibleWhenTheLicenceRefuses()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        Assert.True(frm.ActivateButton.Visible)
+
+        Answering({}, messages, Sub() frm.ActivateButton.PerformClick())
+
+        Assert.True(frm.ActivateButton.Visible)
+        Assert.Single(messages)
+        Assert.StartsWith("NOT ACTIVATED", messages(0))
+    End Sub
+
+    ' Job 20.
+    <Fact>
+    Public Sub PlotStampSendsItsCommandAndIsDisabledWithTheTooltipOnceNoDrawingIsOpen()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        Autodesk.AutoCAD.Internal.CommandQueue.Clear()
+
+        frm.CmdPlotStamp.PerformClick()
+        Assert.Equal("_PLOTSTAMP", Autodesk.AutoCAD.Internal.CommandQueue.Dequeue())
+
+        AcApp.DocumentManager.MdiActiveDocument.CloseAndDiscard()
+        Assert.False(frm.CmdPlotStamp.Enabled)
+        Assert.False(frm.PlotStampCheckBox.Enabled)
+        Assert.Equal(Resources.LabelStrings.NoDocumentToolTip, frm.ToolTip.GetToolTip(frm.CmdPlotStamp))
+        Assert.Equal(Resources.LabelStrings.NoDocumentToolTip, frm.ToolTip.GetToolTip(frm.PlotStampCheckBox))
+    End Sub
+
+    ' The output folder choices agree between SetFolderPath and GetSelectedFolder.
+    <Fact>
+    Public Sub SetFolderPathAndGetSelectedFolderRoundTrip()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+
+        For Each folder As String In {Resources.LabelStrings.EachDrawingFolderOption, Resources.LabelStrings.FirstDrawingFolderOption, temp}
+            CallForm("SetFolderPath", folder)
+            Assert.Equal(folder, CallForm("GetSelectedFolder"))
+        Next
+        CallForm("SetFolderPath", Resources.LabelStrings.TextCurrentDrawingFolder)
+        Assert.Equal(temp, CallForm("GetSelectedFolder"))
+        AcApp.DocumentManager.MdiActiveDocument.CloseAndDiscard()
+        Assert.Equal(Resources.LabelStrings.InvalidFolderOption, CallForm("GetSelectedFolder"))
+    End Sub
+
+    ' Every option captured into a project, changed in the window and restored gives the same project.
+    <Fact>
+    Public Sub CaptureStateAndRestoreStateRoundTrip()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        frm.PageSetupComboBox.SelectedItem = "(L3)"
+        frm.PlottersComboBox.SelectedItem = "Office Printer"
+        frm.PaperSizeComboBox.SelectedItem = "Letter (8.5 x 11 in)"
+        frm.PlotStyleComboBox.SelectedItem = "monochrome.stb"
+        CallForm("SetFolderPath", temp)
+        frm.CreateSubsetFolderCheckBox.Checked = True
+        frm.MergePdfCheckBox.Checked = True
+        frm.OpCustom.Checked = True
+        frm.OpSheetsInSubSet.Checked = True
+        frm.OpLayoutsInFolderName.Checked = True
+        frm.TxAllInOneFileName.Text = "All"
+        frm.TxTitleBlockName.Text = "TB-A3"
+        frm.FormulaTextBox.Text = "{LAYOUT}"
+        Dim doc As New AddInBridge.ProjectDocument("", Nothing)
+        frm.CaptureState(doc)
+        Dim first As String = Newtonsoft.Json.JsonConvert.SerializeObject(doc.RunData)
+
+        frm.PlottersComboBox.SelectedIndex = 0
+        CallForm("SetFolderPath", Resources.LabelStrings.EachDrawingFolderOption)
+        frm.MergePdfCheckBox.Checked = False
+        frm.OpAllInOne.Checked = True
+        frm.OpSheetsInShSet.Checked = True
+        frm.TxTitleBlockName.Text = ""
+        frm.RestoreState(doc)
+        frm.CaptureState(doc)
+
+        Assert.Equal(first, Newtonsoft.Json.JsonConvert.SerializeObject(doc.RunData))
+        Assert.Equal("Letter (8.5 x 11 in)", frm.PaperSizeComboBox.Text)
+        Assert.Equal(temp, frm.OutputFolderComboBox.Text)
+        Assert.True(frm.OpSheetsInSubSet.Checked)
+        Assert.Empty(messages)
+    End Sub
+
+End Class
