@@ -341,7 +341,7 @@ Public Class clsRun
                     ofol = Path.GetDirectoryName(ff.Document.Name)
                 ElseIf Parent.createSubSetFolder Then
                     If sheet IsNot Nothing Then
-                        ofol = Path.Combine(ofol, CStr(obj.Parent.Parent.Title), CStr(obj.Name))
+                        ofol = Path.Combine(ofol, sheet.SubSetPath(True))
                     ElseIf dsdSheet IsNot Nothing Then
                         ofol = Path.Combine(ofol, dsdSheet.Parent.Title)
                     ElseIf aSelectObj IsNot Nothing AndAlso aSelectObj.Parent.Parent_Root IsNot Nothing Then
@@ -465,7 +465,7 @@ Public Class clsRun
         Dim pdffile As String = ""
         ' op1PDF puts every plotted file into one output named op1PDFName.
         If Parent.op1PDF Then
-            pdffile = Path.Combine(ofol, Parent.op1PDFName & "")
+            pdffile = Path.Combine(ofol, Parent.op1PDFName & ".pdf")
         Else
             If sheet IsNot Nothing Then
                 If Parent.groupSheetUnderSheetSet Then
@@ -485,7 +485,7 @@ Public Class clsRun
             Else
                 pdffile = Path.GetFileNameWithoutExtension(ThisFileName(Nothing))
             End If
-            pdffile = Path.Combine(ofol, pdffile & "")
+            pdffile = Path.Combine(ofol, pdffile & ".pdf")
         End If
         Dim list As Generic.List(Of String)
         Dim found As Boolean = False
