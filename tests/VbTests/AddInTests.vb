@@ -18,11 +18,6 @@ Public Class AddInTests
     Private ReadOnly stdout As TextWriter = Console.Out
     Private ReadOnly out As New StringWriter
 
-    Shared Sub New()
-        ' Closing the window saves the user settings; they go to a temp folder, not the home folder.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "VbTests-settings"))
-    End Sub
-
     Public Sub New()
         ' The command and the window read the licence that the start class makes; no drawing is open
         ' yet, so this writes nothing.
@@ -35,15 +30,6 @@ Public Class AddInTests
         Console.SetOut(stdout)
         AcApp.DocumentManager.CloseAll()
     End Sub
-
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        Return Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
 
     <Fact>
     Public Sub HostLoadCallsTheStartClassWhichWritesTheLoadedLine()

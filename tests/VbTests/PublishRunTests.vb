@@ -22,11 +22,6 @@ Public Class PublishRunTests
     Private ReadOnly onError As Threading.ThreadExceptionEventHandler = Sub(s, e) failure = e.Exception
     Private Shared ReadOnly gate As FieldInfo = GetType(BrimeBex.Plot).GetField("IsActivated", BindingFlags.NonPublic Or BindingFlags.Static)
 
-    Shared Sub New()
-        ' Closing the window saves the user settings; they go to a temp folder, not the home folder.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "VbTests-settings"))
-    End Sub
-
     Public Sub New()
         AddInBridge.LicenseStartup.Initialize()
         gate.SetValue(Nothing, True)
@@ -57,15 +52,6 @@ Public Class PublishRunTests
         Directory.Delete(temp, True)
         If failure IsNot Nothing Then Throw New System.Exception("A window event failed", failure)
     End Sub
-
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        Return Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
 
     Private Shared Sub CopyFolder(ByVal source As String, ByVal target As String)
         Directory.CreateDirectory(target)

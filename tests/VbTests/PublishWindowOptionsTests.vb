@@ -21,11 +21,6 @@ Public Class PublishWindowOptionsTests
     Private ReadOnly savedSettings As New Dictionary(Of String, Object)
     Private Shared ReadOnly gate As FieldInfo = GetType(BrimeBex.Plot).GetField("IsActivated", BindingFlags.NonPublic Or BindingFlags.Static)
 
-    Shared Sub New()
-        ' Closing the window saves the user settings; they go to a temp folder, not the home folder.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "VbTests-settings"))
-    End Sub
-
     Public Sub New()
         AddInBridge.LicenseStartup.Initialize()
         gate.SetValue(Nothing, True)
@@ -69,15 +64,6 @@ Public Class PublishWindowOptionsTests
             Return BrimeBex.My.MySettings.Default
         End Get
     End Property
-
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        Return Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
 
     Private Function Dwg(ByVal name As String) As String
         Return Path.Combine(temp, name)

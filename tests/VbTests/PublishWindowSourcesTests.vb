@@ -19,11 +19,6 @@ Public Class PublishWindowSourcesTests
     Private failure As System.Exception
     Private ReadOnly onError As Threading.ThreadExceptionEventHandler = Sub(s, e) failure = e.Exception
 
-    Shared Sub New()
-        ' Closing the window saves the user settings; they go to a temp folder, not the home folder.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "VbTests-settings"))
-    End Sub
-
     Public Sub New()
         AddInBridge.LicenseStartup.Initialize()
         Directory.CreateDirectory(temp)
@@ -41,15 +36,6 @@ Public Class PublishWindowSourcesTests
         Directory.Delete(temp, True)
         If failure IsNot Nothing Then Throw New System.Exception("A window event failed", failure)
     End Sub
-
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        Return Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
 
     ' Opens the drawings (the last one is current) and shows the window as JTBBATCHPUBLISH does; the
     ' window starts a new project on opening.

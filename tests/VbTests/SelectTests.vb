@@ -12,16 +12,6 @@ Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 Public Class SelectTests
     Implements IDisposable
 
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As IO.DirectoryInfo = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do While dir IsNot Nothing AndAlso Not IO.Directory.Exists(IO.Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then Throw New IO.DirectoryNotFoundException("tests/data not found above " + AppDomain.CurrentDomain.BaseDirectory)
-        Return IO.Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         ' Nothing is saved, so a changed sheet set path never reaches the file.
         AcApp.DocumentManager.CloseAll()

@@ -3,16 +3,6 @@
 ''' </summary>
 Public Class SheetSetTests
 
-    ' Walks up from the test assembly's folder to the first folder holding tests/data.
-    Private Shared Function DataPath(ByVal relativePath As String) As String
-        Dim dir As IO.DirectoryInfo = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do While dir IsNot Nothing AndAlso Not IO.Directory.Exists(IO.Path.Combine(dir.FullName, "tests", "data"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then Throw New IO.DirectoryNotFoundException("tests/data not found above " + AppDomain.CurrentDomain.BaseDirectory)
-        Return IO.Path.Combine(dir.FullName, "tests", "data", relativePath)
-    End Function
-
     <Fact>
     Public Sub ReadsNestedSubsetsSheetsAndCustomProperties()
         Dim ss As New AutoCAD_SheetSet.SheetSet(DataPath("sheetset/Sample.dst"))
