@@ -182,6 +182,51 @@ Public Class PublishRunTests
         Assert.Equal({"Drawings|", "A.dwg|Done", "B.dwg|Done"}, Log().Items.Select(Function(i) i.Name & "|" & i.Status).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub CancelOnTheProgressBarStopsAfterTheCurrentDrawing()
+        PrepareWindow({Path.Combine(temp, "A.dwg"), Path.Combine(temp, "B.dwg")}, {"A", "B"})
+        ' The user presses Cancel as soon as the progress bar shows, while the first drawing (A) is
+        ' under way. Mono's timers tick at most every 15 ms, and the run is quicker: the timer is
+        ' made due before the click, so it ticks when the bar first lets the window take clicks.
+        Dim timer As New Timer With {.Interval = 1}
+        AddHandler timer.Tick,
+            Sub()
+                If Toolbox.MessageBoxX.mProgBar Is Nothing OrElse Not Toolbox.MessageBoxX.mProgBar.DisplayForm.Visible Then Exit Sub
+                timer.Stop()
+                CType(Toolbox.MessageBoxX.mProgBar.DisplayForm.CancelButton, Button).PerformClick()
+            End Sub
+        timer.Start()
+        Threading.Thread.Sleep(20)
+
+        frm.PublishButton.PerformClick()
+        timer.Dispose()
+
+        Assert.Equal({"A - L1.pdf", "A - L2.pdf"}, Directory.GetFiles(outDir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+        Assert.Equal({"Drawings|", "A.dwg|Cancelled!"}, Log().Items.Select(Function(i) i.Name & "|" & i.Status).ToArray())
+        Assert.Contains("Cancelled by the user.", Log().Items(1).Contents)
+        Assert.True(frm.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub TitleBlockModePlotsEachBlocksWindowToAPdfTurnedToTheWindow()
+        PrepareWindow({Path.Combine(temp, "A.dwg")}, {})
+        frm.TxTitleBlockName.Text = "TB-A3"
+        frm.ChPlotTitleBlock.Checked = True
+        FindNode(frm.DstTreeView.Nodes, "A").Checked = True
+
+        frm.PublishButton.PerformClick()
+
+        Assert.Equal({"A - L1.pdf", "A - L2.pdf"}, Directory.GetFiles(outDir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+        ' ISO A4 turned to the landscape window of each block (420 x 297 on L1, 297 x 210 on L2),
+        ' whatever the layout's own rotation.
+        For Each name As String In {"A - L1.pdf", "A - L2.pdf"}
+            Using pdf As PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(Path.Combine(outDir, name), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+                Assert.Equal({297, 210}, {CInt(pdf.Pages(0).Width.Millimeter), CInt(pdf.Pages(0).Height.Millimeter)})
+            End Using
+        Next
+        Assert.Equal({"Drawings|", "A.dwg|Done"}, Log().Items.Select(Function(i) i.Name & "|" & i.Status).ToArray())
+    End Sub
+
     ' A run over layouts of the temp drawings, as the window makes it, plotting to ISO A4 PDFs in outDir.
     Private Function NewRun(ByVal data As clsRunData, ParamArray items As AutoCAD_Select.DrawingObject()) As clsRun
         AcApp.DocumentManager.Open(Path.Combine(temp, "B.dwg"), False)

@@ -132,7 +132,7 @@ Public Class clsRun
                 Try
                     Run2(dwg)
                     oLog.AddSectionBreak()
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
                     oLog.AddSectionBreak()
                 End Try
