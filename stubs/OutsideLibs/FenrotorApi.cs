@@ -1,47 +1,30 @@
 // Stand-in for the outside library "FENROTOR_API" (AppMsgWatcher: a dialog watcher). Written from
 // the add-in's callers only. It watches the process's own WinForms windows (no native hooks):
 // while connected, a window whose title matches one of the watched titles is answered (its
-// button with a given text, else its accept button, else it is closed).
+// accept button, else it is closed).
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Threading;
 using System.Windows.Forms;
 
 namespace FENROTOR_API
 {
-    public class AppMsgWatcher : IDisposable
+    public class AppMsgWatcher
     {
         private readonly object _sync = new object();
         private System.Threading.Timer _timer;
         private readonly HashSet<Form> _answered = new HashSet<Form>();
-        private int _handled;
 
         /// <summary>Milliseconds between two looks at the open windows.</summary>
-        public int IntervalMs { get; set; } = 200;
+        private const int IntervalMs = 200;
 
         public bool IsConnected { get; private set; }
-        public string WaitInfo { get; private set; } = "";
         public string[] WatchedTitles { get; private set; } = new string[0];
-        public string[] ButtonTexts { get; private set; } = new string[0];
-        public object CadApplication { get; private set; }
-        public string TempFolder { get; private set; } = "";
-
-        /// <summary>Number of watched windows answered since the last connect.</summary>
-        public int DialogsHandled => Volatile.Read(ref _handled);
-
-        /// <summary>"Connected (watching: ...)" or "Stopped".</summary>
-        public string State => IsConnected
-            ? "Connected (watching: " + string.Join(", ", WatchedTitles) + "; handled " + DialogsHandled + ")"
-            : "Stopped";
-
-        public override string ToString() => State;
 
         /// <summary>
         /// Starts watching for windows titled like one of <paramref name="dialogTitles"/> (case does not
-        /// matter; a title matches when it contains the watched text). <paramref name="buttonTexts"/>
-        /// names the button to press in such a window; without one the accept button is pressed or the
-        /// window is closed. <paramref name="onHandled"/> is told each answered title.
+        /// matter; a title matches when it contains the watched text). Such a window has its accept
+        /// button pressed, or is closed.
         /// </summary>
         public void ConnectToCADApp(string waitInfo, string[] dialogTitles, string[] buttonTexts = null,
                                     object cadApplication = null, string tempFolder = "",
@@ -50,20 +33,12 @@ namespace FENROTOR_API
             StopControl();
             lock (_sync)
             {
-                WaitInfo = waitInfo ?? "";
                 WatchedTitles = (dialogTitles ?? new string[0]).Where(t => !string.IsNullOrEmpty(t)).ToArray();
-                ButtonTexts = (buttonTexts ?? new string[0]).Where(t => !string.IsNullOrEmpty(t)).ToArray();
-                CadApplication = cadApplication;
-                TempFolder = tempFolder ?? "";
-                _onHandled = onHandled;
                 _answered.Clear();
-                Volatile.Write(ref _handled, 0);
                 IsConnected = true;
-                _timer = new System.Threading.Timer(_ => Look(), null, 0, Math.Max(20, IntervalMs));
+                _timer = new System.Threading.Timer(_ => Look(), null, 0, IntervalMs);
             }
         }
-
-        private Action<string> _onHandled;
 
         /// <summary>Stops watching. Calling it again does nothing.</summary>
         public void StopControl()
@@ -77,8 +52,6 @@ namespace FENROTOR_API
             }
             timer?.Dispose();
         }
-
-        public void Dispose() => StopControl();
 
         private void Look()
         {
@@ -102,38 +75,17 @@ namespace FENROTOR_API
                     {
                         if (!IsConnected || !_answered.Add(form)) continue;
                     }
-                    form.BeginInvoke(new Action(() => Answer(form, text)));
+                    form.BeginInvoke(new Action(() => Answer(form)));
                 }
                 catch (Exception) { }
             }
         }
 
-        private void Answer(Form form, string title)
+        private void Answer(Form form)
         {
             if (form.IsDisposed || !form.Visible) return;
-            Button button = null;
-            foreach (var wanted in ButtonTexts)
-            {
-                button = FindButton(form.Controls, wanted);
-                if (button != null) break;
-            }
-            if (button != null) button.PerformClick();
-            else if (form.AcceptButton != null) form.AcceptButton.PerformClick();
+            if (form.AcceptButton != null) form.AcceptButton.PerformClick();
             else form.Close();
-            Interlocked.Increment(ref _handled);
-            _onHandled?.Invoke(title);
-        }
-
-        private static Button FindButton(Control.ControlCollection controls, string text)
-        {
-            foreach (Control c in controls)
-            {
-                if (c is Button b && string.Equals(b.Text.Replace("&", ""), text.Replace("&", ""), StringComparison.OrdinalIgnoreCase))
-                    return b;
-                var inner = FindButton(c.Controls, text);
-                if (inner != null) return inner;
-            }
-            return null;
         }
     }
 }

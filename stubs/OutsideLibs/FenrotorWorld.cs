@@ -31,38 +31,25 @@ namespace FENROTOR_World
         public const string NotLicensed = "NOT LICENSED";
         public const string NotActivated = "NOT ACTIVATED: activation is not available in this stand-in";
 
-        private License(LicenseOptions options)
+        private License()
         {
-            Options = options ?? new LicenseOptions();
         }
 
-        public LicenseOptions Options { get; }
-
-        /// <summary>Number of checks asked for (the answer is always a refusal).</summary>
-        public int CheckCount { get; private set; }
-
-        /// <summary>Makes the licence object for the product. The activation key is not kept.</summary>
+        /// <summary>Makes the licence object for the product. The options and the activation key are not kept.</summary>
         public static License NewLicense(LicenseOptions options, string activationKey)
         {
-            return new License(options);
+            return new License();
         }
 
-        /// <summary>
-        /// Licence or trial check: always <see cref="NotLicensed"/>. With <paramref name="showMessage"/>
-        /// the refusal is also shown to the user.
-        /// </summary>
+        /// <summary>Licence or trial check: always <see cref="NotLicensed"/>.</summary>
         public string CheckLicenseOrTrial(bool showMessage = false, int trialDayWarning = 0, bool recheck = false)
         {
-            CheckCount++;
-            if (showMessage) ShowRefusal(RefusalText());
             return NotLicensed;
         }
 
         /// <summary>Licence status text: always <see cref="NotLicensed"/>.</summary>
         public string Licensed(bool showMessage = false, bool recheck = false, bool quiet = true)
         {
-            CheckCount++;
-            if (showMessage && !quiet) ShowRefusal(RefusalText());
             return NotLicensed;
         }
 
@@ -74,12 +61,6 @@ namespace FENROTOR_World
         {
             ShowRefusal(NotActivated + ".");
             return NotActivated;
-        }
-
-        private string RefusalText()
-        {
-            var name = string.IsNullOrEmpty(Options.ProductName) ? "This product" : Options.ProductName;
-            return name + " is not licensed (licence stand-in: every check is refused).";
         }
 
         private static void ShowRefusal(string text)

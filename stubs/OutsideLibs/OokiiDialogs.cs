@@ -18,14 +18,6 @@ namespace Ookii.Dialogs
         public string Description { get; set; } = "";
         public bool ShowNewFolderButton { get; set; } = true;
 
-        /// <summary>
-        /// When True the real library puts the description in the title bar; the WinForms dialog has
-        /// one text place, so the description is shown there either way.
-        /// </summary>
-        public bool UseDescriptionForTitle { get; set; }
-
-        public DialogResult ShowDialog() => ShowDialog(null);
-
         public DialogResult ShowDialog(IWin32Window owner)
         {
             using (var dialog = new FolderBrowserDialog())

@@ -20,8 +20,6 @@ namespace _7cadAppForm
         public Document0(string filepath, object parent, bool lockFile)
         {
             FilePath = filepath ?? "";
-            Parent = parent;
-            Locked = lockFile;
             if (FilePath.Length > 0 && File.Exists(FilePath))
             {
                 if (!Read(FilePath)) throw new IOException("The file could not be read: " + FilePath);
@@ -36,8 +34,6 @@ namespace _7cadAppForm
 
         public string FilePath { get; private set; }
         public string FileName => Path.GetFileName(FilePath);
-        public object Parent { get; }
-        public bool Locked { get; }
 
         /// <summary>True until the document has been read from or written to a file.</summary>
         public bool IsUntitled { get; private set; }
@@ -67,25 +63,20 @@ namespace _7cadAppForm
     /// The open documents of one kind and the file commands on them. The file dialogs use the
     /// filters given to the constructor.
     /// </summary>
-    public class Document0s<T> where T : Document0
+    public abstract class Document0s<T> where T : Document0
     {
         private readonly List<T> _documents = new List<T>();
         private T _active;
         private int _untitledCount;
 
-        /// <param name="singleDocument">True: opening or making a document closes the one open.</param>
+        /// <param name="singleDocument">Opening or making a document closes the one open (the add-in passes True).</param>
         /// <param name="fileFilters">Dialog filters such as "Project|*.prj"; the first gives the extension.</param>
-        /// <param name="lockFiles">Passed on to <see cref="NewDoc0"/> for every document.</param>
         public Document0s(bool singleDocument, string[] fileFilters, bool lockFiles)
         {
-            SingleDocument = singleDocument;
             FileFilters = (fileFilters ?? new string[0]).Where(f => !string.IsNullOrEmpty(f)).ToArray();
-            LockFiles = lockFiles;
         }
 
-        public bool SingleDocument { get; }
         public string[] FileFilters { get; }
-        public bool LockFiles { get; }
         public IReadOnlyList<T> Documents => _documents;
 
         /// <summary>The filter string for the file dialogs.</summary>
@@ -122,58 +113,44 @@ namespace _7cadAppForm
             }
         }
 
-        /// <summary>True when any open document has unsaved changes.</summary>
-        public bool Modified => _documents.Any(d => d.Modified);
-
-        /// <summary>Makes the document object for a path; by default through T's (path, parent, lock) constructor.</summary>
-        protected virtual T NewDoc0(string filepath, Document0s<T> parent, bool @lock = false)
-        {
-            return (T)Activator.CreateInstance(typeof(T), filepath, parent, @lock);
-        }
+        /// <summary>Makes the document object for a path.</summary>
+        protected abstract T NewDoc0(string filepath, Document0s<T> parent, bool @lock = false);
 
         /// <summary>Adds a new untitled document and makes it active.</summary>
         public T New()
         {
             _untitledCount++;
-            var doc = NewDoc0("Untitled" + _untitledCount + DefaultExtension, this, LockFiles);
+            var doc = NewDoc0("Untitled" + _untitledCount + DefaultExtension, this);
             doc.Modified = false;
             ActiveDocument = doc;
             return doc;
         }
 
-        /// <summary>Opens <paramref name="path"/> (or activates it when already open) and makes it active.</summary>
+        /// <summary>Opens <paramref name="path"/> and makes it active.</summary>
         public T Open(string path)
         {
             var full = Path.GetFullPath(path);
-            var open = _documents.FirstOrDefault(d => !d.IsUntitled &&
-                string.Equals(Path.GetFullPath(d.FilePath), full, StringComparison.OrdinalIgnoreCase));
-            if (open != null)
-            {
-                ActiveDocument = open;
-                return open;
-            }
             if (!File.Exists(full)) throw new FileNotFoundException("File not found: " + full, full);
-            var doc = NewDoc0(full, this, LockFiles);
+            var doc = NewDoc0(full, this);
             doc.Modified = false;
             ActiveDocument = doc;
             return doc;
         }
 
         /// <summary>Asks for a file with the open dialog; Nothing when cancelled.</summary>
-        public string AskOpenPath(IWin32Window owner = null)
+        public string AskOpenPath()
         {
             using (var dialog = new OpenFileDialog())
             {
                 dialog.Filter = DialogFilter;
                 dialog.CheckFileExists = true;
                 dialog.Multiselect = false;
-                var r = owner == null ? dialog.ShowDialog() : dialog.ShowDialog(owner);
-                return r == DialogResult.OK ? dialog.FileName : null;
+                return dialog.ShowDialog() == DialogResult.OK ? dialog.FileName : null;
             }
         }
 
         /// <summary>Asks for a file name with the save dialog; Nothing when cancelled.</summary>
-        public string AskSavePath(T doc, IWin32Window owner = null)
+        public string AskSavePath(T doc)
         {
             using (var dialog = new SaveFileDialog())
             {
@@ -191,8 +168,7 @@ namespace _7cadAppForm
                         if (!string.IsNullOrEmpty(folder)) dialog.InitialDirectory = folder;
                     }
                 }
-                var r = owner == null ? dialog.ShowDialog() : dialog.ShowDialog(owner);
-                return r == DialogResult.OK ? dialog.FileName : null;
+                return dialog.ShowDialog() == DialogResult.OK ? dialog.FileName : null;
             }
         }
 
@@ -222,23 +198,19 @@ namespace _7cadAppForm
     }
 
     /// <summary>
-    /// Binds a <see cref="Document0s{T}"/> to an editor (a form): the file commands, the buttons or
-    /// menu items that run them, and the transfer between editor and document. Before a save the
-    /// editor is loaded into the document; after New or Open the document is loaded into the editor.
+    /// Binds a <see cref="Document0s{T}"/> to an editor (a form): the file commands and the transfer
+    /// between editor and document. Before a save the editor is loaded into the document; after New
+    /// or Open the document is loaded into the editor.
     /// </summary>
     public class Document0Controls<T> where T : Document0
     {
         public Document0s<T> mDocument0s;
 
-        /// <summary>Save modified documents without asking when they are closed.</summary>
+        /// <summary>Save modified documents without asking when they are closed (the add-in turns it off).</summary>
         public bool AutoSave { get; set; }
 
-        /// <summary>Owner of the dialogs (may be Nothing).</summary>
-        public Form OwnerForm { get; set; }
-
         /// <summary>
-        /// Each command may be a button (any Control) or a menu item (any ToolStripItem); Nothing leaves
-        /// it unbound. The owner form owns the dialogs.
+        /// The add-in runs the commands itself: it passes Nothing for every button, menu item and owner form.
         /// </summary>
         public Document0Controls(Document0s<T> documents,
                                  Component newCommand, Component openCommand, Component saveCommand,
@@ -248,23 +220,6 @@ namespace _7cadAppForm
                                  Form ownerForm)
         {
             mDocument0s = documents ?? throw new ArgumentNullException(nameof(documents));
-            OwnerForm = ownerForm;
-            Bind(newCommand, ClickNew);
-            Bind(openCommand, ClickOpen);
-            Bind(saveCommand, ClickSave);
-            Bind(saveAsCommand, ClickSaveAs);
-            Bind(closeCommand, ClickClose);
-            Bind(newMenuItem, ClickNew);
-            Bind(openMenuItem, ClickOpen);
-            Bind(saveMenuItem, ClickSave);
-            Bind(saveAsMenuItem, ClickSaveAs);
-            Bind(closeMenuItem, ClickClose);
-        }
-
-        private static void Bind(Component command, Action action)
-        {
-            if (command is Control control) control.Click += (s, e) => action();
-            else if (command is ToolStripItem item) item.Click += (s, e) => action();
         }
 
         public T ActiveDocument
@@ -282,7 +237,7 @@ namespace _7cadAppForm
         /// <summary>Closes what must be closed (asking to save changes), then makes a new document.</summary>
         public void ClickNew()
         {
-            if (mDocument0s.SingleDocument && !CloseAll()) return;
+            if (!CloseAll()) return;
             var doc = mDocument0s.New();
             LoadDocumentToEditor(doc);
         }
@@ -290,9 +245,9 @@ namespace _7cadAppForm
         /// <summary>Asks for a file, opens it and shows it in the editor.</summary>
         public void ClickOpen()
         {
-            var path = mDocument0s.AskOpenPath(OwnerForm);
+            var path = mDocument0s.AskOpenPath();
             if (path == null) return;
-            if (mDocument0s.SingleDocument && !CloseAll()) return;
+            if (!CloseAll()) return;
             T doc;
             try
             {
@@ -334,7 +289,7 @@ namespace _7cadAppForm
 
         private bool SaveAsAfterLoad(T doc)
         {
-            var path = mDocument0s.AskSavePath(doc, OwnerForm);
+            var path = mDocument0s.AskSavePath(doc);
             if (path == null) return false;
             try
             {
@@ -348,16 +303,9 @@ namespace _7cadAppForm
             return false;
         }
 
-        /// <summary>Closes the active document (asking to save changes).</summary>
-        public void ClickClose()
-        {
-            var doc = ActiveDocument;
-            if (doc != null && CloseOne(doc)) LoadDocumentToEditor(ActiveDocument);
-        }
-
         /// <summary>
-        /// Closes every document. A modified one is saved first when <see cref="AutoSave"/> is on,
-        /// otherwise the user is asked. Returns False when the user cancelled.
+        /// Closes every document; for a modified one the user is asked. Returns False when the user
+        /// cancelled.
         /// </summary>
         public bool CloseAll()
         {
@@ -374,16 +322,8 @@ namespace _7cadAppForm
             {
                 var previous = ActiveDocument;
                 mDocument0s.ActiveDocument = doc;
-                DialogResult answer;
-                if (AutoSave) answer = DialogResult.Yes;
-                else if (Toolbox.Commons1.suppressedUI) answer = DialogResult.No;
-                else
-                {
-                    var text = "Save changes to " + doc.FileName + "?";
-                    answer = OwnerForm == null
-                        ? MessageBox.Show(text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
-                        : MessageBox.Show(OwnerForm, text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
-                }
+                DialogResult answer = Toolbox.Commons1.suppressedUI ? DialogResult.No
+                    : MessageBox.Show("Save changes to " + doc.FileName + "?", Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
                 if (answer == DialogResult.Cancel) { mDocument0s.ActiveDocument = previous; return false; }
                 if (answer == DialogResult.Yes)
                 {
@@ -402,8 +342,7 @@ namespace _7cadAppForm
         private void ShowError(string text)
         {
             if (Toolbox.Commons1.suppressedUI) { Console.Error.WriteLine(text); return; }
-            if (OwnerForm == null) MessageBox.Show(text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.OK, MessageBoxIcon.Error);
-            else MessageBox.Show(OwnerForm, text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.OK, MessageBoxIcon.Error);
+            MessageBox.Show(text, Toolbox.MessageBoxX.Title ?? "", MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
     }
 

@@ -1,6 +1,6 @@
 // Stand-in for the outside library "Toolbox" (message box, progress bar, tree check helper,
-// combo filter, log window, icons, activation). Written from the add-in's callers only: the
-// members they call, plus a few read-only ones that show the state (for tests).
+// combo box commit watcher, log window, icons, activation). Written from the add-in's callers
+// only: the members they call, plus the log's open window (read by tests).
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -15,13 +15,9 @@ namespace Toolbox
         /// <summary>True when no window may be shown (background or console runs).</summary>
         public static bool suppressedUI;
 
-        /// <summary>Every key passed to <see cref="Activate"/>, in call order. Nothing is gated.</summary>
-        public static readonly List<string> ActivationCalls = new List<string>();
-
-        /// <summary>Records the call; the stand-in makes no key and gates nothing.</summary>
+        /// <summary>The stand-in makes no key and gates nothing.</summary>
         public static void Activate(string key)
         {
-            ActivationCalls.Add(key ?? "");
         }
 
         /// <summary>
@@ -37,9 +33,8 @@ namespace Toolbox
                 if (!string.IsNullOrEmpty(initialFolder) && System.IO.Directory.Exists(initialFolder))
                     dialog.SelectedPath = initialFolder;
                 dialog.Description = string.IsNullOrEmpty(description) ? (title ?? "") : description;
-                dialog.UseDescriptionForTitle = string.IsNullOrEmpty(description) && !string.IsNullOrEmpty(title);
                 dialog.ShowNewFolderButton = showNewFolderButton;
-                return dialog.ShowDialog() == DialogResult.OK ? dialog.SelectedPath ?? "" : "";
+                return dialog.ShowDialog(null) == DialogResult.OK ? dialog.SelectedPath ?? "" : "";
             }
         }
     }
@@ -47,12 +42,9 @@ namespace Toolbox
     /// <summary>Second activation entry of the library.</summary>
     public static class Commons2
     {
-        public static readonly List<string> ActivationCalls = new List<string>();
-
-        /// <summary>Records the call; gates nothing.</summary>
+        /// <summary>Gates nothing.</summary>
         public static void Activate(string key)
         {
-            ActivationCalls.Add(key ?? "");
         }
     }
 
@@ -69,18 +61,12 @@ namespace Toolbox
         public static ProgressionBarX mProgBar;
 
         private static int _lockDepth;
-        private static bool _discard;
         private static readonly List<string> _pending = new List<string>();
         private static bool _pendingError;
 
-        public static bool IsLocked => _lockDepth > 0;
-
-        /// <summary>Messages collected while locked and not yet shown.</summary>
-        public static IList<string> PendingMessages => _pending.AsReadOnly();
-
         /// <summary>
         /// Starts collecting messages instead of showing them. Calls nest; the outermost Release shows
-        /// them. With <paramref name="discardMessages"/> the collected messages are dropped instead.
+        /// them.
         /// </summary>
         public static void Lock(bool discardMessages = false)
         {
@@ -88,7 +74,6 @@ namespace Toolbox
             {
                 _pending.Clear();
                 _pendingError = false;
-                _discard = discardMessages;
             }
             _lockDepth++;
         }
@@ -101,54 +86,39 @@ namespace Toolbox
             if (_lockDepth > 0) return;
             var text = string.Join(Environment.NewLine, _pending);
             bool error = _pendingError;
-            bool discard = _discard;
             _pending.Clear();
             _pendingError = false;
-            _discard = false;
-            if (!discard && text.Length > 0) ShowNow(text, error, MessageBoxButtons.OK, owner);
+            if (text.Length > 0) ShowNow(text, error);
         }
 
         /// <summary>
-        /// Shows a message. <paramref name="isError"/> picks the error icon; <paramref name="yesNo"/>
-        /// asks Yes/No (with <paramref name="withCancel"/> also Cancel). A plain message given while
-        /// locked is collected and OK is returned.
+        /// Shows a message with OK. <paramref name="isError"/> picks the error icon. A message given
+        /// while locked is collected and OK is returned.
         /// </summary>
         public static DialogResult Show(string message, bool isError = false, bool yesNo = false, bool withCancel = false)
         {
-            var buttons = yesNo ? (withCancel ? MessageBoxButtons.YesNoCancel : MessageBoxButtons.YesNo)
-                                : (withCancel ? MessageBoxButtons.OKCancel : MessageBoxButtons.OK);
-            if (_lockDepth > 0 && buttons == MessageBoxButtons.OK)
+            if (_lockDepth > 0)
             {
                 _pending.Add(message ?? "");
                 _pendingError |= isError;
                 return DialogResult.OK;
             }
-            return ShowNow(message ?? "", isError, buttons, null);
+            return ShowNow(message ?? "", isError);
         }
 
-        private static DialogResult ShowNow(string message, bool isError, MessageBoxButtons buttons, IWin32Window owner)
+        private static DialogResult ShowNow(string message, bool isError)
         {
             if (Commons1.suppressedUI)
             {
                 Console.Error.WriteLine((string.IsNullOrEmpty(Title) ? "" : Title + ": ") + message);
-                switch (buttons)
-                {
-                    case MessageBoxButtons.YesNo:
-                    case MessageBoxButtons.YesNoCancel: return DialogResult.Yes;
-                    default: return DialogResult.OK;
-                }
+                return DialogResult.OK;
             }
-            var icon = isError ? MessageBoxIcon.Error
-                     : buttons == MessageBoxButtons.OK ? MessageBoxIcon.Information : MessageBoxIcon.Question;
-            return owner == null
-                ? MessageBox.Show(message, Title ?? "", buttons, icon)
-                : MessageBox.Show(owner, message, Title ?? "", buttons, icon);
+            return MessageBox.Show(message, Title ?? "", MessageBoxButtons.OK, isError ? MessageBoxIcon.Error : MessageBoxIcon.Information);
         }
 
         /// <summary>
         /// Opens the shared progress window for <paramref name="maximum"/> steps (closing any earlier
-        /// one). <paramref name="left"/>/<paramref name="top"/> place it; -1 centres it on the owner
-        /// (or the screen).
+        /// one), centred on the owner (or the screen).
         /// </summary>
         public static void StartProgressionBarX(string title, string description = "", int maximum = 100,
                                                 int left = -1, int top = -1, Form owner = null)
@@ -158,11 +128,6 @@ namespace Toolbox
             bar.Title = title ?? "";
             bar.ProgressDescription = description ?? "";
             bar.Maximum = maximum;
-            if (left >= 0 && top >= 0 && !Commons1.suppressedUI)
-            {
-                bar.DisplayForm.StartPosition = FormStartPosition.Manual;
-                bar.DisplayForm.Location = new Point(left, top);
-            }
             mProgBar = bar;
             if (!Commons1.suppressedUI) bar.Show();
         }
@@ -284,7 +249,7 @@ namespace Toolbox
             set { _value = Math.Max(0, Math.Min(_maximum, value)); UpdateForm(); }
         }
 
-        public bool CancelClicked { get; set; }
+        public bool CancelClicked { get; private set; }
 
         /// <summary>Hides the Cancel button; the window can then not be cancelled.</summary>
         public bool DisableCancel
@@ -416,22 +381,17 @@ namespace Toolbox
     /// <summary>
     /// Watches a ComboBox and raises <see cref="Changed"/> when its text is committed: Enter,
     /// leaving the box with changed text, picking an item, or setting <see cref="Text"/>.
-    /// With filtering on, the drop-down list shows only the items containing the typed text.
     /// </summary>
     public class ComboBox_Filter
     {
         private readonly ComboBox _combo;
-        private readonly bool _filterItems;
-        private readonly List<object> _allItems = new List<object>();
         private string _committed;
-        private bool _filtering;
 
         public event ComboBoxFilterChangedEventHandler Changed;
 
         public ComboBox_Filter(ComboBox combo, bool filterItems = false)
         {
             _combo = combo ?? throw new ArgumentNullException(nameof(combo));
-            _filterItems = filterItems;
             _committed = _combo.Text;
             _combo.KeyDown += OnKeyDown;
             _combo.Leave += (s, e) => { if (_combo.Text != _committed) Commit(); };
@@ -441,11 +401,6 @@ namespace Toolbox
                 if (_combo.SelectedItem != null) _combo.Text = _combo.GetItemText(_combo.SelectedItem);
                 Commit();
             };
-            if (_filterItems)
-            {
-                foreach (var item in _combo.Items) _allItems.Add(item);
-                _combo.TextUpdate += (s, e) => ApplyFilter();
-            }
         }
 
         /// <summary>The committed text. Setting it commits at once.</summary>
@@ -465,28 +420,6 @@ namespace Toolbox
             }
         }
 
-        private void ApplyFilter()
-        {
-            if (_filtering) return;
-            _filtering = true;
-            try
-            {
-                string text = _combo.Text;
-                int caret = _combo.SelectionStart;
-                _combo.BeginUpdate();
-                _combo.Items.Clear();
-                foreach (var item in _allItems)
-                {
-                    if (text.Length == 0 || _combo.GetItemText(item).IndexOf(text, StringComparison.OrdinalIgnoreCase) >= 0)
-                        _combo.Items.Add(item);
-                }
-                _combo.EndUpdate();
-                _combo.Text = text;
-                _combo.SelectionStart = Math.Min(caret, text.Length);
-            }
-            finally { _filtering = false; }
-        }
-
         private void Commit()
         {
             _committed = _combo.Text;
@@ -499,21 +432,16 @@ namespace Toolbox
     {
         public const string SectionBreak = "----------------------------------------";
 
-        internal LogText(LogTexts owner, string name, string status, bool highlight)
+        internal LogText(LogTexts owner, string name, string status)
         {
             Owner = owner;
             Name = name ?? "";
             _status = status ?? "";
-            Highlight = highlight;
         }
 
         public LogTexts Owner { get; }
         public string Name { get; }
-        public bool Highlight { get; set; }
         public List<string> Contents { get; } = new List<string>();
-
-        /// <summary>Lines to be highlighted (indexes into <see cref="Contents"/>).</summary>
-        public List<int> HighlightedLines { get; } = new List<int>();
 
         private string _status;
         public string Status
@@ -524,7 +452,6 @@ namespace Toolbox
 
         public void AddContent(string text, bool highlight = false)
         {
-            if (highlight) HighlightedLines.Add(Contents.Count);
             Contents.Add(text ?? "");
             Owner?.NotifyChanged();
         }
@@ -564,7 +491,7 @@ namespace Toolbox
         /// <summary>Adds a new entry and returns it.</summary>
         public LogText Add(string name, string status = "", bool highlight = false)
         {
-            var item = new LogText(this, name, status, highlight);
+            var item = new LogText(this, name, status);
             Items.Add(item);
             NotifyChanged();
             return item;
@@ -576,23 +503,15 @@ namespace Toolbox
             if (w != null && !w.IsDisposed && w.Visible) w.RefreshList();
         }
 
-        /// <summary>Shows the log window (reusing an open one), modal when <paramref name="modal"/>.</summary>
+        /// <summary>Shows the log window (reusing an open one), not modal.</summary>
         public void Show(string caption = "", bool modal = false)
         {
             if (_window == null || _window.IsDisposed) _window = new LogWindow(this);
-            _window.Text = string.IsNullOrEmpty(caption) ? Title : caption;
+            _window.Text = caption;
             _window.RefreshList();
-            if (modal)
-            {
-                if (_window.Visible) _window.Hide();
-                _window.ShowDialog();
-            }
-            else
-            {
-                if (!_window.Visible) _window.Show();
-                _window.BringToFront();
-                _window.Activate();
-            }
+            if (!_window.Visible) _window.Show();
+            _window.BringToFront();
+            _window.Activate();
         }
 
         /// <summary>The open log window, or Nothing.</summary>
@@ -650,9 +569,7 @@ namespace Toolbox
                 _list.Items.Clear();
                 foreach (var item in _log.Items)
                 {
-                    var row = new ListViewItem(new[] { item.Name, item.Status });
-                    if (item.Highlight || item.HighlightedLines.Count > 0) row.ForeColor = Color.Red;
-                    _list.Items.Add(row);
+                    _list.Items.Add(new ListViewItem(new[] { item.Name, item.Status }));
                 }
                 _list.EndUpdate();
                 if (selected >= 0 && selected < _list.Items.Count) _list.Items[selected].Selected = true;

@@ -35,27 +35,25 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
     public sealed class Document
     {
-        internal Document(Database db, string name, bool readOnly) { Database = db; Name = name; IsReadOnly = readOnly; Editor = new Editor(this); }
+        internal Document(Database db, string name) { Database = db; Name = name; Editor = new Editor(); }
         public string Name { get; }
         public Database Database { get; }
         public Editor Editor { get; }
-        public bool IsReadOnly { get; }
         public DocumentLock LockDocument() => new DocumentLock();
 
         /// <summary>Queues a command or lisp expression (several when separated by newlines) to run
         /// after the current command; the host program runs the queue.</summary>
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
         {
-            if (activate) Core.Application.DocumentManager.MdiActiveDocument = this;
-            foreach (string part in command.Replace("\r", "\n").Split('\n'))
+            Core.Application.DocumentManager.MdiActiveDocument = this;
+            foreach (string part in command.Split('\n'))
             {
-                string line = part.Replace("\x1b", "").Replace("\x03", "").Trim();
+                string line = part.Trim();
                 if (line != "") Internal.CommandQueue.Enqueue(line);
             }
         }
 
         public void CloseAndDiscard() { Core.Application.DocumentManager.Close(this); }
-        public void CloseAndSave(string fileName) { Database.SaveAs(fileName, DwgVersion.Current); Core.Application.DocumentManager.Close(this); }
     }
 
     public class DocumentCollectionEventArgs : EventArgs
@@ -63,11 +61,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public DocumentCollectionEventArgs(Document doc) { Document = doc; }
         public Document Document { get; }
     }
-    public class DocumentDestroyedEventArgs : EventArgs
-    {
-        public DocumentDestroyedEventArgs(string fileName) { FileName = fileName; }
-        public string FileName { get; }
-    }
+    public class DocumentDestroyedEventArgs : EventArgs { }
     public class DocumentActivationChangedEventArgs : EventArgs { }
     public delegate void DocumentCollectionEventHandler(object sender, DocumentCollectionEventArgs e);
     public delegate void DocumentDestroyedEventHandler(object sender, DocumentDestroyedEventArgs e);
@@ -77,7 +71,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         readonly List<Document> docs = new List<Document>();
         Document active;
-        public event DocumentCollectionEventHandler DocumentActivated;
         public event DocumentCollectionEventHandler DocumentBecameCurrent;
         public event DocumentDestroyedEventHandler DocumentDestroyed;
 
@@ -89,8 +82,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
             {
                 if (value == active || (value != null && !docs.Contains(value))) return;
                 active = value;
-                HostApplicationServices.WorkingDatabase = value?.Database;
-                DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(value));
                 DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(value));
             }
         }
@@ -104,7 +95,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
             {
                 var db = new Database(false, false);
                 db.ReadDwgFile(path, FileShare.Read, true, "");
-                doc = new Document(db, db.Filename, forReadOnly);
+                doc = new Document(db, db.Filename);
                 docs.Add(doc);
             }
             MdiActiveDocument = doc;
@@ -114,9 +105,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal void Close(Document doc)
         {
             if (!docs.Remove(doc)) return;
-            if (HostApplicationServices.WorkingDatabase == doc.Database) HostApplicationServices.WorkingDatabase = null;
             if (active == doc) { active = null; MdiActiveDocument = docs.Count > 0 ? docs[docs.Count - 1] : null; }
-            DocumentDestroyed?.Invoke(this, new DocumentDestroyedEventArgs(doc.Name));
+            DocumentDestroyed?.Invoke(this, new DocumentDestroyedEventArgs());
             if (active == null) DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(null));
         }
 
@@ -134,31 +124,19 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
         static readonly Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
-            ["ACADVER"] = "24.1s (stand-in)", ["_VERNUM"] = "24.1.0.0 (stand-in)", ["PRODUCT"] = "CadHost",
-            ["CMDECHO"] = (short)1, ["FILEDIA"] = (short)1, ["BACKGROUNDPLOT"] = (short)0,
+            ["ACADVER"] = "24.1s (stand-in)", ["_VERNUM"] = "24.1.0.0 (stand-in)", ["CMDECHO"] = (short)1,
         };
 
-        /// <summary>Version variables, PSTYLEMODE, CTAB, DWGNAME, DWGPREFIX of the active drawing,
-        /// and whatever was set; an unknown name throws.</summary>
+        /// <summary>Version variables, PSTYLEMODE of the active drawing, and whatever was set; an unknown name throws.</summary>
         public static object GetSystemVariable(string name)
         {
             Database db = DocumentManager.MdiActiveDocument?.Database;
-            switch (name.ToUpperInvariant())
-            {
-                case "PSTYLEMODE": return (short)(db == null || db.PlotStyleMode ? 1 : 0);
-                case "CTAB": return db?.CurrentLayoutName ?? "Model";
-                case "DWGNAME": return db == null ? "Drawing1.dwg" : System.IO.Path.GetFileName(db.Filename);
-                case "DWGPREFIX": return db == null ? "" : System.IO.Path.GetDirectoryName(db.Filename) + System.IO.Path.DirectorySeparatorChar;
-            }
+            if (name.Equals("PSTYLEMODE", StringComparison.OrdinalIgnoreCase)) return (short)(db == null || db.PlotStyleMode ? 1 : 0);
             if (vars.TryGetValue(name, out object v)) return v;
             throw new AcRx.Exception(AcRx.ErrorStatus.InvalidInput, "Unknown system variable: " + name);
         }
 
-        public static void SetSystemVariable(string name, object value)
-        {
-            if (name.Equals("CTAB", StringComparison.OrdinalIgnoreCase)) { LayoutManager.Current.CurrentLayout = value.ToString(); return; }
-            vars[name] = value;
-        }
+        public static void SetSystemVariable(string name, object value) { vars[name] = value; }
     }
 }
 
@@ -167,14 +145,14 @@ namespace Autodesk.AutoCAD.EditorInput
     /// <summary>The command line of a document: messages are written to standard output (Console.Out at the time of the call).</summary>
     public sealed class Editor
     {
-        internal Editor(ApplicationServices.Document doc) { }
-        public ViewTableRecord CurrentView { get; private set; } = new ViewTableRecord();
-        public void WriteMessage(string message, params object[] parameter)
+        internal Editor() { }
+        public void WriteMessage(string message)
         {
-            Console.Out.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));
+            Console.Out.Write(message);
             Console.Out.Flush();
         }
-        public void SetCurrentView(ViewTableRecord value) { CurrentView = value; }
+        /// <summary>The stand-in draws nothing, so there is no view to change.</summary>
+        public void SetCurrentView(ViewTableRecord value) { }
     }
 }
 
@@ -184,7 +162,6 @@ namespace Autodesk.AutoCAD.Windows
     public sealed class Window
     {
         public Form Form { get; internal set; }
-        public IntPtr Handle => Form != null && Form.IsHandleCreated ? Form.Handle : IntPtr.Zero;
         public void Focus() { Form?.Focus(); }
     }
 }

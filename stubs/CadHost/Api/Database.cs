@@ -1,7 +1,7 @@
 // Stand-in for the CAD system's .NET API (Autodesk.AutoCAD.DatabaseServices): an in-memory drawing
 // database read from and saved to the stand-in's text drawing format (see DrawingFile.cs).
-// Objects are shared and changed in place: a transaction only hands them out, and Abort or Dispose
-// without Commit does not roll changes back.
+// Objects are shared and changed in place: a transaction only hands them out, and Dispose without
+// Commit does not roll changes back.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -12,9 +12,9 @@ using AcRx = Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+    public enum OpenMode { ForRead = 0, ForWrite = 1 }
     public enum DxfCode : short { Text = 1 }
-    public enum XrefStatus { NotAnXref = 0, Resolved = 1, Unresolved = 4 }
+    public enum XrefStatus { NotAnXref = 0, Resolved = 1 }
     public enum DwgVersion { Current = 0 }
 
     public struct Handle
@@ -30,8 +30,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal ObjectId(DBObject obj) { Obj = obj; }
         public static readonly ObjectId Null = default(ObjectId);
         public bool IsNull => Obj == null;
-        public bool IsValid => Obj != null;
-        public Handle Handle => Obj == null ? default(Handle) : Obj.Handle;
         public Database Database => Obj?.Database;
         public bool Equals(ObjectId other) => ReferenceEquals(Obj, other.Obj);
         public override bool Equals(object o) => o is ObjectId id && Equals(id);
@@ -41,18 +39,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override string ToString() => "(" + (Obj == null ? "0" : Obj.Handle.ToString()) + ")";
     }
 
-    public abstract class DBObject : IDisposable
+    public abstract class DBObject
     {
         internal Database Db;
-        internal ObjectId Owner;
         public Database Database => Db;
         public Handle Handle { get; internal set; }
         public ObjectId ObjectId => Db == null ? ObjectId.Null : new ObjectId(this);
-        public ObjectId OwnerId => Owner;
         /// <summary>New objects are writable; GetObject sets the state from the open mode.</summary>
         public bool IsWriteEnabled { get; internal set; } = true;
         public void UpgradeOpen() { IsWriteEnabled = true; }
-        public void Dispose() { }
     }
 
     public struct DBDictionaryEntry
@@ -69,7 +64,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         readonly List<DBDictionaryEntry> entries = new List<DBDictionaryEntry>();
         int IndexOf(string key) => entries.FindIndex(e => string.Equals(e.Key, key, StringComparison.OrdinalIgnoreCase));
-        public int Count => entries.Count;
         public bool Contains(string key) => IndexOf(key) >= 0;
         public ObjectId GetAt(string key)
         {
@@ -79,7 +73,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public ObjectId SetAt(string key, DBObject value)
         {
-            ObjectId id = Db.Add(value, this);
+            ObjectId id = Db.Add(value);
             int i = IndexOf(key);
             if (i >= 0) entries[i] = new DBDictionaryEntry(key, id); else entries.Add(new DBDictionaryEntry(key, id));
             return id;
@@ -99,10 +93,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public TypedValue(int typeCode, object value) { TypeCode = (short)typeCode; Value = value; }
         public short TypeCode { get; }
         public object Value { get; }
-        public override string ToString() => "(" + TypeCode + "," + Value + ")";
     }
 
-    public class ResultBuffer : IEnumerable<TypedValue>, IDisposable
+    public class ResultBuffer : IEnumerable<TypedValue>
     {
         readonly List<TypedValue> values = new List<TypedValue>();
         public ResultBuffer() { }
@@ -111,7 +104,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public TypedValue[] AsArray() => values.ToArray();
         public IEnumerator<TypedValue> GetEnumerator() => values.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
-        public void Dispose() { }
     }
 
     /// <summary>Records of a symbol table, in insertion order; names compare without case.</summary>
@@ -129,7 +121,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
         ObjectId Find(string name) => Records.FirstOrDefault(r => string.Equals(((SymbolTableRecord)r.Obj).Name, name, StringComparison.OrdinalIgnoreCase));
-        internal ObjectId Add(SymbolTableRecord rec) { ObjectId id = Db.Add(rec, this); Records.Add(id); return id; }
+        internal ObjectId Add(SymbolTableRecord rec) { ObjectId id = Db.Add(rec); Records.Add(id); return id; }
         public IEnumerator<ObjectId> GetEnumerator() => Records.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -147,15 +139,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
     {
         internal readonly List<ObjectId> Entities = new List<ObjectId>();
-        internal List<string> Tags = new List<string>();
         public ObjectId LayoutId { get; internal set; }
         public bool IsLayout => !LayoutId.IsNull;
         public bool IsAnonymous => !IsLayout && Name.StartsWith("*");
         public string PathName { get; internal set; } = "";
         public bool IsFromExternalReference => PathName != "";
         public XrefStatus XrefStatus => IsFromExternalReference ? XrefStatus.Resolved : XrefStatus.NotAnXref;
-        public bool HasAttributeDefinitions => Entities.Any(e => e.Obj is AttributeDefinition);
-        internal ObjectId AppendEntity(Entity e) { ObjectId id = Db.Add(e, this); Entities.Add(id); return id; }
+        internal ObjectId AppendEntity(Entity e) { ObjectId id = Db.Add(e); Entities.Add(id); return id; }
         public IEnumerator<ObjectId> GetEnumerator() => Entities.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -163,15 +153,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public abstract class Entity : DBObject
     {
         public string Layer { get; set; } = "0";
-        /// <summary>Name of the block record that owns the entity (for example "*Paper_Space").</summary>
-        public string BlockName => (Owner.Obj as BlockTableRecord)?.Name ?? "";
-        public virtual Extents3d GeometricExtents => new Extents3d();
     }
 
     public class AttributeDefinition : Entity
     {
         public string Tag { get; set; } = "";
-        public string TextString { get; set; } = "";
     }
 
     public class AttributeReference : Entity
@@ -183,8 +169,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class AttributeCollection : IEnumerable<ObjectId>
     {
         internal readonly List<ObjectId> Ids = new List<ObjectId>();
-        public int Count => Ids.Count;
-        public ObjectId this[int index] => Ids[index];
         public IEnumerator<ObjectId> GetEnumerator() => Ids.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -194,11 +178,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal Extents3d Extents;
         public ObjectId BlockTableRecord { get; internal set; }
         public ObjectId DynamicBlockTableRecord => BlockTableRecord;
-        public bool IsDynamicBlock => false;
         public string Name => (BlockTableRecord.Obj as BlockTableRecord)?.Name ?? "";
         public Point3d Position => Extents.MinPoint;
         public AttributeCollection AttributeCollection { get; } = new AttributeCollection();
-        public override Extents3d GeometricExtents => Extents;
+        public Extents3d GeometricExtents => Extents;
     }
 
     public class ViewTableRecord : SymbolTableRecord
@@ -219,7 +202,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return id.Obj;
         }
         public void Commit() { }
-        public void Abort() { }
         public void Dispose() { }
     }
 
@@ -238,20 +220,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         bool building = true;
         internal string CurrentLayoutName = "Model";
 
-        /// <summary>A new database holds the tables, dictionaries and the Model layout; with
-        /// buildDefaultDrawing also a paper layout "Layout1".</summary>
+        /// <summary>A new database holds the tables, dictionaries and the Model layout.</summary>
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
             TransactionManager = new TransactionManager(this);
             var nod = new DBDictionary();
-            NamedObjectsDictionaryId = Add(nod, null);
+            NamedObjectsDictionaryId = Add(nod);
             LayoutDictionaryId = nod.SetAt("ACAD_LAYOUT", new DBDictionary());
             PlotSettingsDictionaryId = nod.SetAt("ACAD_PLOTSETTINGS", new DBDictionary());
-            BlockTableId = Add(new BlockTable(), null);
-            LayerTableId = Add(new LayerTable(), null);
+            BlockTableId = Add(new BlockTable());
+            LayerTableId = Add(new LayerTable());
             ((LayerTable)LayerTableId.Obj).Add(new LayerTableRecord { Name = "0" });
             AddLayout("Model", 0);
-            if (buildDefaultDrawing) AddLayout("Layout1", 1);
             building = false;
         }
 
@@ -287,13 +267,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void Dispose() { }
 
-        internal ObjectId Add(DBObject o, DBObject owner, long handle = 0)
+        internal ObjectId Add(DBObject o, long handle = 0)
         {
             if (o.Db == this) return o.ObjectId;
             if (handle == 0 && building) handle = lowHandle++;
             if (handle == 0) { while (byHandle.ContainsKey(nextHandle) || Reserved.Contains(nextHandle)) nextHandle++; handle = nextHandle; }
             if (byHandle.ContainsKey(handle)) throw new AcRx.Exception(AcRx.ErrorStatus.InvalidInput, "Duplicate handle " + handle.ToString("X"));
-            o.Db = this; o.Handle = new Handle(handle); o.Owner = owner == null ? ObjectId.Null : owner.ObjectId;
+            o.Db = this; o.Handle = new Handle(handle);
             byHandle[handle] = o;
             return o.ObjectId;
         }
@@ -307,7 +287,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             bool model = string.Equals(name, "Model", StringComparison.OrdinalIgnoreCase);
             var layout = new Layout(model) { LayoutName = name, TabOrder = tabOrder };
-            ObjectId id = Add(layout, LayoutDict, handle);
+            ObjectId id = Add(layout, handle);
             var space = new BlockTableRecord { Name = model ? "*Model_Space" : "*Paper_Space" + (Layouts.Count(l => !l.ModelType) == 0 ? "" : (Layouts.Count(l => !l.ModelType) - 1).ToString()) };
             Blocks.Add(space);
             space.LayoutId = id;
@@ -320,13 +300,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public static class HostApplicationServices
     {
-        static Database working;
-        /// <summary>The database set last, else the active document's database.</summary>
-        public static Database WorkingDatabase
-        {
-            get => working ?? ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
-            set => working = value;
-        }
+        /// <summary>The active document's database.</summary>
+        public static Database WorkingDatabase => ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
     }
 
     /// <summary>Current layout (tab) of the working database.</summary>

@@ -106,7 +106,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 case "PAGESETUP":
                     var ps = new PlotSettings(r["model"] == "1") { PlotSettingsName = r.Name };
                     ReadPlotKeys(ps, r);
-                    db.Add(ps, (DBObject)db.PlotSettingsDictionaryId.Obj, Hex(r["handle"], r));
+                    db.Add(ps, Hex(r["handle"], r));
                     ((DBDictionary)db.PlotSettingsDictionaryId.Obj).SetAt(r.Name, ps);
                     break;
                 case "LAYOUT":
@@ -121,12 +121,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     double[] e = Nums(r["extents"] ?? "0,0,0,0", 4, r);
                     var br = new BlockReference { Layer = r["layer"] ?? "0", BlockTableRecord = def.ObjectId, Extents = new Extents3d(new Point3d(e[0], e[1], 0), new Point3d(e[2], e[3], 0)) };
                     var space = (BlockTableRecord)owner.BlockTableRecordId.Obj;
-                    db.Add(br, space, Hex(r.Name, r));
+                    db.Add(br, Hex(r.Name, r));
                     space.Entities.Add(br.ObjectId);
                     foreach (var kv in r.Keys.Where(k => k.Key.StartsWith("@")))
                     {
                         var att = new AttributeReference { Tag = kv.Key.Substring(1), TextString = kv.Value, Layer = br.Layer };
-                        br.AttributeCollection.Ids.Add(db.Add(att, br));
+                        br.AttributeCollection.Ids.Add(db.Add(att));
                     }
                     break;
                 case "SHEETSET":

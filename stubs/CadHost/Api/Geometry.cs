@@ -21,7 +21,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double X { get; }
         public double Y { get; }
         public static Vector2d operator /(Vector2d v, double d) => new Vector2d(v.X / d, v.Y / d);
-        public override string ToString() => string.Format(CultureInfo.InvariantCulture, "({0},{1})", X, Y);
     }
 
     public struct Point3d
@@ -30,7 +29,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double X { get; }
         public double Y { get; }
         public double Z { get; }
-        public override string ToString() => string.Format(CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z);
     }
 }
 
@@ -44,7 +42,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Extents2d(double minX, double minY, double maxX, double maxY) : this(new Point2d(minX, minY), new Point2d(maxX, maxY)) { }
         public Point2d MinPoint { get; }
         public Point2d MaxPoint { get; }
-        public override string ToString() => "(" + MinPoint + "," + MaxPoint + ")";
     }
 
     public struct Extents3d

@@ -11,7 +11,7 @@ using AcRx = Autodesk.AutoCAD.Runtime;
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum PlotRotation { Degrees000 = 0, Degrees090 = 1, Degrees180 = 2, Degrees270 = 3 }
-    public enum PlotPaperUnit { Inches = 0, Millimeters = 1, Pixels = 2 }
+    public enum PlotPaperUnit { Millimeters = 1 }
     public enum PlotType { Display = 0, Extents = 1, Limits = 2, View = 3, Window = 4, Layout = 5 }
     public enum StdScaleType { ScaleToFit = 0, StdScaleToFit = 0, StdScale1To1 = 16 }
     public enum PlotSettingsShadePlotType { AsDisplayed = 0 }
@@ -22,7 +22,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public CustomScale(double numerator, double denominator) { Numerator = numerator; Denominator = denominator; }
         public double Numerator { get; }
         public double Denominator { get; }
-        public double ScaleFactor => Denominator == 0 ? 0 : Numerator / Denominator;
     }
 
     /// <summary>A page setup: plotter, paper, style sheet, rotation, area and scale.</summary>
@@ -136,11 +135,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public void SetPlotViewName(PlotSettings ps, string viewName) { ps.PlotViewName = viewName ?? ""; }
         public void SetUseStandardScale(PlotSettings ps, bool useStandard) { ps.UseStandardScale = useStandard; }
-        public void SetStdScaleType(PlotSettings ps, StdScaleType scaleType)
-        {
-            ps.UseStandardScale = true; ps.StdScaleType = scaleType;
-            if (scaleType == StdScaleType.StdScale1To1) ps.StdScale = 1;
-        }
+        public void SetStdScaleType(PlotSettings ps, StdScaleType scaleType) { ps.UseStandardScale = true; ps.StdScaleType = scaleType; }
         public void SetStdScale(PlotSettings ps, double scale) { ps.StdScale = scale; }
         public void SetCustomPrintScale(PlotSettings ps, CustomScale scale) { ps.UseStandardScale = false; ps.CustomPrintScale = scale; }
         public void SetPlotCentered(PlotSettings ps, bool centered) { ps.PlotCentered = centered; }

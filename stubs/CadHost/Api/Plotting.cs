@@ -10,8 +10,8 @@ using AcRx = Autodesk.AutoCAD.Runtime;
 namespace Autodesk.AutoCAD.PlottingServices
 {
     public enum PlotToFileCapability { NoPlotToFile = 0, PlotToFileAllowed = 1, MustPlotToFile = 2 }
-    public enum ProcessPlotState { NotPlotting = 0, BackgroundPlotting = 1, ForegroundPlotting = 2 }
-    public enum MatchingPolicy { MatchDisabled = 1, MatchEnabled = 2 }
+    public enum ProcessPlotState { NotPlotting = 0, ForegroundPlotting = 2 }
+    public enum MatchingPolicy { MatchEnabled = 2 }
     public enum PlotMessageIndex { DialogTitle = 0, CancelJobButtonMessage, CancelSheetButtonMessage, SheetSetProgressCaption, SheetProgressCaption }
 
     internal sealed class PaperMedia
@@ -64,7 +64,6 @@ namespace Autodesk.AutoCAD.PlottingServices
         public string DriverName => device.Driver;
         public string PortName => device.Port;
         public PlotToFileCapability PlotToFileCapability => device.ToFile;
-        public bool IsPlotToFile => device.ToFile == PlotToFileCapability.MustPlotToFile;
     }
 
     public static class PlotConfigManager
@@ -84,13 +83,12 @@ namespace Autodesk.AutoCAD.PlottingServices
         public PlotSettings OverrideSettings { get; set; }
         public PlotSettings ValidatedSettings { get; internal set; }
         public PlotConfig ValidatedConfig { get; internal set; }
-        public bool IsValidated => ValidatedSettings != null;
         public void Dispose() { }
     }
 
     public sealed class PlotInfoValidator
     {
-        public MatchingPolicy MediaMatchingPolicy { get; set; } = MatchingPolicy.MatchDisabled;
+        public MatchingPolicy MediaMatchingPolicy { get; set; }
         public void Validate(PlotInfo info)
         {
             PlotSettings ps = info.OverrideSettings ?? info.Layout.Obj as PlotSettings

@@ -5,19 +5,14 @@ using System;
 namespace Autodesk.AutoCAD.Runtime
 {
     [Flags]
-    public enum CommandFlags { Modal = 0, Transparent = 1, UsePickSet = 2, Redraw = 4, NoMultiple = 8, Session = 0x200000 }
+    public enum CommandFlags { Session = 0x200000 }
 
     /// <summary>Marks a static or instance method as a command of the host.</summary>
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
     public sealed class CommandMethodAttribute : Attribute
     {
-        public CommandMethodAttribute(string globalName) : this(null, globalName, CommandFlags.Modal) { }
-        public CommandMethodAttribute(string globalName, CommandFlags flags) : this(null, globalName, flags) { }
-        public CommandMethodAttribute(string groupName, string globalName, CommandFlags flags)
-        { GroupName = groupName; GlobalName = globalName; Flags = flags; }
-        public string GroupName { get; }
+        public CommandMethodAttribute(string groupName, string globalName, CommandFlags flags) { GlobalName = globalName; }
         public string GlobalName { get; }
-        public CommandFlags Flags { get; }
     }
 
     /// <summary>Marks a method taking a ResultBuffer as a lisp function of the host.</summary>
@@ -50,14 +45,12 @@ namespace Autodesk.AutoCAD.Runtime
         ListBegin = 5016, ListEnd = 5017, Nil = 5019, T_atom = 5021
     }
 
-    public enum ErrorStatus { OK = 0, InvalidInput, KeyNotFound, NotApplicable, FileNotFound, NoDocument, InvalidPlotInfo }
+    public enum ErrorStatus { InvalidInput = 1, KeyNotFound, FileNotFound, NoDocument, InvalidPlotInfo }
 
     /// <summary>The API's exception; thrown by the stand-in for invalid names, missing keys and files.</summary>
     public class Exception : System.Exception
     {
-        public Exception(ErrorStatus status) : this(status, status.ToString()) { }
-        public Exception(ErrorStatus status, string message) : base(message) { ErrorStatus = status; }
-        public ErrorStatus ErrorStatus { get; }
+        public Exception(ErrorStatus status, string message) : base(message) { }
     }
 }
 
