@@ -23,9 +23,8 @@ namespace BrimeBex
         public const string ProjectPhaseField = "Project Phase";
         public const string ProjectMilestoneField = "Project Milestone";
 
-        /// <summary>Keys passed to Activate, in call order. Recording only: nothing is gated on them.</summary>
-        public static readonly List<string> ActivationCalls = new List<string>();
-        public static void Activate(string key) { ActivationCalls.Add(key); }
+        /// <summary>Nothing is gated on the key.</summary>
+        public static void Activate(string key) { }
 
         public static Document ThisDocument() => CoreApp.DocumentManager.MdiActiveDocument;
         public static Database ThisDatabase() => ThisDocument()?.Database;
@@ -92,22 +91,21 @@ namespace BrimeBex
     {
         public const string DwfExtension = ".dwf";
 
-        public static readonly List<string> ActivationCalls = new List<string>();
-        public static void Activate(string key) { ActivationCalls.Add(key); }
+        public static void Activate(string key) { }
 
         /// <summary>
-        /// One line per control: name, tab, value (Text of text boxes and combos, Checked of check boxes
-        /// and radio buttons); a first line "form" holds the form's bounds and state.
+        /// One line per control: name, tab, value (Checked of check boxes, else Text); a first line "form"
+        /// holds the form's bounds.
         /// </summary>
         public static string SaveToText(Form form, List<Control> controls)
         {
             var lines = new List<string> { "form\t" + string.Join(",", form.Bounds.X, form.Bounds.Y, form.Bounds.Width, form.Bounds.Height) };
-            foreach (Control c in controls ?? new List<Control>())
-                lines.Add(c.Name + "\t" + (c is CheckBox cb ? cb.Checked.ToString() : c is RadioButton rb ? rb.Checked.ToString() : c.Text.Replace("\n", " ").Replace("\t", " ")));
+            foreach (Control c in controls)
+                lines.Add(c.Name + "\t" + (c is CheckBox cb ? cb.Checked.ToString() : c.Text.Replace("\n", " ").Replace("\t", " ")));
             return string.Join("\n", lines);
         }
 
-        /// <summary>Restores what SaveToText wrote; with a list only those controls. Unknown names are skipped.</summary>
+        /// <summary>Restores every control SaveToText wrote (the caller passes no list). Unknown names are skipped.</summary>
         public static void LoadFromText(Form form, string text, List<Control> controls)
         {
             foreach (string line in (text ?? "").Split('\n'))
@@ -121,9 +119,8 @@ namespace BrimeBex
                     continue;
                 }
                 Control c = form.Controls.Find(f[0], true).FirstOrDefault();
-                if (c == null || (controls != null && !controls.Contains(c))) continue;
+                if (c == null) continue;
                 if (c is CheckBox cb) cb.Checked = f[1] == bool.TrueString;
-                else if (c is RadioButton rb) rb.Checked = f[1] == bool.TrueString;
                 else c.Text = f[1];
             }
         }

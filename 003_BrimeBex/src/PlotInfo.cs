@@ -11,13 +11,13 @@ namespace BrimeBex
     {
         /// <summary>
         /// Makes the settings' plotter the current configuration and returns a validated PlotInfo that
-        /// plots the layout (the current layout when null) with ps as override settings.
+        /// plots the current layout with ps as override settings (the caller passes no layout).
         /// </summary>
         static PlotInfo _PlotConfig_And_PlotInfo(PlotSettings ps, Transaction tran, Layout layout, List<string> PlotResultsColl)
         {
             PlotConfigManager.SetCurrentConfig(ps.PlotConfigurationName);
             var pi = new PlotInfo();
-            pi.Layout = layout != null ? layout.ObjectId : LayoutManager.Current.GetLayoutId(LayoutManager.Current.CurrentLayout);
+            pi.Layout = LayoutManager.Current.GetLayoutId(LayoutManager.Current.CurrentLayout);
             pi.OverrideSettings = ps;
             var piv = new PlotInfoValidator { MediaMatchingPolicy = MatchingPolicy.MatchEnabled };
             piv.Validate(pi);

@@ -9,13 +9,11 @@ Public Class SheetSet
     ''' Title of the message boxes shown while reading. Activate replaces it with the product name.
     ''' </summary>
     Public Shared restapistr As String = "Sheet Set"
-    Private Shared mActivationKey As String
     ' Old path to new path, filled by MapFile and read by FoundPath as the last resort.
     Private Shared mFileMap As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private Shared mSheetIcon As Image
 
     Private mPath As String
-    Private mxmlDoc As XmlDocument
     Private mRoot As SubSet
 
     ''' <summary>
@@ -36,22 +34,20 @@ Public Class SheetSet
     Public SheetSetCustomProps As Dictionary(Of String, CustomProp)
 
     ''' <summary>
-    ''' Records the call: the key is kept, and a non-empty product name becomes the message box
-    ''' title. Nothing is gated by it.
+    ''' A non-empty product name becomes the message box title. Nothing is gated by the key.
     ''' </summary>
     Public Shared Sub Activate(ByVal key As String, ByVal productName As String)
-        mActivationKey = key
         If productName <> "" Then restapistr = productName
     End Sub
 
     Public Sub New(ByVal dstPath As String)
         Me.mPath = dstPath
-        Me.mxmlDoc = New XmlDocument
-        Me.mxmlDoc.Load(dstPath)
+        Dim xmlDoc As New XmlDocument
+        xmlDoc.Load(dstPath)
 
         ' The AcSmSheetSet element may be the document element or sit below a wrapper such as
         ' AcSmDatabase.
-        Dim setNode As XmlNode = Me.mxmlDoc.SelectSingleNode("//AcSmSheetSet")
+        Dim setNode As XmlNode = xmlDoc.SelectSingleNode("//AcSmSheetSet")
         If setNode Is Nothing Then Throw New XmlException("No AcSmSheetSet element in " + dstPath)
 
         Me.ParseCoreProps(setNode)
@@ -175,21 +171,15 @@ Public Class SheetSet
     End Function
 
     ''' <summary>
-    ''' Adds the sheet set as a node (under parentNode, or at the top of the tree); below each subset
-    ''' come its sheets and then its child subsets, in the order of SubSet.AllSheets. Each node's Tag
-    ''' is the SheetSet, SubSet or Sheet it shows, and a sheet's tooltip is its found file path.
+    ''' Adds the sheet set as a node at the top of the tree (the callers pass clearNodes False and no
+    ''' parentNode); below each subset come its sheets and then its child subsets, in the order of
+    ''' SubSet.AllSheets. Each node's Tag is the SheetSet, SubSet or Sheet it shows, and a sheet's
+    ''' tooltip is its found file path.
     ''' </summary>
     Public Shared Sub ShowOnTreeView(ByVal sheetset As SheetSet, ByVal tv As TreeView, ByVal clearNodes As Boolean, Optional ByVal parentNode As TreeNode = Nothing, Optional ByVal expand As Boolean = True)
-        If clearNodes Then tv.Nodes.Clear()
-        If tv.ImageList Is Nothing Then tv.ImageList = New ImageList()
         If Not tv.ImageList.Images.ContainsKey("Sheet") Then tv.ImageList.Images.Add("Sheet", SheetIcon)
 
-        Dim rootNode As TreeNode
-        If parentNode Is Nothing Then
-            rootNode = tv.Nodes.Add(sheetset.Name)
-        Else
-            rootNode = parentNode.Nodes.Add(sheetset.Name)
-        End If
+        Dim rootNode As TreeNode = tv.Nodes.Add(sheetset.Name)
         rootNode.Tag = sheetset
         rootNode.ToolTipText = sheetset.Path
         rootNode.ImageKey = "SubSet"

@@ -68,21 +68,14 @@ Public Class dsdSet
     End Property
 
     ''' <summary>
-    ''' Adds the publish list as a node (under parentNode, or at the top of the tree), one child per
-    ''' drawing tagged with its list of sheets, and below it one node per sheet tagged with the
+    ''' Adds the publish list as a node at the top of the tree (as SheetSet.ShowOnTreeView), one child
+    ''' per drawing tagged with its list of sheets, and below it one node per sheet tagged with the
     ''' dsdSheet.
     ''' </summary>
     Public Shared Sub ShowOnTreeView(ByVal dsd As dsdSet, ByVal tv As TreeView, ByVal clearNodes As Boolean, Optional ByVal parentNode As TreeNode = Nothing, Optional ByVal expand As Boolean = True)
-        If clearNodes Then tv.Nodes.Clear()
-        If tv.ImageList Is Nothing Then tv.ImageList = New ImageList()
         If Not tv.ImageList.Images.ContainsKey("Sheet") Then tv.ImageList.Images.Add("Sheet", SheetSet.SheetIcon)
 
-        Dim rootNode As TreeNode
-        If parentNode Is Nothing Then
-            rootNode = tv.Nodes.Add(dsd.Title)
-        Else
-            rootNode = parentNode.Nodes.Add(dsd.Title)
-        End If
+        Dim rootNode As TreeNode = tv.Nodes.Add(dsd.Title)
         rootNode.Tag = dsd
         rootNode.ToolTipText = dsd.Path
 

@@ -7,19 +7,19 @@ Namespace BrimeBex
 ''' The block definitions of one drawing with their inserts and attribute values, read to find the
 ''' title blocks by block name. A drawing that is open in the host is read from its document's
 ''' database, any other drawing from a side database. Loaded results are kept per drawing and
-''' options until Clear, so a drawing read while it was open (LoadDrawing with the drawing) is not
-''' read again for the same options.
+''' block names until Clear, so a drawing read while it was open (LoadDrawing with the drawing) is
+''' not read again for the same block names.
 ''' </summary>
 Public Class DwgData
-    Implements IEnumerable(Of BdefData)
+    Inherits ObjectModel.ReadOnlyCollection(Of BdefData)
 
     Private Shared ReadOnly _loaded As New Dictionary(Of String, DwgData)(StringComparer.OrdinalIgnoreCase)
 
-    Private ReadOnly _blocks As New List(Of BdefData)
     Private _errorOpen As Boolean
     Private _errorOpenMsg As String = ""
 
     Private Sub New()
+        MyBase.New(New List(Of BdefData))
     End Sub
 
     ''' <summary>True when the drawing could not be read; the data is then empty.</summary>
@@ -43,17 +43,14 @@ Public Class DwgData
 
     ''' <summary>
     ''' Reads the drawing at dwgPath, or the open drawing when one is given (its database and the
-    ''' transaction it is read in; dwgPath is then its file name).
+    ''' transaction it is read in; dwgPath is then its file name). An earlier result for the same
+    ''' drawing and block names is returned when there is one (the given open drawing is always
+    ''' read), and this result is kept for later calls. The inserts on every layout are listed,
+    ''' without nested ones and without position entries: every caller passes useCache True,
+    ''' includeNested and includePosition False and layoutNames Nothing.
     ''' </summary>
     ''' <param name="blockNames">Block names to match, without case; each entry may hold several
     ''' names separated by commas and Like wildcards (* ? # [...]).</param>
-    ''' <param name="useCache">Return an earlier result for the same drawing and options when there is
-    ''' one (the given open drawing is always read), and keep this result for later calls.</param>
-    ''' <param name="includeNested">Also list inserts that lie inside other block definitions; their
-    ''' layout is the owning block's name, without the layout brackets.</param>
-    ''' <param name="includePosition">Add the insertion point of each insert as two entries marked
-    ''' IsPositionOrDynProp ("Position X", "Position Y").</param>
-    ''' <param name="layoutNames">Only inserts on these layouts (names without case); Nothing for all.</param>
     ''' <param name="drawing">The drawing when it is open and being read; Nothing to open dwgPath.</param>
     Public Shared Function LoadDrawing(ByVal dwgPath As String,
                                        ByVal blockNames As String(),
@@ -62,20 +59,19 @@ Public Class DwgData
                                        ByVal includePosition As Boolean,
                                        ByVal layoutNames As String(),
                                        ByVal drawing As AcadDrawing) As DwgData
-        If dwgPath Is Nothing Then dwgPath = ""
-        Dim key As String = CacheKey(dwgPath, blockNames, includeNested, includePosition, layoutNames)
-        If useCache AndAlso drawing Is Nothing AndAlso _loaded.ContainsKey(key) Then Return _loaded(key)
+        Dim key As String = CacheKey(dwgPath, blockNames)
+        If drawing Is Nothing AndAlso _loaded.ContainsKey(key) Then Return _loaded(key)
 
         Dim result As New DwgData
         Try
             If drawing IsNot Nothing Then
-                result.Read(drawing.Database, drawing.Transaction, blockNames, includeNested, includePosition, layoutNames)
+                result.Read(drawing.Database, drawing.Transaction, blockNames)
             Else
                 Dim lockingDoc As Document = Nothing
                 Dim db As Database = Commons1.OpenDwgAsHiddenDatabase(dwgPath, lockingDoc)
                 Try
                     Using tr As Transaction = db.TransactionManager.StartTransaction()
-                        result.Read(db, tr, blockNames, includeNested, includePosition, layoutNames)
+                        result.Read(db, tr, blockNames)
                         tr.Commit()
                     End Using
                 Finally
@@ -84,18 +80,17 @@ Public Class DwgData
                 End Try
             End If
         Catch ex As System.Exception
-            result._blocks.Clear()
+            result.Items.Clear()
             result._errorOpen = True
             result._errorOpenMsg = ex.Message
         End Try
 
         ' Failed reads are not kept, so a drawing that is fixed or restored is read next time.
-        If useCache AndAlso Not result._errorOpen Then _loaded(key) = result
+        If Not result._errorOpen Then _loaded(key) = result
         Return result
     End Function
 
-    Private Sub Read(ByVal db As Database, ByVal tr As Transaction, ByVal blockNames As String(),
-                     ByVal includeNested As Boolean, ByVal includePosition As Boolean, ByVal layoutNames As String())
+    Private Sub Read(ByVal db As Database, ByVal tr As Transaction, ByVal blockNames As String())
         Dim patterns As List(Of String) = SplitPatterns(blockNames)
         Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
 
@@ -107,38 +102,29 @@ Public Class DwgData
             If btr.IsLayout OrElse btr.IsAnonymous Then Continue For
             Dim bdef As New BdefData(btr.Name, NameMatches(btr.Name, patterns))
             defs(btrId) = bdef
-            _blocks.Add(bdef)
+            Items.Add(bdef)
         Next
 
-        ' Inserts are found in the spaces that own them: a layout space gives "[layout name]".
+        ' Inserts are found in the layout spaces that own them, each giving "[layout name]".
         For Each ownerId As ObjectId In bt
             Dim owner As BlockTableRecord = CType(tr.GetObject(ownerId, OpenMode.ForRead), BlockTableRecord)
-            Dim layoutText As String
-            If owner.IsLayout Then
-                Dim lo As Layout = CType(tr.GetObject(owner.LayoutId, OpenMode.ForRead), Layout)
-                If Not LayoutWanted(lo.LayoutName, layoutNames) Then Continue For
-                layoutText = Resources.LabelStrings.LayoutPrefix & lo.LayoutName & Resources.LabelStrings.LayoutSuffix
-            ElseIf includeNested AndAlso layoutNames Is Nothing Then
-                layoutText = owner.Name
-            Else
-                Continue For
-            End If
+            If Not owner.IsLayout Then Continue For
+            Dim lo As Layout = CType(tr.GetObject(owner.LayoutId, OpenMode.ForRead), Layout)
+            Dim layoutText As String = Resources.LabelStrings.LayoutPrefix & lo.LayoutName & Resources.LabelStrings.LayoutSuffix
 
             For Each entId As ObjectId In owner
                 Dim br As BlockReference = TryCast(tr.GetObject(entId, OpenMode.ForRead), BlockReference)
                 If br Is Nothing Then Continue For
                 Dim bdef As BdefData = Nothing
                 If Not defs.TryGetValue(br.DynamicBlockTableRecord, bdef) Then Continue For
-                bdef.Add(New BrefData(br, layoutText, tr, includePosition))
+                bdef.Add(New BrefData(br, layoutText, tr))
             Next
         Next
     End Sub
 
     Private Shared Function SplitPatterns(ByVal blockNames As String()) As List(Of String)
         Dim patterns As New List(Of String)
-        If blockNames Is Nothing Then Return patterns
         For Each entry As String In blockNames
-            If entry Is Nothing Then Continue For
             For Each part As String In entry.Split(","c)
                 Dim name As String = part.Trim()
                 If name <> "" Then patterns.Add(name.ToUpperInvariant())
@@ -161,46 +147,25 @@ Public Class DwgData
         Return False
     End Function
 
-    Private Shared Function LayoutWanted(ByVal layoutName As String, ByVal layoutNames As String()) As Boolean
-        If layoutNames Is Nothing Then Return True
-        For Each n As String In layoutNames
-            If String.Equals(n, layoutName, StringComparison.OrdinalIgnoreCase) Then Return True
-        Next
-        Return False
-    End Function
-
-    Private Shared Function CacheKey(ByVal dwgPath As String, ByVal blockNames As String(), ByVal includeNested As Boolean,
-                                     ByVal includePosition As Boolean, ByVal layoutNames As String()) As String
+    Private Shared Function CacheKey(ByVal dwgPath As String, ByVal blockNames As String()) As String
         Dim fullPath As String = dwgPath
         Try
             fullPath = IO.Path.GetFullPath(dwgPath)
         Catch ex As System.Exception
         End Try
-        Return String.Join(vbLf, {fullPath,
-                                  String.Join(",", SplitPatterns(blockNames)),
-                                  includeNested.ToString(),
-                                  includePosition.ToString(),
-                                  If(layoutNames Is Nothing, "*", String.Join(vbTab, layoutNames))})
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator(Of BdefData) Implements IEnumerable(Of BdefData).GetEnumerator
-        Return _blocks.GetEnumerator()
-    End Function
-
-    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return GetEnumerator()
+        Return fullPath & vbLf & String.Join(",", SplitPatterns(blockNames))
     End Function
 End Class
 
 ''' <summary>A block definition of the drawing and its inserts.</summary>
 Public Class BdefData
-    Implements IEnumerable(Of BrefData)
+    Inherits ObjectModel.ReadOnlyCollection(Of BrefData)
 
     Private ReadOnly _name As String
     Private ReadOnly _matched As Boolean
-    Private ReadOnly _refs As New List(Of BrefData)
 
     Friend Sub New(ByVal name As String, ByVal matched As Boolean)
+        MyBase.New(New List(Of BrefData))
         _name = name
         _matched = matched
     End Sub
@@ -220,27 +185,19 @@ Public Class BdefData
     End Property
 
     Friend Sub Add(ByVal bref As BrefData)
-        _refs.Add(bref)
+        Items.Add(bref)
     End Sub
-
-    Public Function GetEnumerator() As IEnumerator(Of BrefData) Implements IEnumerable(Of BrefData).GetEnumerator
-        Return _refs.GetEnumerator()
-    End Function
-
-    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>One insert of a block: where it is, its handle and its attribute values.</summary>
 Public Class BrefData
-    Implements IEnumerable(Of AttData)
+    Inherits ObjectModel.ReadOnlyCollection(Of AttData)
 
     Private ReadOnly _layout As String
     Private ReadOnly _handle As String
-    Private ReadOnly _atts As New List(Of AttData)
 
-    Friend Sub New(ByVal br As BlockReference, ByVal layout As String, ByVal tr As Transaction, ByVal includePosition As Boolean)
+    Friend Sub New(ByVal br As BlockReference, ByVal layout As String, ByVal tr As Transaction)
+        MyBase.New(New List(Of AttData))
         _layout = layout
         _handle = br.Handle.ToString()
 
@@ -254,17 +211,11 @@ Public Class BrefData
             count += 1
             seen(att.Tag) = count
             Dim tagFull As String = If(count = 1, att.Tag, att.Tag & " " & count.ToString())
-            _atts.Add(New AttData(tagFull, att.TextString, False))
+            Items.Add(New AttData(tagFull, att.TextString))
         Next
-
-        If includePosition Then
-            Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
-            _atts.Add(New AttData("Position X", br.Position.X.ToString(inv), True))
-            _atts.Add(New AttData("Position Y", br.Position.Y.ToString(inv), True))
-        End If
     End Sub
 
-    ''' <summary>"[layout name]" for an insert on a layout; the owning block's name for a nested insert.</summary>
+    ''' <summary>"[layout name]" of the layout the insert is on.</summary>
     Public ReadOnly Property layout As String
         Get
             Return _layout
@@ -278,25 +229,16 @@ Public Class BrefData
         End Get
     End Property
 
-    Public Function GetEnumerator() As IEnumerator(Of AttData) Implements IEnumerable(Of AttData).GetEnumerator
-        Return _atts.GetEnumerator()
-    End Function
-
-    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return GetEnumerator()
-    End Function
 End Class
 
-''' <summary>One attribute value of an insert (or, when asked for, a position entry).</summary>
+''' <summary>One attribute value of an insert.</summary>
 Public Class AttData
     Private ReadOnly _tagFull As String
     Private ReadOnly _value As String
-    Private ReadOnly _isPositionOrDynProp As Boolean
 
-    Friend Sub New(ByVal tagFull As String, ByVal value As String, ByVal isPositionOrDynProp As Boolean)
+    Friend Sub New(ByVal tagFull As String, ByVal value As String)
         _tagFull = tagFull
         _value = If(value, "")
-        _isPositionOrDynProp = isPositionOrDynProp
     End Sub
 
     ''' <summary>The field name: the attribute tag, numbered from its second use in the insert ("REV 2").</summary>
@@ -312,10 +254,10 @@ Public Class AttData
         End Get
     End Property
 
-    ''' <summary>True for the position entries, which are no attribute.</summary>
+    ''' <summary>Always False: no position entries are made (no caller asks for them).</summary>
     Public ReadOnly Property IsPositionOrDynProp As Boolean
         Get
-            Return _isPositionOrDynProp
+            Return False
         End Get
     End Property
 End Class

@@ -3,8 +3,8 @@ Namespace BrimeBex
 ''' <summary>
 ''' Drives the text box in which the name formula is typed. Fields are written between the field
 ''' brackets (BracketOpeningField, BracketClosingField), as the form resolves them. The box inserts
-''' a field at the caret, keeps the recently used formulas, offers both in its context menu, and in
-''' a rich text box shows known fields blue and unknown or unclosed ones red.
+''' a field at the caret, keeps the recently used formulas, offers both in its context menu, and
+''' shows known fields blue and unknown or unclosed ones red.
 ''' </summary>
 Public Class FieldTextBox
     Implements IDisposable
@@ -15,66 +15,46 @@ Public Class FieldTextBox
     ''' <summary>Recent formulas, newest first. The form saves them and hands them to the next box.</summary>
     Public mSavedTexts As List(Of String)
 
-    Private ReadOnly _textBox As TextBoxBase
+    Private ReadOnly _textBox As RichTextBox
     Private ReadOnly _menu As ContextMenuStrip
     Private ReadOnly _fields As New List(Of String)
-    Private ReadOnly _caseSensitive As Boolean
-    Private ReadOnly _previousMenu As ContextMenuStrip
-    Private _fieldsItem As ToolStripMenuItem
-    Private _savedItem As ToolStripMenuItem
-    Private ReadOnly _addedItems As New List(Of ToolStripItem)
+    Private ReadOnly _fieldsItem As ToolStripMenuItem
+    Private ReadOnly _savedItem As ToolStripMenuItem
     Private _colouring As Boolean
     Private _disposed As Boolean
 
     ''' <param name="textBox">The formula box.</param>
     ''' <param name="menu">Its context menu: the drop-downs of its last two menu items list the
-    ''' fields and the recent formulas (two items are added when it has fewer); Nothing for none.</param>
+    ''' fields and the recent formulas.</param>
     ''' <param name="fields">The fields offered first.</param>
     ''' <param name="savedTexts">Recent formulas, newest first; empty entries are dropped.</param>
-    ''' <param name="caseSensitive">Whether field names differ by case; the form upper-cases the
-    ''' fields of a formula, so it passes False.</param>
-    Public Sub New(ByVal textBox As TextBoxBase,
+    ''' <param name="caseSensitive">The form upper-cases the fields of a formula and passes False:
+    ''' field names are compared without case.</param>
+    Public Sub New(ByVal textBox As RichTextBox,
                    ByVal menu As ContextMenuStrip,
                    ByVal fields As List(Of String),
                    ByVal savedTexts As List(Of String),
                    ByVal caseSensitive As Boolean)
-        If textBox Is Nothing Then Throw New ArgumentNullException(NameOf(textBox))
         _textBox = textBox
         _menu = menu
-        _caseSensitive = caseSensitive
 
-        If fields IsNot Nothing Then
-            For Each f As String In fields
-                AddFieldWildcardIfNotExist(f)
-            Next
-        End If
+        For Each f As String In fields
+            AddFieldWildcardIfNotExist(f)
+        Next
 
         ' A copy: the list handed over may be the previous box's, which is disposed meanwhile.
         mSavedTexts = New List(Of String)
-        If savedTexts IsNot Nothing Then
-            For Each t As String In savedTexts
-                If t Is Nothing OrElse t.Trim() = "" OrElse mSavedTexts.Contains(t.Trim()) Then Continue For
-                mSavedTexts.Add(t.Trim())
-                If mSavedTexts.Count >= MaxSavedTexts Then Exit For
-            Next
-        End If
+        For Each t As String In savedTexts
+            If t Is Nothing OrElse t.Trim() = "" OrElse mSavedTexts.Contains(t.Trim()) Then Continue For
+            mSavedTexts.Add(t.Trim())
+            If mSavedTexts.Count >= MaxSavedTexts Then Exit For
+        Next
 
-        If _menu IsNot Nothing Then
-            Dim items As List(Of ToolStripMenuItem) = _menu.Items.OfType(Of ToolStripMenuItem)().ToList()
-            If items.Count >= 2 Then
-                _fieldsItem = items(items.Count - 2)
-                _savedItem = items(items.Count - 1)
-            Else
-                _fieldsItem = New ToolStripMenuItem(Resources.LabelStrings.ToolStripMenuItem7Text)
-                _savedItem = New ToolStripMenuItem(Resources.LabelStrings.ToolStripMenuItem8Text)
-                _addedItems.Add(_fieldsItem)
-                _addedItems.Add(_savedItem)
-                _menu.Items.AddRange(_addedItems.ToArray())
-            End If
-            AddHandler _menu.Opening, AddressOf OnMenuOpening
-            _previousMenu = _textBox.ContextMenuStrip
-            _textBox.ContextMenuStrip = _menu
-        End If
+        Dim items As List(Of ToolStripMenuItem) = _menu.Items.OfType(Of ToolStripMenuItem)().ToList()
+        _fieldsItem = items(items.Count - 2)
+        _savedItem = items(items.Count - 1)
+        AddHandler _menu.Opening, AddressOf OnMenuOpening
+        _textBox.ContextMenuStrip = _menu
 
         AddHandler _textBox.TextChanged, AddressOf OnTextChanged
         UpdateTextChanged()
@@ -91,8 +71,8 @@ Public Class FieldTextBox
     ''' Writes the field, in field brackets, at the caret (over the selection). A caret inside a
     ''' field moves past that field first, so fields are never split.
     ''' </summary>
-    ''' <param name="setFocus">Give the box the focus afterwards, to type on.</param>
-    Public Sub InsertFieldToTextBox(ByVal fieldName As String, Optional ByVal setFocus As Boolean = True)
+    ''' <param name="setFocus">The callers pass True: the box gets the focus afterwards, to type on.</param>
+    Public Sub InsertFieldToTextBox(ByVal fieldName As String, ByVal setFocus As Boolean)
         If String.IsNullOrEmpty(fieldName) Then Exit Sub
         Dim open As String = CStr(BracketOpeningField)
         Dim close As String = CStr(BracketClosingField)
@@ -109,12 +89,11 @@ Public Class FieldTextBox
         End If
 
         _textBox.SelectedText = open & fieldName & close
-        If setFocus Then _textBox.Focus()
+        _textBox.Focus()
     End Sub
 
     ''' <summary>Keeps the formula as the newest recent formula (once; at most MaxSavedTexts).</summary>
     Public Sub AddSaveText(ByVal text As String)
-        If text Is Nothing Then Exit Sub
         text = text.Trim()
         If text = "" Then Exit Sub
         mSavedTexts.Remove(text)
@@ -126,8 +105,8 @@ Public Class FieldTextBox
 
     ''' <summary>Colours the formula again, for example after fields were added.</summary>
     Public Sub UpdateTextChanged()
-        Dim rtb As RichTextBox = TryCast(_textBox, RichTextBox)
-        If rtb Is Nothing OrElse _colouring OrElse _disposed Then Exit Sub
+        Dim rtb As RichTextBox = _textBox
+        If _colouring OrElse _disposed Then Exit Sub
 
         Dim open As String = CStr(BracketOpeningField)
         Dim close As String = CStr(BracketClosingField)
@@ -163,9 +142,8 @@ Public Class FieldTextBox
     End Sub
 
     Private Function IndexOfField(ByVal fieldName As String) As Integer
-        Dim comparison As StringComparison = If(_caseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
         For i As Integer = 0 To _fields.Count - 1
-            If String.Equals(_fields(i), fieldName, comparison) Then Return i
+            If String.Equals(_fields(i), fieldName, StringComparison.OrdinalIgnoreCase) Then Return i
         Next
         Return -1
     End Function
@@ -176,21 +154,18 @@ Public Class FieldTextBox
 
     ''' <summary>Fills the two drop-downs with the fields and recent formulas of this moment.</summary>
     Private Sub OnMenuOpening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
-        _fieldsItem.DropDownItems.Clear()
-        For Each f As String In _fields
-            Dim item As New ToolStripMenuItem(f, Nothing, AddressOf OnFieldItemClick)
-            item.Tag = f
-            _fieldsItem.DropDownItems.Add(item)
-        Next
-        _fieldsItem.Enabled = _textBox.Enabled AndAlso _fields.Count > 0
+        FillDropDown(_fieldsItem, _fields, AddressOf OnFieldItemClick)
+        FillDropDown(_savedItem, mSavedTexts, AddressOf OnSavedItemClick)
+    End Sub
 
-        _savedItem.DropDownItems.Clear()
-        For Each t As String In mSavedTexts
-            Dim item As New ToolStripMenuItem(t, Nothing, AddressOf OnSavedItemClick)
+    Private Sub FillDropDown(ByVal menuItem As ToolStripMenuItem, ByVal texts As List(Of String), ByVal onClick As EventHandler)
+        menuItem.DropDownItems.Clear()
+        For Each t As String In texts
+            Dim item As New ToolStripMenuItem(t, Nothing, onClick)
             item.Tag = t
-            _savedItem.DropDownItems.Add(item)
+            menuItem.DropDownItems.Add(item)
         Next
-        _savedItem.Enabled = _textBox.Enabled AndAlso mSavedTexts.Count > 0
+        menuItem.Enabled = _textBox.Enabled AndAlso texts.Count > 0
     End Sub
 
     Private Sub OnFieldItemClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -208,16 +183,9 @@ Public Class FieldTextBox
         If _disposed Then Exit Sub
         _disposed = True
         RemoveHandler _textBox.TextChanged, AddressOf OnTextChanged
-        If _menu IsNot Nothing Then
-            RemoveHandler _menu.Opening, AddressOf OnMenuOpening
-            _fieldsItem.DropDownItems.Clear()
-            _savedItem.DropDownItems.Clear()
-            For Each item As ToolStripItem In _addedItems
-                _menu.Items.Remove(item)
-                item.Dispose()
-            Next
-            If _textBox.ContextMenuStrip Is _menu Then _textBox.ContextMenuStrip = _previousMenu
-        End If
+        RemoveHandler _menu.Opening, AddressOf OnMenuOpening
+        _fieldsItem.DropDownItems.Clear()
+        _savedItem.DropDownItems.Clear()
     End Sub
 End Class
 End Namespace

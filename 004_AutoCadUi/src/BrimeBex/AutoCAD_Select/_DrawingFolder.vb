@@ -200,7 +200,7 @@ Public Class DrawingFolder
     ''' Opens every drawing of this folder and below it that is not opened yet. cancel comes back
     ''' True when an OpenDrawing handler stopped it.
     ''' </summary>
-    Public Sub OpenAndFindObjects(Optional ByRef cancel As Boolean = False)
+    Public Sub OpenAndFindObjects(ByRef cancel As Boolean)
         OpenAndFindObjectsAndSubFolders(cancel)
     End Sub
     ''' <summary>
