@@ -183,6 +183,29 @@ Public Class PublishRunTests
     End Sub
 
     <Fact>
+    Public Sub AsyncRunEndsWithTheNoticeWhenTheLispClosesTheLastDrawing()
+        Dim lisp As String = Path.Combine(temp, "close.lsp")
+        File.WriteAllText(lisp, "(princ)" & vbLf)
+        PrepareWindow({Path.Combine(temp, "A.dwg")}, {"A"})
+        GetType(frmDSTPublish).GetField("_lastPublishedFile", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, lisp)
+
+        frm.PublishButton.PerformClick()
+        Dim line As String = Autodesk.AutoCAD.Internal.CommandQueue.Dequeue()
+        Do While line IsNot Nothing
+            ' The user's lisp closes every open drawing when it is loaded.
+            If line.StartsWith("(load ") Then AcApp.DocumentManager.CloseAll()
+            If line = "JTBBATCHPUBLISH" Then md_Commands.PublishDST()
+            line = Autodesk.AutoCAD.Internal.CommandQueue.Dequeue()
+        Loop
+
+        Assert.Null(md_Commands.async_clsRun)
+        Dim entry = Log().Items.Single(Function(i) i.Name = "A.dwg")
+        Assert.Equal("Cacelled!", entry.Status)
+        Assert.Contains(entry.Contents, Function(c) c.StartsWith("Notice: Execution was ended prematurely"))
+        Assert.Empty(Directory.GetFiles(outDir))
+    End Sub
+
+    <Fact>
     Public Sub CancelOnTheProgressBarStopsAfterTheCurrentDrawing()
         PrepareWindow({Path.Combine(temp, "A.dwg"), Path.Combine(temp, "B.dwg")}, {"A", "B"})
         ' The user presses Cancel as soon as the progress bar shows, while the first drawing (A) is
