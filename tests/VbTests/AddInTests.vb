@@ -55,7 +55,7 @@ Public Class AddInTests
                 Dim box As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
                 If box Is Nothing Then Exit Sub
                 caption = box.Text
-                text = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                text = CStr(Member(box, "msgbox_text"))
                 box.Close()
             End Sub
         Dim saved As Object = AcApp.GetSystemVariable(Labels.VersionVariable)

@@ -20,15 +20,12 @@ Public Class PublishRunTests
     Private frm As frmDSTPublish
     Private failure As System.Exception
     Private ReadOnly onError As Threading.ThreadExceptionEventHandler = Sub(s, e) failure = e.Exception
-    Private Shared ReadOnly gate As FieldInfo = GetType(BrimeBex.Plot).GetField("IsActivated", BindingFlags.NonPublic Or BindingFlags.Static)
 
     Public Sub New()
         AddInBridge.LicenseStartup.Initialize()
         gate.SetValue(Nothing, True)
         Directory.CreateDirectory(outDir)
-        For Each f As String In Directory.GetFiles(DataPath("drawings"))
-            File.Copy(f, Path.Combine(temp, Path.GetFileName(f)))
-        Next
+        CopyFolder(DataPath("drawings"), temp)
         CopyFolder(DataPath("sheetset"), Path.Combine(temp, "sheetset"))
         AddHandler System.Windows.Forms.Application.ThreadException, onError
     End Sub
@@ -53,29 +50,6 @@ Public Class PublishRunTests
         If failure IsNot Nothing Then Throw New System.Exception("A window event failed", failure)
     End Sub
 
-    Private Shared Sub CopyFolder(ByVal source As String, ByVal target As String)
-        Directory.CreateDirectory(target)
-        For Each f As String In Directory.GetFiles(source)
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        For Each d As String In Directory.GetDirectories(source)
-            CopyFolder(d, Path.Combine(target, Path.GetFileName(d)))
-        Next
-    End Sub
-
-    Private Shared Function CallPrivate(ByVal obj As Object, ByVal name As String, ByVal args As Object()) As Object
-        Return obj.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(obj, args)
-    End Function
-
-    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
-        For Each n As TreeNode In nodes
-            If n.Text = text Then Return n
-            Dim f As TreeNode = FindNode(n.Nodes, text)
-            If f IsNot Nothing Then Return f
-        Next
-        Return Nothing
-    End Function
-
     ' Shows the window as JTBBATCHPUBLISH does (kept in md_Commands, where the async run finds it again)
     ' with B.dwg current, drops the sources on the tree, checks the named nodes, and picks the output
     ' folder, the PDF device and ISO A4.
@@ -86,14 +60,11 @@ Public Class PublishRunTests
         GetType(md_Commands).GetField("frm", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, frm)
         AcApp.ShowModelessDialog(frm)
         System.Windows.Forms.Application.DoEvents()
-        Dim args As New DragEventArgs(New DataObject(DataFormats.FileDrop, sources), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
-        For Each handler As String In {"OnDragEnter", "OnDragDrop"}
-            GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.DstTreeView, {args})
-        Next
+        Drop(frm.DstTreeView, sources)
         For Each text As String In checkedNodes
             FindNode(frm.DstTreeView.Nodes, text).Checked = True
         Next
-        CallPrivate(frm, "SetFolderPath", {outDir})
+        CallPrivate(frm, "SetFolderPath", outDir)
         frm.PlottersComboBox.SelectedItem = "DWG To PDF.pc3"
         frm.PaperSizeComboBox.SelectedItem = frm.PaperSizeComboBox.Items.Cast(Of Object)().First(Function(i) i.ToString().Contains("A4"))
     End Sub
@@ -280,7 +251,7 @@ Public Class PublishRunTests
     Public Sub UpdateBookMarkPutsTheFilesInListOrderAndStripsTheOrderNumbers()
         Dim args As Object() = {New List(Of String) From {"10|/o/c.pdf", "2|/o/a.pdf", "7|/o/b.pdf"}}
 
-        GetType(clsRun).GetMethod("UpdateBookMark", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New clsRun, args)
+        CallPrivate(New clsRun, "UpdateBookMark", args)
 
         Assert.Equal({"/o/a.pdf", "/o/b.pdf", "/o/c.pdf"}, CType(args(0), List(Of String)))
     End Sub
@@ -289,16 +260,15 @@ Public Class PublishRunTests
     Public Sub AddToGroupMapGroupsThePlottedFilesPerDrawingWithTheirListPositions()
         Dim l1 = Layout("A.dwg", "L1", "x"), l3 = Layout("B.dwg", "L3", "y"), l2 = Layout("A.dwg", "L2", "z")
         Dim run As clsRun = NewRun(New clsRunData With {.mergePDF = True}, l1, l3, l2)
-        Dim add As MethodInfo = GetType(clsRun).GetMethod("AddToGroupMap", BindingFlags.NonPublic Or BindingFlags.Instance)
 
         ' The group is named after the current drawing, as it is while its layouts are plotted.
         AcApp.DocumentManager.Open(Path.Combine(temp, "A.dwg"), False)
-        add.Invoke(run, {"/o/x.pdf", Nothing, Nothing, l1})
-        add.Invoke(run, {"/o/z.pdf", Nothing, Nothing, l2})
+        CallPrivate(run, "AddToGroupMap", "/o/x.pdf", Nothing, Nothing, l1)
+        CallPrivate(run, "AddToGroupMap", "/o/z.pdf", Nothing, Nothing, l2)
         AcApp.DocumentManager.Open(Path.Combine(temp, "B.dwg"), False)
-        add.Invoke(run, {"/o/y.pdf", Nothing, Nothing, l3})
+        CallPrivate(run, "AddToGroupMap", "/o/y.pdf", Nothing, Nothing, l3)
 
-        Dim map = CType(GetType(clsRun).GetField("group_map", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(run), Dictionary(Of String, List(Of String)))
+        Dim map = CType(Member(run, "group_map"), Dictionary(Of String, List(Of String)))
         Assert.Equal({Path.Combine(outDir, "A.pdf"), Path.Combine(outDir, "B.pdf")}, map.Keys)
         Assert.Equal({"0|/o/x.pdf", "2|/o/z.pdf"}, map(Path.Combine(outDir, "A.pdf")))
         Assert.Equal({"1|/o/y.pdf"}, map(Path.Combine(outDir, "B.pdf")))

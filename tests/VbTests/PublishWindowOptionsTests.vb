@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports BrimeBex
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
@@ -19,15 +18,11 @@ Public Class PublishWindowOptionsTests
     Private failure As System.Exception
     Private ReadOnly onError As Threading.ThreadExceptionEventHandler = Sub(s, e) failure = e.Exception
     Private ReadOnly savedSettings As New Dictionary(Of String, Object)
-    Private Shared ReadOnly gate As FieldInfo = GetType(BrimeBex.Plot).GetField("IsActivated", BindingFlags.NonPublic Or BindingFlags.Static)
 
     Public Sub New()
         AddInBridge.LicenseStartup.Initialize()
         gate.SetValue(Nothing, True)
-        Directory.CreateDirectory(temp)
-        For Each f As String In Directory.GetFiles(DataPath("drawings"))
-            File.Copy(f, Path.Combine(temp, Path.GetFileName(f)))
-        Next
+        CopyFolder(DataPath("drawings"), temp)
         For Each p As System.Configuration.SettingsProperty In Settings.Properties
             savedSettings(p.Name) = Settings.Item(p.Name)
         Next
@@ -82,65 +77,9 @@ Public Class PublishWindowOptionsTests
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String, Optional ByVal type As Type = Nothing) As Object
-        Return If(type, obj.GetType()).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
-    End Function
-
-    Private Function CallForm(ByVal name As String, ParamArray args As Object()) As Object
-        Return GetType(frmDSTPublish).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, args)
-    End Function
-
-    ' Raises a control's Click as a click on it does, also where the control is hidden or disabled.
-    Private Shared Sub RaiseClick(ByVal c As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
-
     Private Shared Function Items(ByVal combo As ComboBox) As String()
         Return combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
     End Function
-
-    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
-        For Each n As TreeNode In nodes
-            If n.Text = text Then Return n
-            Dim f As TreeNode = FindNode(n.Nodes, text)
-            If f IsNot Nothing Then Return f
-        Next
-        Return Nothing
-    End Function
-
-    ' Answers the modal dialogs in turn from a timer ticking in their message loops: a file dialog gets
-    ' the next path and Open/Save, a folder dialog the next folder and OK; a message box is read into
-    ' messages and closed.
-    Private Shared Sub Answering(ByVal answers As String(), ByVal messages As List(Of String), ByVal action As Action)
-        Dim queue As New Queue(Of String)(answers)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToArray()
-                    If Not f.Visible Then Continue For
-                    If f.GetType().Name = "MessageBoxForm" Then
-                        messages.Add(CStr(Member(f, "msgbox_text")))
-                        f.Close()
-                    ElseIf f.GetType().Name = "DialogForm" Then
-                        Dim dialog As Object = Member(f, "owner")
-                        If TypeOf dialog Is FolderBrowserDialog Then
-                            CType(dialog, FolderBrowserDialog).SelectedPath = queue.Dequeue()
-                            f.DialogResult = DialogResult.OK
-                        Else
-                            CType(Member(dialog, "fileNameComboBox", GetType(FileDialog)), ComboBox).Text = queue.Dequeue()
-                            CType(Member(dialog, "openSaveButton", GetType(FileDialog)), Button).PerformClick()
-                        End If
-                    End If
-                Next
-            End Sub
-        timer.Start()
-        Try
-            action()
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-    End Sub
 
     ' Job 10.
     <Fact>
@@ -237,7 +176,7 @@ Public Class PublishWindowOptionsTests
         Assert.EndsWith(project, frm.Text)
 
         ' The close button is hidden in the window's layout; its click is raised as a click would.
-        RaiseClick(frm.BtnCloseWithoutSave)
+        CallPrivate(frm.BtnCloseWithoutSave, "OnClick", EventArgs.Empty)
         Assert.Equal(0, frm.DstTreeView.Nodes.Count)
         Assert.DoesNotContain(project, frm.Text)
         Assert.Empty(messages)
@@ -336,13 +275,13 @@ Public Class PublishWindowOptionsTests
         OpenWindow(messages, "B.dwg")
 
         For Each folder As String In {Resources.LabelStrings.EachDrawingFolderOption, Resources.LabelStrings.FirstDrawingFolderOption, temp}
-            CallForm("SetFolderPath", folder)
-            Assert.Equal(folder, CallForm("GetSelectedFolder"))
+            CallPrivate(frm, "SetFolderPath", folder)
+            Assert.Equal(folder, CallPrivate(frm, "GetSelectedFolder"))
         Next
-        CallForm("SetFolderPath", Resources.LabelStrings.TextCurrentDrawingFolder)
-        Assert.Equal(temp, CallForm("GetSelectedFolder"))
+        CallPrivate(frm, "SetFolderPath", Resources.LabelStrings.TextCurrentDrawingFolder)
+        Assert.Equal(temp, CallPrivate(frm, "GetSelectedFolder"))
         AcApp.DocumentManager.MdiActiveDocument.CloseAndDiscard()
-        Assert.Equal(Resources.LabelStrings.InvalidFolderOption, CallForm("GetSelectedFolder"))
+        Assert.Equal(Resources.LabelStrings.InvalidFolderOption, CallPrivate(frm, "GetSelectedFolder"))
     End Sub
 
     ' Every option captured into a project, changed in the window and restored gives the same project.
@@ -354,7 +293,7 @@ Public Class PublishWindowOptionsTests
         frm.PlottersComboBox.SelectedItem = "Office Printer"
         frm.PaperSizeComboBox.SelectedItem = "Letter (8.5 x 11 in)"
         frm.PlotStyleComboBox.SelectedItem = "monochrome.stb"
-        CallForm("SetFolderPath", temp)
+        CallPrivate(frm, "SetFolderPath", temp)
         frm.CreateSubsetFolderCheckBox.Checked = True
         frm.MergePdfCheckBox.Checked = True
         frm.OpCustom.Checked = True
@@ -368,7 +307,7 @@ Public Class PublishWindowOptionsTests
         Dim first As String = Newtonsoft.Json.JsonConvert.SerializeObject(doc.RunData)
 
         frm.PlottersComboBox.SelectedIndex = 0
-        CallForm("SetFolderPath", Resources.LabelStrings.EachDrawingFolderOption)
+        CallPrivate(frm, "SetFolderPath", Resources.LabelStrings.EachDrawingFolderOption)
         frm.MergePdfCheckBox.Checked = False
         frm.OpAllInOne.Checked = True
         frm.OpSheetsInShSet.Checked = True

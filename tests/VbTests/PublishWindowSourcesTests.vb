@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports BrimeBex
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
@@ -51,73 +50,8 @@ Public Class PublishWindowSourcesTests
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String, Optional ByVal type As Type = Nothing) As Object
-        Return If(type, obj.GetType()).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
-    End Function
-
-    Private Shared Function CallPrivate(ByVal obj As Object, ByVal name As String, ByVal args As Object()) As Object
-        Dim t As Type = obj.GetType()
-        Dim m As MethodInfo = Nothing
-        Do While m Is Nothing
-            m = t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            t = t.BaseType
-        Loop
-        Return m.Invoke(obj, args)
-    End Function
-
-    ' Answers the modal dialogs in turn from a timer ticking in their message loops: a file dialog gets
-    ' the next path typed and Open, a folder dialog the next folder and OK; a message box is read into
-    ' messages and closed.
-    Private Shared Sub Answering(ByVal answers As String(), ByVal messages As List(Of String), ByVal action As Action)
-        Dim queue As New Queue(Of String)(answers)
-        Dim timer As New Timer With {.Interval = 200}
-        AddHandler timer.Tick,
-            Sub()
-                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToArray()
-                    If Not f.Visible Then Continue For
-                    If f.GetType().Name = "MessageBoxForm" Then
-                        messages.Add(CStr(Member(f, "msgbox_text")))
-                        f.Close()
-                    ElseIf f.GetType().Name = "DialogForm" Then
-                        Dim dialog As Object = Member(f, "owner")
-                        If TypeOf dialog Is FolderBrowserDialog Then
-                            CType(dialog, FolderBrowserDialog).SelectedPath = queue.Dequeue()
-                            f.DialogResult = DialogResult.OK
-                        Else
-                            CType(Member(dialog, "fileNameComboBox", GetType(FileDialog)), ComboBox).Text = queue.Dequeue()
-                            CType(Member(dialog, "openSaveButton", GetType(FileDialog)), Button).PerformClick()
-                        End If
-                    End If
-                Next
-            End Sub
-        timer.Start()
-        Try
-            action()
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-    End Sub
-
-    ' Drops the paths on the tree as a file manager does: the tree view's DragEnter, then DragDrop.
-    Private Sub Drop(ParamArray paths As String())
-        Dim args As New DragEventArgs(New DataObject(DataFormats.FileDrop, paths), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
-        For Each handler As String In {"OnDragEnter", "OnDragDrop"}
-            GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.DstTreeView, {args})
-        Next
-    End Sub
-
     Private Function Roots() As String()
         Return frm.DstTreeView.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()
-    End Function
-
-    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
-        For Each n As TreeNode In nodes
-            If n.Text = text Then Return n
-            Dim f As TreeNode = FindNode(n.Nodes, text)
-            If f IsNot Nothing Then Return f
-        Next
-        Return Nothing
     End Function
 
     ' A stand-in drawing in the temp folder, one record a line.
@@ -153,9 +87,9 @@ Public Class PublishWindowSourcesTests
     Public Sub DroppingASheetSetPublishListDrawingAndFolderAddsThemAndARepeatIsRefused()
         OpenWindow(DataPath("drawings/B.dwg"))
 
-        Drop(DataPath("sheetset/Sample.dst"), DataPath("sheetset/Sample.dsd"), DataPath("drawings/A.dwg"), DataPath("select/Struct"))
+        Drop(frm.DstTreeView, DataPath("sheetset/Sample.dst"), DataPath("sheetset/Sample.dsd"), DataPath("drawings/A.dwg"), DataPath("select/Struct"))
         Dim messages As New List(Of String)
-        Answering({}, messages, Sub() Drop(DataPath("sheetset/Sample.dst")))
+        Answering({}, messages, Sub() Drop(frm.DstTreeView, DataPath("sheetset/Sample.dst")))
 
         Assert.Equal({"Sample Project", "Sample", "A", "Struct"}, Roots())
         Assert.Equal({"SheetSet exists in TreeView"}, messages)
@@ -191,7 +125,7 @@ Public Class PublishWindowSourcesTests
         Directory.CreateDirectory(gone)
         File.Copy(DataPath("drawings/B.dwg"), Path.Combine(gone, "B.dwg"))
         OpenWindow(DataPath("drawings/B.dwg"))
-        Drop(DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"), gone)
+        Drop(frm.DstTreeView, DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"), gone)
         Dim tree As TreeView = frm.DstTreeView
 
         frm.CheckUncheckAllMenuItem.PerformClick()
@@ -230,10 +164,7 @@ Public Class PublishWindowSourcesTests
     ' as on the machine it was made on: title blocks are read from the saved paths.
     Private Function LocalSheetSet() As String
         Dim sheets As String = Path.Combine(temp, "Sample", "Sheets")
-        Directory.CreateDirectory(sheets)
-        For Each f As String In Directory.GetFiles(DataPath("sheetset/Sheets"))
-            File.Copy(f, Path.Combine(sheets, Path.GetFileName(f)))
-        Next
+        CopyFolder(DataPath("sheetset/Sheets"), sheets)
         Dim dst As String = Path.Combine(temp, "Sample", "Sample.dst")
         File.WriteAllText(dst, File.ReadAllText(DataPath("sheetset/Sample.dst")).Replace("C:\Projects\Sample\Sheets\", sheets & Path.DirectorySeparatorChar))
         Return dst
@@ -244,9 +175,9 @@ Public Class PublishWindowSourcesTests
         ' A layout name holding a NUL: the only character this platform's file name check rejects.
         Dim nul As String = WriteDrawing("Nul.dwg", "LAYOUT|Plan|tab=1" & Layout, "LAYOUT|Bad" & ChrW(0) & "Name|tab=2" & Layout)
         OpenWindow(DataPath("drawings/B.dwg"))
-        Drop(LocalSheetSet(), nul)
+        Drop(frm.DstTreeView, LocalSheetSet(), nul)
         frm.TxTitleBlockName.Text = "TB-A3"
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.TxTitleBlockName, {New KeyPressEventArgs(ChrW(13))})
+        CallPrivate(frm.TxTitleBlockName, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
 
         frm.DstTreeView.SelectedNode = FindNode(frm.DstTreeView.Nodes, "Site Plan")
         Dim list As ListView = frm.TxProperties
@@ -268,7 +199,7 @@ Public Class PublishWindowSourcesTests
         Cursor.Position = list.PointToScreen(New Point(target.X + 5, target.Y + target.Height \ 2))
         For Each handler As String In {"OnMouseMove", "OnClick"}
             Dim args As EventArgs = If(handler = "OnClick", EventArgs.Empty, New MouseEventArgs(MouseButtons.None, 0, target.X + 5, target.Y + 2, 0))
-            GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, {args})
+            CallPrivate(list, handler, args)
         Next
         Assert.Equal("{LAYOUT}", frm.FormulaTextBox.Text)
 
@@ -282,7 +213,7 @@ Public Class PublishWindowSourcesTests
     <Fact>
     Public Sub TitleBlockModeMakesLayoutBlockItemsWithACountAndAsksForAMissingName()
         OpenWindow(DataPath("drawings/B.dwg"))
-        Drop(DataPath("drawings/A.dwg"))
+        Drop(frm.DstTreeView, DataPath("drawings/A.dwg"))
 
         frm.TxTitleBlockName.Text = "TB-A3"
         frm.ChPlotTitleBlock.Checked = True
@@ -290,7 +221,7 @@ Public Class PublishWindowSourcesTests
         Assert.Equal("2 title block(s) found.", frm.LbDesc.Text)
 
         frm.TxTitleBlockName.Text = ""
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.TxTitleBlockName, {New KeyPressEventArgs(ChrW(13))})
+        CallPrivate(frm.TxTitleBlockName, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
         Assert.Equal("Type the block name of the title block.", frm.LbDesc.Text)
     End Sub
 
@@ -333,7 +264,7 @@ Public Class PublishWindowSourcesTests
     <Fact>
     Public Sub GroupCheckedByPathCountsCheckedItemsPerDrawingAndTagsThemWithUniqueNames()
         OpenWindow(DataPath("drawings/B.dwg"))
-        Drop(DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"))
+        Drop(frm.DstTreeView, DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"))
         frm.FormulaTextBox.Text = "{Project Number}"
         Dim items As TreeNode() = {"Site Plan", "Ground Floor", "L1", "L2"}.Select(Function(t) FindNode(frm.DstTreeView.Nodes, t)).ToArray()
         For Each n As TreeNode In items

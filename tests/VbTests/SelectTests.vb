@@ -27,15 +27,6 @@ Public Class SelectTests
         Return o
     End Function
 
-    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
-        For Each n As TreeNode In nodes
-            If n.Text = text Then Return n
-            Dim f As TreeNode = FindNode(n.Nodes, text)
-            If f IsNot Nothing Then Return f
-        Next
-        Return Nothing
-    End Function
-
     <Fact>
     Public Sub GetAssociatedSheetSetPathSetsNewPathAndReturnsOldOne()
         AcApp.DocumentManager.Open(DataPath("select/Arch/A-101.dwg"), False)
@@ -73,7 +64,7 @@ Public Class SelectTests
                     If ticks = 1 Then
                         shown = TreeText(tree.Nodes)
                         ' The wildcard box commits through its filter, as Enter does.
-                        Dim combo As Object = dia.GetType().GetField("ComboWildcard", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dia)
+                        Dim combo As Object = Member(dia, "ComboWildcard")
                         combo.Text = "l*"
                         filtered = TreeText(tree.Nodes)
                         FindNode(tree.Nodes, "A-101").Checked = True
