@@ -154,6 +154,7 @@ namespace CadHost
                     case "NETLOAD": NetLoad(rest); return;
                     case "OPEN": Open(rest); return;
                     case "QSAVE": SaveActive(); return;
+                    case "CLOSE": AcApp.DocumentManager.MdiActiveDocument?.CloseAndDiscard(); return;
                     case "QUIT": case "EXIT": quit = true; return;
                 }
                 MethodInfo m = FindCommand(name);
@@ -190,7 +191,7 @@ namespace CadHost
                 string l = raw.Trim();
                 bool known = l.StartsWith("(")
                     ? lispFunctions.Keys.Concat(new[] { "load" }).Any(k => l.StartsWith("(" + k + " ", StringComparison.OrdinalIgnoreCase) || l.Equals("(" + k + ")", StringComparison.OrdinalIgnoreCase))
-                    : l != "" && FindCommand(l.Split(' ')[0]) != null;
+                    : l != "" && (FindCommand(l.Split(' ')[0]) != null || l.Equals("CLOSE", StringComparison.OrdinalIgnoreCase));
                 if (known) Execute(l);
             }
             Say("Loaded " + Path.GetFileName(path));
