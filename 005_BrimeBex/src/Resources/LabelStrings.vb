@@ -38,7 +38,7 @@ Public Module LabelStrings
     ' by AutoCAD_SheetSet.SheetSet for its nodes).
     Public ReadOnly Property SheetImageKey As String = "Sheet"
     Public ReadOnly Property SheetSubsetImageKey As String = "SubSet"
-    ' AGREE with the field-name constants _tbName, TitleBlockNameSeparator/DebugSign and
+    ' AGREE with the field-name constants _tbName, DebugSign (found in TitleBlockNameSeparator) and
     ' LayoutTagOpening/LayoutTagClosing (one character each).
     Public ReadOnly Property TitleBlockDesc As String = "TITLEBLOCK"
     Public ReadOnly Property LayoutNameSeparator As String = "|"
