@@ -6,7 +6,7 @@
 //   DRAWING||pstylemode=1|ctab=L1            header: pstylemode 1 = colour-dependent (.ctb), 0 = named (.stb) styles; current layout
 //   LAYER|<name>                             a layer (layer "0" always exists)
 //   BLOCK|<name>|tags=TAG1,TAG2|xref=<path>  block definition with attribute tags (xref= makes it an external reference)
-//   PAGESETUP|<name>|model=0|<plot keys>     named page setup (model=1: for model space)
+//   PAGESETUP|<name>|model=0|handle=2B|<plot keys>   named page setup (model=1: for model space)
 //   LAYOUT|<name>|tab=1|handle=2A|setup=<page setup name>|<plot keys>   layout tab; "Model" is model space (tab 0)
 //   INSERT|<handle>|layout=<layout>|block=<name>|layer=0|extents=x1,y1,x2,y2|@TAG=value ...   block insert with attribute values
 //   SHEETSET|<path of the .dst file>         named-object dictionary entry AcSheetSetData / ShSetFileName
