@@ -268,6 +268,19 @@ Public Class PublishWindowOptionsTests
         Assert.Equal(Resources.LabelStrings.NoDocumentToolTip, frm.ToolTip.GetToolTip(frm.PlotStampCheckBox))
     End Sub
 
+    ' Jobs 2 and 20: with no drawing open the window opens fully set up, its plot stamp disabled.
+    <Fact>
+    Public Sub WindowOpensWithNoDrawingOpenItsListsFilledAndThePlotStampDisabled()
+        Dim messages As New List(Of String)
+        OpenWindow(messages)
+
+        For Each combo As ComboBox In {frm.PlottersComboBox, frm.PaperSizeComboBox, frm.PlotStyleComboBox}
+            Assert.NotEmpty(combo.Items)
+        Next
+        Assert.False(frm.CmdPlotStamp.Enabled)
+        Assert.Empty(messages)
+    End Sub
+
     ' The output folder choices agree between SetFolderPath and GetSelectedFolder.
     <Fact>
     Public Sub SetFolderPathAndGetSelectedFolderRoundTrip()

@@ -97,7 +97,8 @@ Partial Public Class frmDSTPublish
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub LoadSheetSetFromDatabase()
-        Dim sheetSetFilePath As String = AutoCAD_Select.Commons.GetAssociatedSheetSetPath(Commons1.ThisDatabase(), Nothing)
+        ' With no current drawing there is no associated sheet set.
+        Dim sheetSetFilePath As String = If(Commons1.ThisDatabase() Is Nothing, Resources.LabelStrings.DefaultText(), AutoCAD_Select.Commons.GetAssociatedSheetSetPath(Commons1.ThisDatabase(), Nothing))
 
         ' Nothing happens when the current drawing has no associated sheet set. A path that no
         ' longer exists is reported together with the path.
