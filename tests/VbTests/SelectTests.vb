@@ -48,28 +48,60 @@ Public Class SelectTests
                                      New TypedValue(LispDataType.Text, ""), New TypedValue(LispDataType.T_atom),
                                      New TypedValue(LispDataType.Nil), New TypedValue(LispDataType.Nil),
                                      New TypedValue(LispDataType.Nil), New TypedValue(LispDataType.Nil), New TypedValue(LispDataType.Nil))
-        Dim shown As String = Nothing, filtered As String = Nothing, failure As System.Exception = Nothing
+        Dim shown As String = Nothing, filtered As String = Nothing
+
+        Dim res As ResultBuffer = Picking(args,
+            Sub(dia, tree)
+                shown = TreeText(tree.Nodes)
+                ' The wildcard box commits through its filter, as Enter does.
+                Dim combo As Object = Member(dia, "ComboWildcard")
+                combo.Text = "l*"
+                filtered = TreeText(tree.Nodes)
+                FindNode(tree.Nodes, "A-101").Checked = True
+                FindNode(tree.Nodes, "L3").Checked = True
+            End Sub)
+
+        Assert.Equal("select(Arch(A-101(L1,L2),A-102(L3)),Struct(S-101(S1,S2)))", shown)
+        Assert.Equal("select(Arch(A-101(L1,L2),A-102(L3)),Struct(S-101))", filtered)
+        Assert.Equal({"(", IO.Path.Combine(folder, "Arch", "A-101.dwg"), "(", "L1", "L2", ")",
+                      IO.Path.Combine(folder, "Arch", "A-102.dwg"), "(", "L3", ")", ")"}, LispText(res))
+    End Sub
+
+    <Fact>
+    Public Sub SelectDrawingObjectsInSingleSelectModeReturnsTheSelectedLayout()
+        AcApp.DocumentManager.Open(DataPath("select/Arch/A-101.dwg"), False)
+        Dim folder As String = DataPath("select")
+        ' (folder "LAYOUT" "*" nil): no checkboxes; the selected layout is the answer.
+        Dim args As New ResultBuffer(New TypedValue(LispDataType.Text, folder), New TypedValue(LispDataType.Text, "LAYOUT"),
+                                     New TypedValue(LispDataType.Text, "*"), New TypedValue(LispDataType.Nil))
+
+        ' As a user does: A-101 is expanded (its layouts are listed then) and L2 selected.
+        Dim res As ResultBuffer = Picking(args,
+            Sub(dia, tree)
+                FindNode(tree.Nodes, "A-101").Expand()
+                tree.SelectedNode = FindNode(tree.Nodes, "L2")
+            End Sub)
+
+        Assert.Equal({"(", IO.Path.Combine(folder, "Arch", "A-101.dwg"), "(", "L2", ")", ")"}, LispText(res))
+    End Sub
+
+    ' Calls the lisp function; its dialog is modal, so it is driven from a timer ticking inside its
+    ' message loop: once Shown has filled the tree, step acts on it, and at the next tick OK is pressed.
+    Private Shared Function Picking(ByVal args As ResultBuffer, ByVal [step] As Action(Of Form, TreeView)) As ResultBuffer
+        Dim failure As System.Exception = Nothing
         Dim ticks As Integer = 0
         Dim timer As New Timer With {.Interval = 300}
-        ' The dialog is modal, so it is driven from a timer ticking inside its message loop.
         AddHandler timer.Tick,
             Sub()
-                Dim dia As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "frmSelectDrawingObject")
+                Dim dia As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "frmSelectDrawingObject" AndAlso f.Visible)
                 If dia Is Nothing Then Exit Sub
                 Dim tree As TreeView = dia.Controls.Find("tvLayouts", True)(0)
-                ' Counting starts once Shown has filled the tree.
                 If tree.Nodes.Count = 0 Then Exit Sub
                 ticks += 1
                 Try
                     If ticks = 1 Then
-                        shown = TreeText(tree.Nodes)
-                        ' The wildcard box commits through its filter, as Enter does.
-                        Dim combo As Object = Member(dia, "ComboWildcard")
-                        combo.Text = "l*"
-                        filtered = TreeText(tree.Nodes)
-                        FindNode(tree.Nodes, "A-101").Checked = True
-                        FindNode(tree.Nodes, "L3").Checked = True
-                    ElseIf ticks = 3 Then
+                        [step](dia, tree)
+                    Else
                         CType(dia.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                     End If
                 Catch ex As System.Exception
@@ -80,14 +112,14 @@ Public Class SelectTests
         timer.Start()
         Dim res As ResultBuffer = Commons.SelectObject(args)
         timer.Stop()
-
         If failure IsNot Nothing Then Throw New System.Exception("Dialog step failed", failure)
-        Assert.Equal("select(Arch(A-101(L1,L2),A-102(L3)),Struct(S-101(S1,S2)))", shown)
-        Assert.Equal("select(Arch(A-101(L1,L2),A-102(L3)),Struct(S-101))", filtered)
-        Dim parts As String() = res.AsArray().Select(Function(v) If(v.TypeCode = LispDataType.ListBegin, "(", If(v.TypeCode = LispDataType.ListEnd, ")", CStr(v.Value)))).ToArray()
-        Assert.Equal({"(", IO.Path.Combine(folder, "Arch", "A-101.dwg"), "(", "L1", "L2", ")",
-                      IO.Path.Combine(folder, "Arch", "A-102.dwg"), "(", "L3", ")", ")"}, parts)
-    End Sub
+        Return res
+    End Function
+
+    ' The result as text: "(" and ")" for the list marks, the values in between.
+    Private Shared Function LispText(ByVal res As ResultBuffer) As String()
+        Return res.AsArray().Select(Function(v) If(v.TypeCode = LispDataType.ListBegin, "(", If(v.TypeCode = LispDataType.ListEnd, ")", CStr(v.Value)))).ToArray()
+    End Function
 
     ' "name(child,child)" for every node, in tree order.
     Private Shared Function TreeText(ByVal nodes As TreeNodeCollection) As String

@@ -5,6 +5,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
@@ -21,7 +22,23 @@ namespace Autodesk.AutoCAD.ApplicationServices
         /// <summary>The host's automation object: a plain object whose Path is the host program's folder.</summary>
         public static object AcadApplication { get; } = new HostApplicationObject();
 
-        public static DialogResult ShowModalDialog(Form form) => form.ShowDialog();
+        /// <summary>Runs the dialog's modal loop here, with the other windows disabled, and leaves the form
+        /// only hidden when it ends, as the CAD system does: its controls keep their state until the caller is
+        /// done with it. (Under Mono, ShowDialog destroys the form's handles when it returns, and a tree view
+        /// then reports no selected node.) A form that is not hidden but closed ends as Cancel.</summary>
+        public static DialogResult ShowModalDialog(Form form)
+        {
+            Form[] others = System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f != form && f.Enabled).ToArray();
+            foreach (Form f in others) f.Enabled = false;
+            try
+            {
+                form.DialogResult = DialogResult.None;
+                form.Show();
+                while (form.Visible) { System.Windows.Forms.Application.DoEvents(); System.Threading.Thread.Sleep(10); }
+            }
+            finally { foreach (Form f in others) f.Enabled = true; }
+            return form.DialogResult == DialogResult.None ? DialogResult.Cancel : form.DialogResult;
+        }
         /// <summary>Shows the form; it runs in the host program's message loop.</summary>
         public static void ShowModelessDialog(Form form) { form.Show(); }
     }
