@@ -237,6 +237,20 @@ Public Class PublishWindowOptionsTests
         Assert.Empty(messages)
     End Sub
 
+    ' Jobs 10 and 18: the new project that each opening of the window starts keeps the browsed list.
+    <Fact>
+    Public Sub ADrawingBrowsedForPageSetupsIsListedInTheNextWindow()
+        Dim messages As New List(Of String)
+        OpenWindow(messages, "B.dwg")
+        Answering({Dwg("A.dwg")}, messages, Sub() frm.BrowsePageSetupsButton.PerformClick())
+        frm.AbortButton.PerformClick()
+
+        OpenWindow(messages)
+
+        Assert.Contains(Dwg("A.dwg"), Items(frm.DwgForPageSetupComboBox))
+        Assert.Empty(messages)
+    End Sub
+
     ' Job 19.
     <Fact>
     Public Sub ActivateButtonStaysVisibleWhenTheLicenceRefuses()

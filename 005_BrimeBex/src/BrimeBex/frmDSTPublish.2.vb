@@ -221,11 +221,13 @@ Partial Public Class frmDSTPublish
             ' goes right after it.
             DwgForPageSetupComboBox.Items.Insert(1, drawingPath)
             DwgForPageSetupComboBox.Text = drawingPath
+            ' Only a changed list is saved: choosing the current drawing, as a new project does
+            ' before the saved list is read, leaves the setting alone.
+            SavePageSetupPaths()
+            My.Settings.Save()
         End If
         _isPublishing = False
         LoadSelectedDatabase()
-        SavePageSetupPaths()
-        My.Settings.Save()
     End Sub
 
     'select a folder or create a folder
