@@ -169,9 +169,11 @@ Public Class PublishWindowOptionsTests
         frm.BtnNew.PerformClick()
         Assert.Equal(0, frm.DstTreeView.Nodes.Count)
         Assert.False(frm.MergePdfCheckBox.Checked)
+        Assert.False(frm.PublishButton.Enabled)
 
         Answering({project}, messages, Sub() frm.BtnOpen.PerformClick())
         Assert.True(FindNode(frm.DstTreeView.Nodes, "L3").Checked)
+        Assert.Equal("Publish 1 sheet(s) in 1 drawing(s)", frm.PublishButton.Text)
         Assert.True(frm.MergePdfCheckBox.Checked)
         Assert.EndsWith(project, frm.Text)
 

@@ -705,6 +705,8 @@ Partial Public Class frmDSTPublish
             _isPublishing = True
             TreeviewAcadSelect.Clear()
             TreeviewAcadSelect.FromString(.treeviewFileList, Resources.LabelStrings.EmptyValue)
+            ' The publish button counts the restored checks (no check events come from an empty list).
+            UpdateSelectionSummary()
             OnDrawingsLoaded()
             ' The flag is cleared only after the tree has been rebuilt. A later page setup change
             ' then reloads normally.
