@@ -68,6 +68,20 @@ Public Class SelectTests
     End Sub
 
     <Fact>
+    Public Sub SelectDrawingObjectsOpensTheDrawingsOfACheckedFolderWhileTheDialogIsShown()
+        AcApp.DocumentManager.Open(DataPath("select/Arch/A-101.dwg"), False)
+        Dim folder As String = DataPath("select")
+        ' (folder "LAYOUT" "L*"): checkboxes, drawings opened only when checked (on Idle).
+        Dim args As New ResultBuffer(New TypedValue(LispDataType.Text, folder), New TypedValue(LispDataType.Text, "LAYOUT"),
+                                     New TypedValue(LispDataType.Text, "L*"))
+
+        Dim res As ResultBuffer = Picking(args, Sub(dia, tree) FindNode(tree.Nodes, "Arch").Checked = True)
+
+        Assert.Equal({"(", IO.Path.Combine(folder, "Arch", "A-101.dwg"), "(", "L1", "L2", ")",
+                      IO.Path.Combine(folder, "Arch", "A-102.dwg"), "(", "L3", ")", ")"}, LispText(res))
+    End Sub
+
+    <Fact>
     Public Sub SelectDrawingObjectsInSingleSelectModeReturnsTheSelectedLayout()
         AcApp.DocumentManager.Open(DataPath("select/Arch/A-101.dwg"), False)
         Dim folder As String = DataPath("select")

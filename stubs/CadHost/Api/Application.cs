@@ -25,7 +25,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
         /// <summary>Runs the dialog's modal loop here, with the other windows disabled, and leaves the form
         /// only hidden when it ends, as the CAD system does: its controls keep their state until the caller is
         /// done with it. (Under Mono, ShowDialog destroys the form's handles when it returns, and a tree view
-        /// then reports no selected node.) A form that is not hidden but closed ends as Cancel.</summary>
+        /// then reports no selected node.) As a modal loop does, it raises Application.Idle whenever its queue
+        /// is empty (under Mono, DoEvents does not), so work put off until Idle runs while the dialog is shown.
+        /// A form that is not hidden but closed ends as Cancel.</summary>
         public static DialogResult ShowModalDialog(Form form)
         {
             Form[] others = System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f != form && f.Enabled).ToArray();
@@ -34,7 +36,12 @@ namespace Autodesk.AutoCAD.ApplicationServices
             {
                 form.DialogResult = DialogResult.None;
                 form.Show();
-                while (form.Visible) { System.Windows.Forms.Application.DoEvents(); System.Threading.Thread.Sleep(10); }
+                while (form.Visible)
+                {
+                    System.Windows.Forms.Application.DoEvents();
+                    System.Windows.Forms.Application.RaiseIdle(EventArgs.Empty);
+                    System.Threading.Thread.Sleep(10);
+                }
             }
             finally { foreach (Form f in others) f.Enabled = true; }
             return form.DialogResult == DialogResult.None ? DialogResult.Cancel : form.DialogResult;
