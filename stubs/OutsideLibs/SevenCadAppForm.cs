@@ -242,12 +242,14 @@ namespace _7cadAppForm
             LoadDocumentToEditor(doc);
         }
 
-        /// <summary>Asks for a file, opens it and shows it in the editor.</summary>
+        /// <summary>Asks for a file, opens it and shows it in the editor. The documents open before are
+        /// closed only once the file has been read: a file that cannot be read leaves them as they were.</summary>
         public void ClickOpen()
         {
             var path = mDocument0s.AskOpenPath();
             if (path == null) return;
-            if (!CloseAll()) return;
+            var before = ActiveDocument;
+            var others = mDocument0s.Documents.ToList();
             T doc;
             try
             {
@@ -257,6 +259,10 @@ namespace _7cadAppForm
             {
                 ShowError("The file could not be opened: " + path + Environment.NewLine + ex.Message);
                 return;
+            }
+            foreach (var old in others)
+            {
+                if (!CloseOne(old)) { mDocument0s.Close(doc); ActiveDocument = before; return; }
             }
             LoadDocumentToEditor(doc);
         }
