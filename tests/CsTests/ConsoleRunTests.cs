@@ -119,5 +119,12 @@ namespace CsTests
                 new object[] { s.ID, s.layoutname, s.titleblockhandle, s.outputfilename, s.subfolders, s.pdfDestination });
             Assert.True(Directory.Exists(clsRun2Core.GetAppFolderPath()));
         }
+
+        [Fact]
+        public void SharedLibraryResolverLetsAShortNameThatIsFoundNowhereFailAsNotFound()
+        {
+            LoadSharedDlls.Patch(AppDomain.CurrentDomain, typeof(clsRun2Core).Assembly);
+            Assert.Throws<FileNotFoundException>(() => System.Reflection.Assembly.Load("NoSuchSharedLibrary"));
+        }
     }
 }

@@ -102,9 +102,9 @@ private static bool isAttached;
 
             // Find the particular assembly
             Assembly result;
-            // args.Name must contain the separator string. If IndexOf returns -1, Substring throws
-            // inside the resolve handler.
-            String DLLName = args.Name.Substring(0, args.Name.IndexOf(StringTable.StringAt39()));
+            // A name requested without the separator string (a short name) is taken whole.
+            int separatorIndex = args.Name.IndexOf(StringTable.StringAt39());
+            String DLLName = separatorIndex < 0 ? args.Name : args.Name.Substring(0, separatorIndex);
 
             // Localized string dll files:
             if (DLLName.EndsWith(StringTable.StringAt40()))
