@@ -76,7 +76,7 @@ namespace BrimeBex
 
         public static bool PlotIsInProcess()
         {
-            return (PlotFactory.ProcessPlotState == ProcessPlotState.NotPlotting);
+            return (PlotFactory.ProcessPlotState != ProcessPlotState.NotPlotting);
         }
 
         /// <summary>
@@ -865,6 +865,7 @@ namespace BrimeBex
                 if (!Directory.Exists(opatyh))
                 {
                     PlotResultsColl.Add("Folder doesn't exist: " + opatyh);
+                    pi.Dispose();
                     return false;
 
                 }
@@ -877,6 +878,7 @@ namespace BrimeBex
                 if (Plot.FileIsNotForWrite(outputfilePath))
                 {
                     PlotResultsColl.Add("Output file is not accessible.");
+                    pi.Dispose();
                     return false;
                 }
             }
@@ -890,6 +892,7 @@ namespace BrimeBex
             {
                 PlotResultsColl.Add("Failed");
                 PlotResultsColl.Add("Waiting exceeds 5 mins.");
+                pi.Dispose();
                 return false;
             }
 
@@ -900,8 +903,9 @@ namespace BrimeBex
                 {
                     if (hidden)
                     {
-                        // The hidden path runs the same page sequence without a progress dialog,
-                        // and any failure while generating is swallowed.
+                        // The hidden path runs the same page sequence without a progress dialog.
+                        // A failure while generating is recorded as on the other path, and the
+                        // page and document are still closed.
                         pe.BeginPlot(null, null);
                         pe.BeginDocument(pi, HostApplicationServices.WorkingDatabase.Filename, null, copies, plottofile, outputfilePath);
                         PlotPageInfo ppi = new PlotPageInfo();
@@ -913,9 +917,14 @@ namespace BrimeBex
                             pe.EndPage(null);
                             pe.EndDocument(null);
                         }
-                        catch
+                        catch (Exception ex)
                         {
-
+                            PlotResultsColl.Add("Plot failed: " + ex.Message + ". If plot to file, please check the file path.");
+                            try { pe.EndPage(null); } catch (Exception) { }
+                            try { pe.EndDocument(null); } catch (Exception) { }
+                            pe.EndPlot(null);
+                            pi.Dispose();
+                            return false;
                         }
                         
 
@@ -1006,6 +1015,7 @@ namespace BrimeBex
                             }
                             if (hasFailure)
                             {
+                                pi.Dispose();
                                 return false;
                             }
 

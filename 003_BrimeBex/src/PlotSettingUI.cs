@@ -55,6 +55,7 @@ namespace BrimeBex
 
         public bool drop_pc3_in_plottername;
         public bool drop_ctb_in_stylename;
+        bool stbloaded;
 
         public bool PageSetupForModel = true;
         public bool PageSetupForLayout = true;
@@ -121,19 +122,20 @@ namespace BrimeBex
             }
         }
         /// <summary>
-        /// Rebuilds the style list with either STB (true) or CTB (false) names. Item 1 is the first
-        /// real style after the top value, so its extension tells which kind is already loaded.
+        /// Rebuilds the style list with either STB (true) or CTB (false) names. The kind last
+        /// loaded is kept, as the names may have had their extension dropped.
         /// With fewer than two items the list is always rebuilt.
         /// </summary>
         public void SetSTB_CTB(bool stbflag)
         {
-            if((cbCtbs.Items.Count>=2)&&(cbCtbs.Items[1].ToString().ToLower().EndsWith(".stb")==stbflag))
+            if((cbCtbs.Items.Count>=2)&&(stbloaded==stbflag))
             {
                 return; // os não mudou
             }
 
 
             String[] stylenames = Plot.GetPlotStyleNames(stbflag);
+            stbloaded = stbflag;
             cbCtbs.Items.Clear();
             AddCtbTopValue();
             foreach (string s in stylenames)
@@ -184,8 +186,6 @@ namespace BrimeBex
                 DocumentLock DocumentLock = null;
                 if(LockingDocument!=null)
                 {
-                    // The lock is only disposed on the failure path; the success path returns with
-                    // it still held.
                     DocumentLock=LockingDocument.LockDocument();
                 }
                 try
@@ -200,6 +200,10 @@ namespace BrimeBex
                     }
                     MessageBox.Show("Error loading pagesetups from database: " +Exception.Message);
                     return false;
+                }
+                if (LockingDocument != null)
+                {
+                    DocumentLock.Dispose();
                 }
             }
             return true;
@@ -405,6 +409,7 @@ namespace BrimeBex
                     message.Text = message.Text + "Paper size: " + papersize + Environment.NewLine;
                 }
 
+                }
                 // The full style name is tried first, then the name cut at the first dot, so the
                 // match works whether or not extensions were dropped.
                 SelectValueAtCombo(cbCtbs, ps.CurrentStyleSheet);
@@ -414,7 +419,6 @@ namespace BrimeBex
                     ctbfixed = ctbfixed.Substring(0, ctbfixed.IndexOf("."));
                 }
                 SelectValueAtCombo(cbCtbs, ctbfixed);
-                }
 
                 message.Text = message.Text + "Plot Style: " + ps.CurrentStyleSheet;
             }
@@ -484,6 +488,10 @@ namespace BrimeBex
                     {
                         PlotSettings ips = null;
                         string olddevicename = cbPlotters.Items[lastPlotterSelectedIndex] as string;
+                        if (drop_pc3_in_plottername && !plotternames.Contains(olddevicename))
+                        {
+                            olddevicename = olddevicename + ".pc3";
+                        }
                         PlotSettingsValidator psv = PlotSettingsValidator.Current;
                         string nsimilar = "";
                         try
@@ -492,7 +500,7 @@ namespace BrimeBex
                             keptpapername = Plot.GetPapersizeMediaName(keptpapername, ips);
 
                             psv.SetCanonicalMediaName(ips, keptpapername);
-                            nsimilar = Plot.FindSimilarPapersizes(ips, cbPlotters.SelectedItem as string);
+                            nsimilar = Plot.FindSimilarPapersizes(ips, plottername);
                         }
                         catch
                         {   
@@ -503,7 +511,7 @@ namespace BrimeBex
                             if (nsimilar != "")
                             {
                                 PlotSettings fopew = Plot.NewPlotSettings(false, null, null);
-                                psv.SetPlotConfigurationName(fopew, cbPlotters.SelectedItem as string, null);
+                                psv.SetPlotConfigurationName(fopew, plottername, null);
                                 nsimilar = Plot.GetPapersizeLocale(nsimilar, fopew);
                                 SelectValueAtCombo(cbPaperSizes, nsimilar);
                             }
@@ -568,9 +576,14 @@ namespace BrimeBex
                 if (cbPlotters.SelectedIndex > 0)
                 {
                     oriplotter = cbPlotters.SelectedItem.ToString();
+                    // Combo entries may have had ".pc3" dropped, so the suffix is added back.
+                    if (drop_pc3_in_plottername && !plotternames.Contains(oriplotter))
+                    {
+                        oriplotter = oriplotter + ".pc3";
+                    }
                     // When only the plotter is overridden, the closest media on the new device is
                     // passed along with it so the original paper survives the device change.
-                    if (cbPaperSizes.SelectedIndex == 0)
+                    if (cbPaperSizes.SelectedIndex <= 0)
                     {
                         oripagename = Plot.FindSimilarPapersizes(ps, oriplotter);
                         psv.SetPlotConfigurationName(ps, oriplotter, oripagename);
@@ -583,9 +596,15 @@ namespace BrimeBex
                 }
                 if (cbCtbs.SelectedIndex > 0)
                 {
-                    psv.SetCurrentStyleSheet(ps, cbCtbs.SelectedItem.ToString());
+                    string style = cbCtbs.SelectedItem.ToString();
+                    // A name shown without its extension is matched back to the full style name.
+                    if (drop_ctb_in_stylename)
+                    {
+                        style = Array.Find(Plot.GetPlotStyleNames(stbloaded), x => x == style || x.StartsWith(style + ".")) ?? style;
+                    }
+                    psv.SetCurrentStyleSheet(ps, style);
                 }
-                if (cbPaperSizes.SelectedIndex != 0)
+                if (cbPaperSizes.SelectedIndex > 0)
                 {
                     oripagename = cbPaperSizes.SelectedItem.ToString();
                     oripagename = Plot.GetPapersizeMediaName(oripagename, ps);

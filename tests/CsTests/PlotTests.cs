@@ -77,5 +77,21 @@ namespace CsTests
             }
             File.Delete(output);
         }
+
+        [Fact]
+        public void HiddenPlotWhoseGraphicsFailIsReportedAsFailedAndLeavesNoPlotRunning()
+        {
+            Open("A.dwg");
+            LayoutManager.Current.CurrentLayout = "L1";
+            PlotSettings ps = Plot.GetPlotSettings(Commons1.ThisDatabase()).Single(p => p.PlotSettingsName == "(L1)");
+            PlotSettingsValidator.Current.SetPlotConfigurationName(ps, "None", "A3");
+            var results = new System.Collections.Generic.List<string>();
+            string output = "";
+            using (Transaction tr = Commons1.NewTrans())
+                Assert.False(Plot.RunPlot(ps, ref output, tr, results, hidden: true));
+            Assert.Contains(results, r => r.StartsWith("Plot failed: No plot device selected."));
+            Assert.DoesNotContain("Success.", results);
+            Assert.False(Plot.PlotIsInProcess());
+        }
     }
 }
