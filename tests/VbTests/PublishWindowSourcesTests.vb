@@ -70,17 +70,22 @@ Public Class PublishWindowSourcesTests
         Assert.True(frm.OpenContextMenu.Visible)
         frm.OpenContextMenu.Close()
 
+        ' A publish list that cannot be read (a path with a NUL in it) gets a message.
+        Dim broken As String = Path.Combine(temp, "Broken.dsd")
+        File.WriteAllText(broken, "[DWF6Sheet:X]" & vbLf & "DWG=A" & ChrW(0) & ".dwg" & vbLf)
         Dim messages As New List(Of String)
-        Answering({DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"), DataPath("select/Struct"), DataPath("sheetset/Sample.dsd"), DataPath("sheetset/Sample.dst")}, messages,
+        Answering({DataPath("sheetset/Sample.dst"), DataPath("drawings/A.dwg"), DataPath("select/Struct"), DataPath("sheetset/Sample.dsd"), DataPath("sheetset/Sample.dst"), broken}, messages,
             Sub()
                 For Each item As ToolStripMenuItem In {frm.AddSheetSetMenuItem, frm.AddDwgsMenuItem, frm.AddFolderMenuItem, frm.AddDsdMenuItem,
-                                                       frm.AddCurrentMenuItem, frm.AddAllCurrentDwgsMenuItem, frm.AddSheetSetMenuItem}
+                                                       frm.AddCurrentMenuItem, frm.AddAllCurrentDwgsMenuItem, frm.AddSheetSetMenuItem, frm.AddDsdMenuItem}
                     item.PerformClick()
                 Next
             End Sub)
 
         Assert.Equal({"Sample Project", "A", "Struct", "Sample", "B", "A-102"}, Roots())
-        Assert.Equal({"SheetSet exists in TreeView"}, messages)
+        Assert.Equal(2, messages.Count)
+        Assert.Equal("SheetSet exists in TreeView", messages(0))
+        Assert.StartsWith("Unhandled error: ", messages(1))
     End Sub
 
     <Fact>

@@ -132,6 +132,7 @@ Friend Class DrawingSelectForm
             Me.LayoutTree.Nodes.Clear()
             FolderLabel.Text = "Folder (not found)"
             Me.CurrentDrawingFolder = Nothing
+            If Not Me.CurrentTreeLayers Is Nothing Then Me.CurrentTreeLayers.Dispose()
             Me.CurrentTreeLayers = Nothing
         End If
     End Sub

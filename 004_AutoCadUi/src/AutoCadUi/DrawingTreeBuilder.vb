@@ -103,6 +103,7 @@ Friend Class DrawingTreeBuilder
 
         AddHandler mDrawing.WildCardChanged, AddressOf OnWildCardChanged
         AddHandler mDrawing.OpenDrawingsDone, AddressOf OnOpenDrawingsDone
+        If clearNodes Then treeView.Nodes.Clear()
         AddImages()
 
         Dim imageKey = "Drawing"
@@ -121,6 +122,7 @@ Friend Class DrawingTreeBuilder
             emptyNode.SelectedImageKey = "None"
         End If
         AddHandler treeView.BeforeExpand, AddressOf Tree_BeforeExpand
+        AddHandler treeView.AfterCheck, AddressOf Tree_AfterCheck
         If expand Then
             mRootNode.Expand()
         Else

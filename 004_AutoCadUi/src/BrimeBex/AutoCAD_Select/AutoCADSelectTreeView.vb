@@ -58,7 +58,11 @@ Namespace BrimeBex.AutoCAD_Select
                ' Dropping a folder always adds it with its subfolders. This value stays in
                ' selectOpts for later calls.
                selectOpts.NoSubFolder = False
-               ShowFolder(fPath, msg)
+               Try
+                  ShowFolder(fPath, msg)
+               Catch ex1 As System.Exception
+                  msg = "Unhandled error: " & ex1.Message
+               End Try
             Else
                MessageBoxX.mProgBar.ProgressDescription = "Add File: " & fPath
                Dim ex As String = IO.Path.GetExtension(fPath).ToUpper
@@ -73,9 +77,9 @@ Namespace BrimeBex.AutoCAD_Select
                Catch ex1 As System.Exception
                   msg = "Unhandled error: " & ex1.Message
                End Try
-               If msg <> "" Then
-                  MessageBoxX.Show(msg)
-               End If
+            End If
+            If msg <> "" Then
+               MessageBoxX.Show(msg)
             End If
             MessageBoxX.NextStepForward(1)
             If MessageBoxX.mProgBar.CancelClicked Then
@@ -307,14 +311,14 @@ Namespace BrimeBex.AutoCAD_Select
                For Each dwg In mDwgFiles
                   Dim path As String = IO.Path.GetDirectoryName(dwg.Path).ToLower
                   ' For example, fpath "c:\p" matches "c:\p" and "c:\p\sub", but not "c:\p2".
-                  If (path = fpath) Or (path Like fpath & IO.Path.DirectorySeparatorChar & "*") Then
+                  If (path = fpath) Or path.StartsWith(fpath & IO.Path.DirectorySeparatorChar) Then
                      msg = ("Folder has drawing already exists in TreeView")
                      Return False
                   End If
                Next
                For Each dwg In mDwgFolds
                   Dim path As String = dwg.Path.ToLower
-                  If path Like fpath & IO.Path.DirectorySeparatorChar & "*" Then
+                  If path.StartsWith(fpath & IO.Path.DirectorySeparatorChar) Then
                      msg = ("Folder has subfolder already exists in TreeView: " & dwg.Path)
                      Return False
                   End If
@@ -441,7 +445,7 @@ Namespace BrimeBex.AutoCAD_Select
             End If
          Next
          ' This method catches no exceptions. Errors from reading the file reach the caller. The
-         ' drag-and-drop handler catches them.
+         ' drag-and-drop handler and BrowseDsdSet catch them.
          Dim newDsdSet As New AutoCAD_SheetSet.dsdSet(dsdPath)
          AutoCAD_SheetSet.dsdSet.ShowOnTreeView(newDsdSet, mTrView, False, , Expand)
          mDsdSets.Add(newDsdSet)
@@ -530,7 +534,11 @@ OverwrittenConfirmation:
                Dim count As Integer = 0
                pBar.Show()
                For Each path In dsds
-                  ShowDsdSet(path, msg)
+                  Try
+                     ShowDsdSet(path, msg)
+                  Catch ex As System.Exception
+                     MessageBoxX.Show("Unhandled error: " & ex.Message)
+                  End Try
                   count += 1
                   pBar.Running("DSD File: " & IO.Path.GetFileName(path), count / dsds.Length * 100)
                   If pBar.CancelClicked Then GoTo OverwrittenConfirmation
@@ -745,10 +753,13 @@ OverwrittenConfirmation:
          mDwgFolds.Clear()
          mDsdSets.Clear()
          mSheetSets.Clear()
+         For Each bd In mBuilders
+            bd.Dispose()
+         Next
          mBuilders.Clear()
          mFileOutList.Clear()
       End Sub
-      Public Sub FromString(ByVal text As String, Optional ByVal errMsg As String = "")
+      Public Sub FromString(ByVal text As String, Optional ByRef errMsg As String = "")
          If text = "" Then Exit Sub
          Dim ProgBar As New Toolbox.ProgressionBarX(TreeView.FindForm)
          Dim lnCount As Integer = 0

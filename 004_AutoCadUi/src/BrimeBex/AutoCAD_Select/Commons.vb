@@ -105,9 +105,11 @@ Public Class Commons
         If Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(dia) = DialogResult.OK Then
             Dim selected As List(Of Object) = dia.GetSelection
             dia.Close()
+            dia.Dispose()
             Return selected
         End If
 
+        dia.Dispose()
         Return Nothing
     End Function
 

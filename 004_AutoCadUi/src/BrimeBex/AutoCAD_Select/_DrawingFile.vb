@@ -280,9 +280,9 @@ Public Class DrawingFile
                         ' always ends before the database is disposed.
                         _trans.Commit()
                         _trans.Dispose()
+                        ' The database is disposed only when no Document was returned with it.
+                        If _Doc Is Nothing Then _Db.Dispose()
                     End Try
-                    ' The database is disposed only when no Document was returned with it.
-                    If _Doc Is Nothing Then _Db.Dispose()
                 Catch ex As Exception
                     _DwgError = ex.Message
                 End Try
