@@ -70,6 +70,15 @@ Public Class AddInTests
 
         Assert.Equal("Batch Publish", caption)
         Assert.Equal("This version of the CAD program is not supported.", text)
+
+        ' The version (24.1) is read the same where the decimal separator is a comma.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(BrimeBex.md_Commands.ValidCadVersion(25))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>

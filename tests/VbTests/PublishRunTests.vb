@@ -116,6 +116,49 @@ Public Class PublishRunTests
     End Sub
 
     <Fact>
+    Public Sub AMergedFileThatCannotBeSavedKeepsThePlottedFilesAndIsLoggedAsAnError()
+        PrepareWindow({Path.Combine(temp, "A.dwg")}, {"A"})
+        frm.MergePdfCheckBox.Checked = True
+        frm.OpAllInOne.Checked = True
+        frm.TxAllInOneFileName.Text = "All"
+        ' A folder stands where the merged file goes.
+        Directory.CreateDirectory(Path.Combine(outDir, "All.pdf"))
+
+        frm.PublishButton.PerformClick()
+
+        Assert.Equal({"A - L1.pdf", "A - L2.pdf"}, Directory.GetFiles(outDir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+        Assert.Equal("Errors!", Log().Items.Last().Status)
+    End Sub
+
+    <Fact>
+    Public Sub ADrawingThatCannotBeOpenedIsLoggedAndTheCurrentDrawingIsNeitherPlottedNorClosed()
+        PrepareWindow({Path.Combine(temp, "A.dwg")}, {"A"})
+        File.Delete(Path.Combine(temp, "A.dwg"))
+
+        frm.PublishButton.PerformClick()
+
+        Assert.Empty(Directory.GetFiles(outDir))
+        Assert.Equal({"Drawings|", "A.dwg|1 error(s)"}, Log().Items.Select(Function(i) i.Name & "|" & i.Status).ToArray())
+        Assert.Equal({Path.Combine(temp, "B.dwg")}, AcApp.DocumentManager.Cast(Of Autodesk.AutoCAD.ApplicationServices.Document)().Select(Function(d) d.Name).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub BackgroundJobOfAPublishListMergedBySheetSetSendsEachSheetToTheListsPdf()
+        PrepareWindow({Path.Combine(temp, "sheetset", "Sample.dsd")}, {"Sample"})
+        frm.MergePdfCheckBox.Checked = True
+        frm.OpCustom.Checked = True
+        frm.OpSheetsInShSet.Checked = True
+        frm.CaptureState(GetType(frmDSTPublish).GetField("_documentContext", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing).ActiveDocument)
+        Dim args As Object() = {Nothing}
+
+        CallPrivate(frm, "BuildPlotRequests", args)
+
+        Dim sheets = CType(args(0), IEnumerable).Cast(Of Object)().SelectMany(Function(core) CType(core.sheets, IEnumerable).Cast(Of Object)())
+        Assert.Equal(3, sheets.Count())
+        Assert.All(sheets, Sub(sheet) Assert.Equal("Sample.pdf", sheet.pdfDestination))
+    End Sub
+
+    <Fact>
     Public Sub SubsetSubfoldersPutSheetPdfsUnderTheSheetSetAndSubsetFolders()
         PrepareWindow({Path.Combine(temp, "sheetset", "Sample.dst")}, {"Site Plan", "Ground Floor"})
         frm.CreateSubsetFolderCheckBox.Checked = True

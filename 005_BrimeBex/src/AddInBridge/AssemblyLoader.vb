@@ -30,8 +30,9 @@ Module AssemblyLoader
         Dim refAsm = Asm.GetReferencedAssemblies
         Dim aName As String
         Dim refAsmEx As Reflection.Assembly
-        ' If e.Name lacks the separator, IndexOf gives -1 and Substring throws.
-        aName = e.Name.Substring(0, e.Name.IndexOf(Resources.LabelStrings.NameSeparator))
+        ' A name requested without the separator (a short name) is taken whole.
+        Dim separatorIndex As Integer = e.Name.IndexOf(Resources.LabelStrings.NameSeparator)
+        aName = If(separatorIndex < 0, e.Name, e.Name.Substring(0, separatorIndex))
         ' Names with either suffix return Nothing, leaving the runtime's normal load failure.
         If aName.EndsWith(Resources.LabelStrings.ExcludedNameSuffix1) Then
             refAsmEx = Nothing

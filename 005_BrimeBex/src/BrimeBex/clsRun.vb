@@ -125,12 +125,13 @@ Public Class clsRun
                 adoc = ThisDocument()
                 ' Each drawing takes two passes in async mode. This pass opens the drawing and
                 ' queues the script load. The plot pass comes on the next "-async", which is
-                ' queued after the load, so the script has run first.
-                adoc.SendStringToExecute($"(load ""{Parent.lispfilepath}"")" & vbLf, True, False, True)
+                ' queued after the load, so the script has run first. A drawing that did not open
+                ' gets neither.
+                If errCount = 0 Then adoc.SendStringToExecute($"(load ""{Parent.lispfilepath}"")" & vbLf, True, False, True)
                 doneloadlisp = True
             Else
                 Try
-                    Run2(dwg)
+                    If errCount = 0 Then Run2(dwg)
                     oLog.AddSectionBreak()
                 Catch ex As System.Exception
                     oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
@@ -182,7 +183,9 @@ Public Class clsRun
             oLog = mLogs.Add(System.IO.Path.GetFileName(dwg.Key), "", False)
             Try
                 Run1(dwg)
-                Run2(dwg)
+                ' Run1 counts an error when the drawing did not open; the active document is
+                ' then another one, which is neither plotted nor closed.
+                If errCount = 0 Then Run2(dwg)
                 oLog.AddSectionBreak()
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
@@ -557,7 +560,7 @@ Public Class clsRun
                         For Each li In list
                             oLog.AddContent(My.Resources.MSG14 & li, False)
                         Next
-                        CombinePDFFiles(pdffile, list, True)
+                        If Not CombinePDFFiles(pdffile, list, True) Then errCount += 1
                     End If
                 Catch ex As System.Exception
                     errCount += 1
@@ -599,6 +602,7 @@ Public Class clsRun
         'references: http://www.pdfsharp.net/wiki/Combining_c_samples.ashx
         Dim outputPDFDoc As New PdfDocument
         Dim bookmarks As New Generic.List(Of String)
+        Dim copiedFiles As New Generic.List(Of String)
         Try
             Using outputPDFDoc
                 'Load input PDF file
@@ -626,18 +630,10 @@ Public Class clsRun
                                         bookmarks.Add(bookmark)
                                     Next
                                 End Using
+                                copiedFiles.Add(inputPDFFile)
                             Catch ex As System.Exception
                                 oLog.AddContent("Copy page errors: " & inputPDFFile & ". ERROR: " & ex.Message, False)
                             End Try
-                            ' A source file is deleted only if it opened, even when copying its
-                            ' pages failed.
-                            If deleteSourceFiles Then
-                                Try
-                                    System.IO.File.Delete(inputPDFFile)
-                                Catch ex As System.Exception
-                                    oLog.AddContent("Could not delete input file: " & inputPDFFile & ". ERROR: " & ex.Message, False)
-                                End Try
-                            End If
                         End If
                     Else
                         oLog.AddContent("No file found: " & inputPDFFile, False)
@@ -646,8 +642,20 @@ Public Class clsRun
                 FillBookMarks(outputPDFDoc, bookmarks)
                 outputPDFDoc.Save(targetPDF)
             End Using
+            ' A source file is deleted only once the merged file is saved, and only when its
+            ' pages were copied.
+            If deleteSourceFiles Then
+                For Each inputPDFFile In copiedFiles
+                    Try
+                        System.IO.File.Delete(inputPDFFile)
+                    Catch ex As System.Exception
+                        oLog.AddContent("Could not delete input file: " & inputPDFFile & ". ERROR: " & ex.Message, False)
+                    End Try
+                Next
+            End If
             Return True
         Catch ex As System.Exception
+            oLog.AddContent(My.Resources.MSG8 & ex.Message, False)
             Return False
         End Try
     End Function

@@ -627,7 +627,7 @@ Partial Public Class frmDSTPublish
                                 If sheetItem IsNot Nothing Then
                                     plotItem.pdfDestination = sheetItem.Owner.Name & Resources.LabelStrings.PdfExtension()
                                 ElseIf dsdItem IsNot Nothing Then
-                                    plotItem.pdfDestination = dsdItem.Parent.Title
+                                    plotItem.pdfDestination = dsdItem.Parent.Title & Resources.LabelStrings.PdfExtension()
                                 End If
                             ElseIf _documentContext.ActiveDocument.RunData.groupSheetUnderSubSet Then
                                 If sheetItem IsNot Nothing Then

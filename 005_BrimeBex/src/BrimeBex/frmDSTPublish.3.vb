@@ -79,6 +79,8 @@ Partial Public Class frmDSTPublish
             ElseIf _outputFolder = Resources.LabelStrings.EmptyValue AndAlso Not DocumentFileExists(Commons1.ThisDocument) Then
                 AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.UnsavedDocumentMessage)
                 Return
+            ElseIf _outputFolder = Resources.LabelStrings.EmptyValue Then
+                _outputFolder = IO.Path.GetDirectoryName(Commons1.ThisDocument.Name)
             ElseIf Not IO.Directory.Exists(_outputFolder) Then
                 AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.FolderNotFoundMessage)
                 Return
@@ -203,9 +205,11 @@ Partial Public Class frmDSTPublish
                 Try
                     Process.Start(New ProcessStartInfo(appPath, Resources.LabelStrings.EmptyValue) With {.UseShellExecute = False, .WindowStyle = ProcessWindowStyle.Normal})
                 Catch ex As Exception
+                    IO.File.Delete(jobFilePath)
                     AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.LaunchErrorMessage + ex.Message)
                 End Try
             Else
+                IO.File.Delete(jobFilePath)
                 AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.FileNotFoundMessageStart + appPath + Resources.LabelStrings.FileNotFoundMessageEnd)
                 Return
             End If
@@ -227,7 +231,7 @@ Partial Public Class frmDSTPublish
     ''' 100 ms at the 500 ms tick, so the refresh waits for the 1000 ms tick.
     ''' </summary>
     Private Sub CheckRefreshDelay()
-        If (Now - _lastChangeTime).TotalMilliseconds >= 333 Then
+        If _progressTimer IsNot Nothing AndAlso (Now - _lastChangeTime).TotalMilliseconds >= 333 Then
             RemoveHandler _progressTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
             _progressTimer.Stop()
             _progressTimer.Dispose()
@@ -245,7 +249,8 @@ Partial Public Class frmDSTPublish
                 ' Only one timer runs at a time. Further keystrokes just move _lastChangeTime
                 ' forward, which postpones the refresh.
                 If _progressTimer Is Nothing OrElse Not _progressTimer.Enabled Then
-                    _progressTimer = New System.Timers.Timer
+                    ' Elapsed is raised on the window's thread, which owns the field and the tree.
+                    _progressTimer = New System.Timers.Timer With {.SynchronizingObject = Me}
                     AddHandler _progressTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
                     _progressTimer.Start()
                     _progressTimer.Interval = 500
@@ -418,7 +423,7 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Function DocumentFileExists(doc As Document) As Boolean
-        Return IO.File.Exists(doc.Name)
+        Return doc IsNot Nothing AndAlso IO.File.Exists(doc.Name)
     End Function
 
     Private Sub OnOpenFolderClick(sender As Object, e As EventArgs) Handles OpenOutputButton.Click
@@ -437,6 +442,8 @@ Partial Public Class frmDSTPublish
         ElseIf folder = Resources.LabelStrings.EmptyValue AndAlso Not DocumentFileExists(Commons1.ThisDocument) Then
             AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.UnsavedDocumentOpenMessage)
             Return
+        ElseIf folder = Resources.LabelStrings.EmptyValue Then
+            folder = IO.Path.GetDirectoryName(Commons1.ThisDocument.Name)
         End If
 
         Try

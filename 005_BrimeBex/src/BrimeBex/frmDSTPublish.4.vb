@@ -627,7 +627,7 @@ Partial Public Class frmDSTPublish
 
                 ' On cancel, the count shown covers only the objects processed so far.
                 If Toolbox.MessageBoxX.mProgBar.CancelClicked Then Exit For
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Catch ex As System.Exception
                 Toolbox.MessageBoxX.Show(ex.Message, True, False, False)
             End Try
 

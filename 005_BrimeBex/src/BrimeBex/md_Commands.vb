@@ -20,7 +20,7 @@ Public Class md_Commands
         If Not oSysVar Is Nothing Then
             Dim version = oSysVar.ToString.Substring(0, 4)
             Dim dVersion As Double
-            If Double.TryParse(version, dVersion) Then
+            If Double.TryParse(version, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dVersion) Then
                 If dVersion <= maxversion Then ValidCadVersion = True
             End If
         End If
