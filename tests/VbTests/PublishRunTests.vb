@@ -6,8 +6,8 @@ Imports PdfSharp.Pdf
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 
 ''' <summary>
-''' Publishing in the foreground (job 14), merging (job 12) and the asynchronous run with a lisp file
-''' (job 2), driven through the publish window as the command shows it, once the licence check has
+''' Publishing in the foreground, merging and the asynchronous run with a lisp file,
+''' driven through the publish window as the command shows it, once the licence check has
 ''' passed. Plot's activation gate is opened in this process only. Data: tests/data/drawings (A: layouts
 ''' L1, L2; B: L3) and the sample sheet set under tests/data/sheetset (copied to a temp folder, as the
 ''' publish closes and writes next to drawings). Files the tests make go to a temp folder.

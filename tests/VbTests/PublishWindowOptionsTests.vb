@@ -4,7 +4,7 @@ Imports BrimeBex
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 
 ''' <summary>
-''' The publish window's options (jobs 10, 11, 12 and 16 to 20: page setup, output folder, merge
+''' The publish window's options (page setup, output folder, merge
 ''' options, project files, previous log, settings, activation, plot stamp), driven through the window
 ''' as the command shows it, once the licence check has passed. The drawings of tests/data/drawings
 ''' are copied to a temp folder (A.dwg: named page setups and a sheet set entry whose file is missing;
@@ -81,7 +81,6 @@ Public Class PublishWindowOptionsTests
         Return combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
     End Function
 
-    ' Job 10.
     <Fact>
     Public Sub PageSetupsComeFromTheCurrentOrABrowsedDrawingAndAPlotterRefillsThePapers()
         Dim messages As New List(Of String)
@@ -101,7 +100,7 @@ Public Class PublishWindowOptionsTests
         Assert.Contains("Letter (8.5 x 11 in)", Items(frm.PaperSizeComboBox))
     End Sub
 
-    ' Job 11: each browsed folder goes on top of the recent list, which keeps nine in the settings.
+    ' Each browsed folder goes on top of the recent list, which keeps nine in the settings.
     <Fact>
     Public Sub BrowsedOutputFoldersLeadTheRecentListOfWhichNineAreKept()
         Dim messages As New List(Of String)
@@ -120,7 +119,7 @@ Public Class PublishWindowOptionsTests
         Assert.Equal(String.Join("|", folders.Reverse().Take(9)) & "|", Settings.OutputFolders)
     End Sub
 
-    ' Job 11, the mistake the code checks: the current drawing's folder without a drawing open.
+    ' The mistake the code checks: the current drawing's folder without a drawing open.
     <Fact>
     Public Sub OpenFolderOfTheCurrentDrawingWithoutOneOpenShowsTheCodesMessage()
         Dim messages As New List(Of String)
@@ -132,7 +131,6 @@ Public Class PublishWindowOptionsTests
         Assert.Equal({Resources.LabelStrings.InvalidFolderOpenMessage}, messages.ToArray())
     End Sub
 
-    ' Job 12.
     <Fact>
     Public Sub MergeEnablesItsGroupAndTheNameBoxOnlyWithAllInOne()
         Dim messages As New List(Of String)
@@ -151,7 +149,6 @@ Public Class PublishWindowOptionsTests
         Assert.True(frm.GrDrawingsOptions.Enabled)
     End Sub
 
-    ' Job 16.
     <Fact>
     Public Sub SaveAsWritesTheProjectNewClearsOpenRestoresTreeAndChecksCloseStartsANewOne()
         Dim messages As New List(Of String)
@@ -184,7 +181,6 @@ Public Class PublishWindowOptionsTests
         Assert.Empty(messages)
     End Sub
 
-    ' Job 17.
     <Fact>
     Public Sub PreviousLogShowsTheLastLogOrTheCodesMessageWhenThereIsNone()
         Dim messages As New List(Of String)
@@ -201,7 +197,7 @@ Public Class PublishWindowOptionsTests
         Assert.False(frm.PreLogButton.Enabled)
     End Sub
 
-    ' Job 18: closing saves to the user settings file (read back as a restarted host would) and the
+    ' Closing saves to the user settings file (read back as a restarted host would) and the
     ' reopened window shows them again.
     <Fact>
     Public Sub SettingsSurviveClosingAndReopeningTheWindow()
@@ -239,7 +235,7 @@ Public Class PublishWindowOptionsTests
         Assert.Empty(messages)
     End Sub
 
-    ' Jobs 10 and 18: the new project that each opening of the window starts keeps the browsed list.
+    ' The new project that each opening of the window starts keeps the browsed list.
     <Fact>
     Public Sub ADrawingBrowsedForPageSetupsIsListedInTheNextWindow()
         Dim messages As New List(Of String)
@@ -253,7 +249,6 @@ Public Class PublishWindowOptionsTests
         Assert.Empty(messages)
     End Sub
 
-    ' Job 19.
     <Fact>
     Public Sub ActivateButtonStaysVisibleWhenTheLicenceRefuses()
         Dim messages As New List(Of String)
@@ -267,7 +262,6 @@ Public Class PublishWindowOptionsTests
         Assert.StartsWith("NOT ACTIVATED", messages(0))
     End Sub
 
-    ' Job 20.
     <Fact>
     Public Sub PlotStampSendsItsCommandAndIsDisabledWithTheTooltipOnceNoDrawingIsOpen()
         Dim messages As New List(Of String)
@@ -284,7 +278,7 @@ Public Class PublishWindowOptionsTests
         Assert.Equal(Resources.LabelStrings.NoDocumentToolTip, frm.ToolTip.GetToolTip(frm.PlotStampCheckBox))
     End Sub
 
-    ' Jobs 2 and 20: with no drawing open the window opens fully set up, its plot stamp disabled.
+    ' With no drawing open the window opens fully set up, its plot stamp disabled.
     <Fact>
     Public Sub WindowOpensWithNoDrawingOpenItsListsFilledAndThePlotStampDisabled()
         Dim messages As New List(Of String)

@@ -5,7 +5,7 @@ Imports BrimeBex
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 
 ''' <summary>
-''' The publish window's sources, tree, fields and name formula, and title blocks (jobs 7, 8, 9 and 13),
+''' The publish window's sources, tree, fields and name formula, and title blocks,
 ''' driven through the window as the command shows it, once the licence check has passed. Data: the
 ''' sample sheet set and publish list under tests/data/sheetset, the drawings under tests/data/drawings
 ''' and tests/data/select. Files the tests make go to a temp folder.
