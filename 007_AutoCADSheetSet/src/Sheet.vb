@@ -95,16 +95,16 @@ Public Class Sheet
             End Select
         Next
 
-        Dim rStatusNode As XmlNode = SheetSet.SelectSingleNodeWithPropName(Me.mxmlNode, "AcSmAcDbLayoutReference", "Layout")
+        Dim layoutRefNode As XmlNode = SheetSet.SelectSingleNodeWithPropName(Me.mxmlNode, "AcSmAcDbLayoutReference", "Layout")
 
         ' Layout and file-path fields are copied out of the layout reference here; SaveData
         ' rebuilds a reference from them.
-        Dim testlayoout As New SheetSet.FileReference(Me.Owner, rStatusNode, False)
-        Me.LayoutName = testlayoout.Name
-        Me.LayoutHandle = testlayoout.Handle
-        Me.FilePath = testlayoout.FilePath
-        Me.FilePath_Relative = testlayoout.FilePath_Relative
-        Me.FilePath_UNC = testlayoout.FilePath_UNC
+        Dim layoutRef As New SheetSet.FileReference(Me.Owner, layoutRefNode, False)
+        Me.LayoutName = layoutRef.Name
+        Me.LayoutHandle = layoutRef.Handle
+        Me.FilePath = layoutRef.FilePath
+        Me.FilePath_Relative = layoutRef.FilePath_Relative
+        Me.FilePath_UNC = layoutRef.FilePath_UNC
         Me.SheetCustomProps = CustomProp.FromNode(Me.mxmlNode)
     End Sub
 
@@ -182,7 +182,7 @@ Public Class Sheet
         Dim nodeindex As Integer = 0
         ' The first existing AcSmProp serves as the template for missing properties. A sheet with
         ' no AcSmProp node at all throws when cloning.
-        Dim coreparentnode As XmlNode = propnodes(0)
+        Dim templatenode As XmlNode = propnodes(0)
 
         Dim corevaluestemp() As String = {Me.Title, Me.Description, Me.Number, Me.Category, IIf(Me.DoNotPlot, "-1", "0"), Me.Purpose, Me.Revision, Me.RevisionDate}
         Dim namestemp() As String = {"Title", "Desc", "Number", "Category", "DoNotPlot", "IssuePurpose", "RevisionNumber", "RevisionDate"}
@@ -206,13 +206,13 @@ Public Class Sheet
 
             If Not PropNode_Found Then
                 ' The clone keeps every attribute of the template except propname.
-                Dim newnode As XmlNode = coreparentnode.Clone
+                Dim newnode As XmlNode = templatenode.Clone
                 newnode.Attributes("propname").Value = name
                 newnode.InnerText = coreprop_value
                 ' Each new node goes directly after the template, so missing properties end up in
                 ' reverse order. If Category and IssuePurpose are both missing, IssuePurpose lands
                 ' before Category.
-                Me.mxmlNode.InsertAfter(newnode, coreparentnode)
+                Me.mxmlNode.InsertAfter(newnode, templatenode)
             End If
 
             nodeindex += 1
@@ -221,12 +221,12 @@ Public Class Sheet
         '---------------
 
 
-        Dim rStatusNode As XmlNode = SheetSet.SelectSingleNodeWithPropName(Me.mxmlNode, "AcSmAcDbLayoutReference", "Layout")
+        Dim layoutRefNode As XmlNode = SheetSet.SelectSingleNodeWithPropName(Me.mxmlNode, "AcSmAcDbLayoutReference", "Layout")
 
         ' The initializer overwrites the values read from the node with the sheet's current fields
         ' before Save writes them.
-        Dim testlayoout As New SheetSet.FileReference(Me.Owner, rStatusNode, True) With {.Name = Me.LayoutName, .Handle = LayoutHandle, .FilePath = Me.FilePath, .FilePath_Relative = Me.FilePath_Relative, .FilePath_UNC = Me.FilePath_UNC}
-        testlayoout.Save()
+        Dim layoutRef As New SheetSet.FileReference(Me.Owner, layoutRefNode, True) With {.Name = Me.LayoutName, .Handle = LayoutHandle, .FilePath = Me.FilePath, .FilePath_Relative = Me.FilePath_Relative, .FilePath_UNC = Me.FilePath_UNC}
+        layoutRef.Save()
 
         For Each cv As CustomProp In Me.SheetCustomProps.Values
             'Lets do it with setting the existing node, so no clone
@@ -241,16 +241,16 @@ Public Class Sheet
     ''' when the flag is True.
     ''' </summary>
     Public Function SubSetPath(Optional includeSheetSetName As Boolean = False) As String
-        Dim parent1 As SubSet = Me.Parent
+        Dim ancestor As SubSet = Me.Parent
         Dim resultPath As String = ""
-        Do While parent1 IsNot Nothing
-            If parent1 Is Me.Owner.Root And includeSheetSetName = False Then Exit Do
+        Do While ancestor IsNot Nothing
+            If ancestor Is Me.Owner.Root And includeSheetSetName = False Then Exit Do
             If resultPath = "" Then
-                resultPath = parent1.Name
+                resultPath = ancestor.Name
             Else
-                resultPath = parent1.Name + IO.Path.DirectorySeparatorChar + resultPath
+                resultPath = ancestor.Name + IO.Path.DirectorySeparatorChar + resultPath
             End If
-            parent1 = parent1.Parent
+            ancestor = ancestor.Parent
         Loop
         Return resultPath
     End Function
