@@ -201,12 +201,12 @@ Public Class SheetSet
             sheetNode.ImageKey = "Sheet"
             sheetNode.SelectedImageKey = "Sheet"
         Next
-        For Each sub1 As SubSet In subset.SubSets
-            Dim subNode As TreeNode = parentNode.Nodes.Add(CStr(sub1.Name))
-            subNode.Tag = sub1
+        For Each childSubSet As SubSet In subset.SubSets
+            Dim subNode As TreeNode = parentNode.Nodes.Add(CStr(childSubSet.Name))
+            subNode.Tag = childSubSet
             subNode.ImageKey = "SubSet"
             subNode.SelectedImageKey = "SubSet"
-            AddSubSetNodes(sub1, subNode)
+            AddSubSetNodes(childSubSet, subNode)
         Next
     End Sub
 

@@ -41,8 +41,8 @@ Public Class SubSet
     Public Function AllSheets() As List(Of Sheet)
         Dim sheetList As New List(Of Sheet)
         sheetList.AddRange(Me.Sheets)
-        For Each sub1 In Me.SubSets
-            sheetList.AddRange(sub1.AllSheets)
+        For Each childSubSet In Me.SubSets
+            sheetList.AddRange(childSubSet.AllSheets)
         Next
         Return sheetList
     End Function
@@ -107,21 +107,21 @@ Public Class SubSet
         ' ignored. Each child registers its own handle before its descendants are built.
         For Each node As XmlNode In subnode
             If node.Name = "AcSmSheet" Then
-                Dim test As Sheet
+                Dim sheet As Sheet
                 Try
-                    test = New Sheet(node, Me)
+                    sheet = New Sheet(node, Me)
                 Catch ex As Exception
                     Throw ex
                 End Try
-                Me.mSheets.Add(test)
+                Me.mSheets.Add(sheet)
             ElseIf node.Name = "AcSmSubset" Then
-                Dim sub1 As SubSet
+                Dim childSubSet As SubSet
                 Try
-                    sub1 = New SubSet(node, Me, parentSheetset)
+                    childSubSet = New SubSet(node, Me, parentSheetset)
                 Catch ex As Exception
                     Throw ex
                 End Try
-                Me.mSubSets.Add(sub1)
+                Me.mSubSets.Add(childSubSet)
             End If
         Next
     End Sub
@@ -190,8 +190,8 @@ Public Class SubSet
 
         Me.NewSheetCreation.ReMap(ifnotfound, originalText, replacementText)
 
-        For Each sub1 In Me.mSubSets
-            sub1.ReMap(ifnotfound, originalText, replacementText)
+        For Each childSubSet In Me.mSubSets
+            childSubSet.ReMap(ifnotfound, originalText, replacementText)
         Next
         For Each sheet In Me.mSheets
             sheet.ReMap(ifnotfound, originalText, replacementText)
@@ -206,8 +206,8 @@ Public Class SubSet
 
         Me.SaveCoreProps()
 
-        For Each sub1 In Me.mSubSets
-            sub1.SaveData()
+        For Each childSubSet In Me.mSubSets
+            childSubSet.SaveData()
         Next
         For Each sheet In Me.mSheets
             sheet.SaveData()
