@@ -6,11 +6,11 @@ Imports System.Xml
 ''' </summary>
 Public Class CustomProp
 
-    Friend Shared Function FromNode(ByVal node As Xml.XmlNode, Optional ByRef includeHiddenProperties As Dictionary(Of String, CustomProp) = Nothing) As Dictionary(Of String, CustomProp)
+    Friend Shared Function FromNode(ByVal node As Xml.XmlNode, Optional ByRef hiddenProperties As Dictionary(Of String, CustomProp) = Nothing) As Dictionary(Of String, CustomProp)
         Dim props As New Dictionary(Of String, CustomProp)
 
         ' The caller's dictionary is always replaced by a new one, never added to.
-        includeHiddenProperties = New Dictionary(Of String, CustomProp)
+        hiddenProperties = New Dictionary(Of String, CustomProp)
 
         Dim errors As String = ""
         Dim custombagnode As XmlNode = node.SelectSingleNode("AcSmCustomPropertyBag")
@@ -22,7 +22,7 @@ Public Class CustomProp
                     ' Only Flags text exactly "1" sends a property to the hidden set; all others,
                     ' including a missing Flags entry, are returned.
                     If prop.Flags = "1" Then
-                        includeHiddenProperties.Add(prop.propName, prop)
+                        hiddenProperties.Add(prop.propName, prop)
                     Else
                         props.Add(prop.propName, prop)
                     End If
