@@ -16,11 +16,11 @@ namespace BrimeBex
     /// Adds an optional forced page orientation on top of the base overrides. NumberOfCopies is
     /// only stored here.
     /// </summary>
-    public class PlotSettingUI2 : PlotSettingUI
+    public class OrientedPlotSettingUI : PlotSettingUI
     {
         public bool? OriPortrait;
         public int NumberOfCopies=1;
-        public PlotSettingUI2(ComboBox icbPageSetup, Label iPlotInfo, ComboBox icbStyles, ComboBox icbPapers, ComboBox icbPlotters = null) :
+        public OrientedPlotSettingUI(ComboBox icbPageSetup, Label iPlotInfo, ComboBox icbStyles, ComboBox icbPapers, ComboBox icbPlotters = null) :
             base(icbPageSetup, iPlotInfo, icbStyles, icbPapers, icbPlotters)
         {
         }
