@@ -88,12 +88,12 @@ namespace BrimeBex
         /// <returns></returns>
         public static List<PlotSettings>  GetPlotSettings(Database db,bool nolayouts=false,bool nocopy=false ,Transaction tran =null)
         {
-            List<PlotSettings> list = new List<PlotSettings>();
-            List<PlotSettings> list2 = new List<PlotSettings>();
+            List<PlotSettings> modelSpaceList = new List<PlotSettings>();
+            List<PlotSettings> paperSpaceList = new List<PlotSettings>();
             if (db==null)
-                return list;
+                return modelSpaceList;
 
-            PlotSettings ps2,ps3;
+            PlotSettings pageSetup,listed;
             bool newtran=false;
             if (tran==null)
             {
@@ -101,54 +101,53 @@ namespace BrimeBex
                 newtran = true;
             }
 
-            AcadDrawing current = new AcadDrawing(db,tran);
-            PlotSettingsValidator current2 = PlotSettingsValidator.Current;
+            AcadDrawing drawing = new AcadDrawing(db,tran);
             try
             {
-                Autodesk.AutoCAD.DatabaseServices.DBDictionary dBDictionary = ((Autodesk.AutoCAD.DatabaseServices.DBDictionary)tran.GetObject(current.Database.PlotSettingsDictionaryId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead));
+                Autodesk.AutoCAD.DatabaseServices.DBDictionary dBDictionary = ((Autodesk.AutoCAD.DatabaseServices.DBDictionary)tran.GetObject(drawing.Database.PlotSettingsDictionaryId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead));
                 foreach (DBDictionaryEntry item in dBDictionary)
                 {
-                    ps2 = (PlotSettings)tran.GetObject(item.Value, OpenMode.ForRead);
+                    pageSetup = (PlotSettings)tran.GetObject(item.Value, OpenMode.ForRead);
                     // With nocopy the returned objects are the database objects themselves. When
                     // this method opened the transaction itself, that transaction is disposed
                     // before they are returned.
                     if (nocopy)
                     {
-                        ps3 = ps2;
+                        listed = pageSetup;
                     }
                     else
                     {
                         // The copies are detached from the database, so the caller can change them
                         // without writing to the drawing.
-                        ps3 = new PlotSettings(ps2.ModelType);
-                        ps3.CopyFrom(ps2);
+                        listed = new PlotSettings(pageSetup.ModelType);
+                        listed.CopyFrom(pageSetup);
                     }
-                    if (ps3.ModelType)
-                        list.Add(ps3);
+                    if (listed.ModelType)
+                        modelSpaceList.Add(listed);
                     else
-                        list2.Add(ps3);
+                        paperSpaceList.Add(listed);
                 }
                 if (!nolayouts)
                 {
-                    foreach (Autodesk.AutoCAD.DatabaseServices.DBDictionaryEntry item2 in current.Layouts(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead))
+                    foreach (Autodesk.AutoCAD.DatabaseServices.DBDictionaryEntry layoutEntry in drawing.Layouts(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead))
                     {
-                        Autodesk.AutoCAD.DatabaseServices.Layout ps = (Autodesk.AutoCAD.DatabaseServices.Layout)tran.GetObject(item2.Value, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead);
+                        Autodesk.AutoCAD.DatabaseServices.Layout layout = (Autodesk.AutoCAD.DatabaseServices.Layout)tran.GetObject(layoutEntry.Value, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead);
                         if (nocopy)
                         {
-                            ps3 = ps;
+                            listed = layout;
                         }
                         else
                         {
-                            ps3 = new PlotSettings(ps.ModelType);
-                            ps3.CopyFrom(ps);
+                            listed = new PlotSettings(layout.ModelType);
+                            listed.CopyFrom(layout);
                             // Copies of layouts are named after the layout in parentheses, which
                             // sets them apart from named page setups.
-                            ps3.PlotSettingsName = "(" + ps.LayoutName + ")";
+                            listed.PlotSettingsName = "(" + layout.LayoutName + ")";
                         }
-                        if (ps3.ModelType)
-                            list.Add(ps3);
+                        if (listed.ModelType)
+                            modelSpaceList.Add(listed);
                         else
-                            list2.Add(ps3);
+                            paperSpaceList.Add(listed);
 
                     }
 
@@ -167,8 +166,8 @@ namespace BrimeBex
             
             // Model-space settings come first, followed by paper-space settings, each group in
             // dictionary order.
-            list.AddRange(list2);
-            return list;
+            modelSpaceList.AddRange(paperSpaceList);
+            return modelSpaceList;
         }
         /// <summary>
         /// Create a new plotsetting. The DBModel must be invoked by a transaction.
@@ -219,11 +218,11 @@ namespace BrimeBex
             medianame = null;
             psv.RefreshLists(ps_test);
 
-            StringCollection ss = psv.GetCanonicalMediaNameList(ps_test);
+            StringCollection mediaNames = psv.GetCanonicalMediaNameList(ps_test);
 
             // If the target plotter already has the same canonical name, it is returned without
             // comparing sizes.
-            if (ss.Contains(ps.CanonicalMediaName))
+            if (mediaNames.Contains(ps.CanonicalMediaName))
                 return ps.CanonicalMediaName;
 
 
@@ -235,7 +234,7 @@ namespace BrimeBex
             diag = ps.PlotPaperSize.GetDistanceTo(new Point2d(0, 0));
 
 
-            foreach (string s in ss)
+            foreach (string s in mediaNames)
             {
                 try
                 {
@@ -683,10 +682,10 @@ namespace BrimeBex
 
             // Settings whose model type differs from the active layout are converted first, so
             // PlotInfo is built for the space that will be plotted.
-            bool modelz= LayoutManager.Current.CurrentLayout == "Model";
-            if (modelz != ps.ModelType)
+            bool modelIsCurrent= LayoutManager.Current.CurrentLayout == "Model";
+            if (modelIsCurrent != ps.ModelType)
             {
-                PlotSettings ps2 = NewPlotSettings(modelz, null, ps.PlotConfigurationName);
+                PlotSettings ps2 = NewPlotSettings(modelIsCurrent, null, ps.PlotConfigurationName);
                 ps = ClonePlotsetting( ps,ps2, false, true);
             }
             pi = _PlotConfig_And_PlotInfo(ps, tran, null, PlotResultsColl);
@@ -823,10 +822,10 @@ namespace BrimeBex
         {
             // The conversion happens before the activation check, so it runs even when the plot is
             // then refused.
-            bool modelz = LayoutManager.Current.CurrentLayout == "Model";
-            if (modelz != ps.ModelType)
+            bool modelIsCurrent = LayoutManager.Current.CurrentLayout == "Model";
+            if (modelIsCurrent != ps.ModelType)
             {
-                ps = ClonePlotsetting(  ps, NewPlotSettings(modelz, null, ps.PlotConfigurationName));
+                ps = ClonePlotsetting(  ps, NewPlotSettings(modelIsCurrent, null, ps.PlotConfigurationName));
             }
 
             if (!IsActivated)
@@ -858,13 +857,13 @@ namespace BrimeBex
                 // File output is always a single copy.
                 copies = 1;
                 //make sur path exists:
-                string opatyh = Path.GetDirectoryName(outputfilePath);
+                string outputFolder = Path.GetDirectoryName(outputfilePath);
               
                 // The folder is checked before the extension is added, so outputfilePath is
                 // expected without an extension.
-                if (!Directory.Exists(opatyh))
+                if (!Directory.Exists(outputFolder))
                 {
-                    PlotResultsColl.Add("Folder doesn't exist: " + opatyh);
+                    PlotResultsColl.Add("Folder doesn't exist: " + outputFolder);
                     pi.Dispose();
                     return false;
 
@@ -1150,7 +1149,7 @@ namespace BrimeBex
             string PlotterName = ps.PlotConfigurationName;
             string PaperName = ps.CanonicalMediaName;
             PlotPaperUnit PlotPaperUnits = ps.PlotPaperUnits;
-            var ss1 = ps.PlotPaperSize;
+            var PaperSize = ps.PlotPaperSize;
 
             try
             {
@@ -1219,7 +1218,7 @@ namespace BrimeBex
                 {
                 }
                 //auto orientation again:
-                if ((ps.PlotPaperSize.X > ps.PlotPaperSize.Y) != (ss1.X > ss1.Y))
+                if ((ps.PlotPaperSize.X > ps.PlotPaperSize.Y) != (PaperSize.X > PaperSize.Y))
                 {
                     // This runs only when the new paper's landscape or portrait shape differs from
                     // the shape saved before the change, so the drawing keeps its orientation on
