@@ -1228,11 +1228,11 @@ namespace BrimeBex
                         // This relies on PlotRotation being ordered 000, 090, 180, 270. Adding one
                         // turns 0 into 90 and 180 into 270, and subtracting one turns 90 into 0
                         // and 270 into 180, so the page is always turned by a quarter.
-                        psv.SetPlotRotation(ps, (PlotRotation)((int)ps.PlotRotation + 1));
+                        psv.SetPlotRotation(ps, ps.PlotRotation + 1);
                     }
                     else
                     {
-                        psv.SetPlotRotation(ps, (PlotRotation)((int)ps.PlotRotation - 1));
+                        psv.SetPlotRotation(ps, ps.PlotRotation - 1);
                     }
                 }
 
