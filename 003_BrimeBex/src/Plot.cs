@@ -740,7 +740,7 @@ namespace BrimeBex
         /// <summary>
         /// Watting until plotting process finish
         /// </summary>
-        static bool ProcessPlot()
+        static bool WaitForPlotToFinish()
         {
             // This returns true at once when no plot is running. It returns false only after the
             // timeout.
@@ -887,7 +887,7 @@ namespace BrimeBex
                 outputfilePath = null;
             }
 
-            if (!ProcessPlot())
+            if (!WaitForPlotToFinish())
             {
                 PlotResultsColl.Add("Failed");
                 PlotResultsColl.Add("Waiting exceeds 5 mins.");
