@@ -510,9 +510,9 @@ namespace BrimeBex
 
                             if (nsimilar != "")
                             {
-                                PlotSettings fopew = Plot.NewPlotSettings(false, null, null);
-                                psv.SetPlotConfigurationName(fopew, plottername, null);
-                                nsimilar = Plot.GetPapersizeLocale(nsimilar, fopew);
+                                PlotSettings newDeviceSettings = Plot.NewPlotSettings(false, null, null);
+                                psv.SetPlotConfigurationName(newDeviceSettings, plottername, null);
+                                nsimilar = Plot.GetPapersizeLocale(nsimilar, newDeviceSettings);
                                 SelectValueAtCombo(cbPaperSizes, nsimilar);
                             }
                         }
@@ -686,12 +686,12 @@ namespace BrimeBex
             }
 
             Database ThisDatabase = Commons1.ThisDatabase();
-            foreach (PlotSettings plotsettin in mPlots)
+            foreach (PlotSettings pageSetup in mPlots)
             {
-                if (plotsettin.PlotSettingsName == selecteditem)
+                if (pageSetup.PlotSettingsName == selecteditem)
                 {
-                    PlotSettings plotsetting = Plot.NewPlotSettings(plotsettin.ModelType, ThisDatabase , null);
-                    plotsetting.CopyFrom(plotsettin);
+                    PlotSettings plotsetting = Plot.NewPlotSettings(pageSetup.ModelType, ThisDatabase , null);
+                    plotsetting.CopyFrom(pageSetup);
                     if (ApplyAlternatives)
                     {
                         ApplyAlts(plotsetting);
