@@ -437,7 +437,7 @@ namespace BrimeBex
             String keptpapername = "";
             if (cbPaperSizes.SelectedIndex > 0)
             {
-                keptpapername = cbPaperSizes.SelectedItem.ToString() as String;
+                keptpapername = cbPaperSizes.SelectedItem.ToString();
             }
 
 
@@ -679,7 +679,7 @@ namespace BrimeBex
         /// </summary>
         public PlotSettings SelectedPlotSetting(bool ApplyAlternatives=false)
         {
-            string selecteditem =  cbPageSetups.SelectedItem.ToString() as String;
+            string selecteditem =  cbPageSetups.SelectedItem.ToString();
             if (cbPageSetups.SelectedIndex == 0)
             {
                 return null;
