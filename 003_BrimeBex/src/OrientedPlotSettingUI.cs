@@ -90,11 +90,7 @@ namespace BrimeBex
             if (OriPortrait != null)
             {
                 PlotSettingsValidator psv= PlotSettingsValidator.Current;
-                string oriplotter = ps.PlotConfigurationName;
-                string oripagename = ps.CanonicalMediaName;
-                PlotPaperUnit ori_Units = ps.PlotPaperUnits;
                 PlotRotation old_PlotRotation = ps.PlotRotation;
-                Point2d oripapersize = ps.PlotPaperSize;
                 if (Plot.OriPortrait(ps) != OriPortrait)
                 {
                     switch (old_PlotRotation)
