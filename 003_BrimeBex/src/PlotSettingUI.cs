@@ -754,8 +754,8 @@ namespace BrimeBex
             {
                 return true;
             }
-            foreach(string wildcar in validStyleNameWildcards)
-            if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item,wildcar,Microsoft.VisualBasic.CompareMethod.Text))
+            foreach(string wildcard in validStyleNameWildcards)
+            if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item,wildcard,Microsoft.VisualBasic.CompareMethod.Text))
             {
                 return true;
             }
@@ -767,8 +767,8 @@ namespace BrimeBex
             {
                 return true;
             }
-            foreach (string wildcar in validPaperSizeWildcards)
-                if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item, wildcar, Microsoft.VisualBasic.CompareMethod.Text))
+            foreach (string wildcard in validPaperSizeWildcards)
+                if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item, wildcard, Microsoft.VisualBasic.CompareMethod.Text))
                 {
                     return true;
                 }
@@ -796,8 +796,8 @@ namespace BrimeBex
             {
                 return true;
             }
-            foreach (string wildcar in validnames)
-                if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item, wildcar, Microsoft.VisualBasic.CompareMethod.Text))
+            foreach (string wildcard in validnames)
+                if (Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(item, wildcard, Microsoft.VisualBasic.CompareMethod.Text))
                 {
                     return true;
                 }
