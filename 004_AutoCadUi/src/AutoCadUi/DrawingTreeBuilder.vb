@@ -141,7 +141,7 @@ Friend Class DrawingTreeBuilder
 
         If Not mTree.ImageList.Images.ContainsKey("Folder") Then mTree.ImageList.Images.Add("Folder", GetFolderIcon)
         If Not mTree.ImageList.Images.ContainsKey("Drawing") Then mTree.ImageList.Images.Add("Drawing", GetDrawingIcon)
-        If Not mTree.ImageList.Images.ContainsKey("None") Then mTree.ImageList.Images.Add("None", CType(Icons.NoneIcon, Image))
+        If Not mTree.ImageList.Images.ContainsKey("None") Then mTree.ImageList.Images.Add("None", Icons.NoneIcon)
         If Not mTree.ImageList.Images.ContainsKey("Sheet") Then mTree.ImageList.Images.Add("Sheet", AutoCAD_SheetSet.SheetSet.SheetIcon)
     End Sub
 
@@ -183,7 +183,6 @@ Friend Class DrawingTreeBuilder
     End Sub
 
     Private Sub RefreshNode(ByVal node As TreeNode)
-        Dim tag = node.Tag
         Dim drawingFile As BrimeBex.AutoCAD_Select.DrawingFile = TryCast(node.Tag, BrimeBex.AutoCAD_Select.DrawingFile)
         If drawingFile IsNot Nothing Then
             If drawingFile.DrawingObjects IsNot Nothing Then
@@ -423,7 +422,7 @@ Friend Class DrawingTreeBuilder
 
 #Region " IDisposable classes "
 
-    Protected Overridable Sub Dispose2(ByVal disposing As Boolean)
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         ' Repeated Dispose calls do nothing; removing the handlers for one builder leaves other
         ' builders on the same tree attached.
         If mDisposed = True Then Exit Sub
@@ -454,7 +453,7 @@ Friend Class DrawingTreeBuilder
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Dispose2(True)
+        Dispose(True)
     End Sub
 
 #End Region    ' IDisposable classes
