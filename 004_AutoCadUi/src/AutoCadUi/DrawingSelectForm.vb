@@ -15,7 +15,7 @@ Friend Class DrawingSelectForm
     Dim TreeViewCheck As Treeview_Check
 
     Dim CurrentDrawingFolder As DrawingFolder
-    Dim CurrentTreeLayers As DrawingTreeBuilder
+    Dim CurrentTreeBuilder As DrawingTreeBuilder
 
     Private Sub frmSelectDrawingObject_Load(sender As Object, e As EventArgs) _
     Handles MyBase.Load
@@ -93,7 +93,7 @@ Friend Class DrawingSelectForm
         End With
     End Sub
 
-    Private Sub frmSelectDrawinObject_Shown(sender As Object, e As EventArgs) _
+    Private Sub frmSelectDrawingObject_Shown(sender As Object, e As EventArgs) _
     Handles Me.Shown
         ' An empty path leaves the tree blank until the user picks a folder.
         If Me._selectOptions.FolderPath <> "" Then cbFolder_Changed()
@@ -110,8 +110,7 @@ Friend Class DrawingSelectForm
 
     Private Sub FillTreeView()
         Dim FolderPath As String = Me.FolderCombo.Text
-        Dim WildcardName As String = (Me.WildcardCombo.Text).ToUpper
-        Dim NeedRefresh As Boolean
+        Dim Cancelled As Boolean
         If Microsoft.VisualBasic.FileIO.FileSystem.DirectoryExists(FolderPath) Then
             ' The tree is rebuilt only for a new path. Re-entering the same path keeps the loaded
             ' tree and its check marks.
@@ -119,12 +118,12 @@ Friend Class DrawingSelectForm
             If NeedToRefresh Then
                 Me.LayoutTree.Nodes.Clear()
                 ' Dispose the old builder before a new one binds to the same TreeView.
-                If Not Me.CurrentTreeLayers Is Nothing Then Me.CurrentTreeLayers.Dispose()
+                If Not Me.CurrentTreeBuilder Is Nothing Then Me.CurrentTreeBuilder.Dispose()
                 FolderLabel.Text = "Folder"
                 Me.CurrentDrawingFolder = New DrawingFolder(FolderPath, Nothing, Me._selectOptions.ObjectTypeName, Me.WildcardCombo.Text, Not Me._selectOptions.NoSubFolder, True, Nothing)
-                Me.CurrentTreeLayers = New DrawingTreeBuilder(Me.CurrentDrawingFolder, Me.LayoutTree, Nothing, True, Me._selectOptions.NoEmptyFolder, True)
+                Me.CurrentTreeBuilder = New DrawingTreeBuilder(Me.CurrentDrawingFolder, Me.LayoutTree, Nothing, True, Me._selectOptions.NoEmptyFolder, True)
                 If Not Me._selectOptions.OpenDrawingLater Then
-                    Me.CurrentDrawingFolder.OpenAndFindObjects(NeedRefresh)
+                    Me.CurrentDrawingFolder.OpenAndFindObjects(Cancelled)
                 End If
             End If
         Else
@@ -132,8 +131,8 @@ Friend Class DrawingSelectForm
             Me.LayoutTree.Nodes.Clear()
             FolderLabel.Text = "Folder (not found)"
             Me.CurrentDrawingFolder = Nothing
-            If Not Me.CurrentTreeLayers Is Nothing Then Me.CurrentTreeLayers.Dispose()
-            Me.CurrentTreeLayers = Nothing
+            If Not Me.CurrentTreeBuilder Is Nothing Then Me.CurrentTreeBuilder.Dispose()
+            Me.CurrentTreeBuilder = Nothing
         End If
     End Sub
 
