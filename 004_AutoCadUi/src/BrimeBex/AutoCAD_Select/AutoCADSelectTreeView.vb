@@ -60,22 +60,22 @@ Namespace BrimeBex.AutoCAD_Select
                selectOpts.NoSubFolder = False
                Try
                   ShowFolder(fPath, msg)
-               Catch ex1 As System.Exception
-                  msg = "Unhandled error: " & ex1.Message
+               Catch ex As System.Exception
+                  msg = "Unhandled error: " & ex.Message
                End Try
             Else
                MessageBoxX.mProgBar.ProgressDescription = "Add File: " & fPath
-               Dim ex As String = IO.Path.GetExtension(fPath).ToUpper
+               Dim ext As String = IO.Path.GetExtension(fPath).ToUpper
                Try
-                  If ex = ".DWG" Then
+                  If ext = ".DWG" Then
                      ShowDwg(fPath, msg)
-                  ElseIf ex = ".DST" Then
+                  ElseIf ext = ".DST" Then
                      ShowSheetSet(fPath, msg)
-                  ElseIf ex = ".DSD" Then
+                  ElseIf ext = ".DSD" Then
                      ShowDsdSet(fPath, msg)
                   End If
-               Catch ex1 As System.Exception
-                  msg = "Unhandled error: " & ex1.Message
+               Catch ex As System.Exception
+                  msg = "Unhandled error: " & ex.Message
                End Try
             End If
             If msg <> "" Then
@@ -159,7 +159,7 @@ Namespace BrimeBex.AutoCAD_Select
             Return mSheetSets.AsReadOnly
          End Get
       End Property
-      Public ReadOnly Property DsdSheets As ObjectModel.ReadOnlyCollection(Of AutoCAD_SheetSet.dsdSet)
+      Public ReadOnly Property DsdSets As ObjectModel.ReadOnlyCollection(Of AutoCAD_SheetSet.dsdSet)
          Get
             Return mDsdSets.AsReadOnly
          End Get
@@ -170,17 +170,17 @@ Namespace BrimeBex.AutoCAD_Select
       ''' </summary>
       Public Function CountDrawings() As Integer
          Dim count As Integer = 0
-         For Each dwg In mDwgFolds
-            count += dwg.CountDrawings
+         For Each fold In mDwgFolds
+            count += fold.CountDrawings
          Next
          For Each dwg In mDwgFiles
             count += 1
          Next
-         For Each sheet In mSheetSets
-            count += sheet.SheetsCount
+         For Each sheetSet In mSheetSets
+            count += sheetSet.SheetsCount
          Next
-         For Each sh In mDsdSets
-            count += sh.Drawings.Count
+         For Each dsdSet In mDsdSets
+            count += dsdSet.Drawings.Count
          Next
          Return count
       End Function
@@ -217,23 +217,23 @@ Namespace BrimeBex.AutoCAD_Select
                   col.Add(sd)
                Next
             End If
-            For Each dwgObj In dwgf.AllDrawings
+            For Each dwg In dwgf.AllDrawings
                If including_setitem Then
-                  col.Add(dwgObj)
+                  col.Add(dwg)
                End If
-               If dwgObj.DrawingObjects IsNot Nothing Then
-                  For Each obj In dwgObj.DrawingObjects
+               If dwg.DrawingObjects IsNot Nothing Then
+                  For Each obj In dwg.DrawingObjects
                      col.Add(obj)
                   Next
                End If
             Next
          Next
-         For Each dwgObj In mDwgFiles
+         For Each dwg In mDwgFiles
             If including_setitem Then
-               col.Add(dwgObj)
+               col.Add(dwg)
             End If
-            If dwgObj.DrawingObjects IsNot Nothing Then
-               For Each obj In dwgObj.DrawingObjects
+            If dwg.DrawingObjects IsNot Nothing Then
+               For Each obj In dwg.DrawingObjects
                   col.Add(obj)
                Next
             End If
@@ -255,8 +255,8 @@ Namespace BrimeBex.AutoCAD_Select
       ''' </summary>
       Public Function AllDwgFiles() As Collection
          Dim col As New Collection
-         For Each dwgObj In mDwgFiles
-            col.Add(dwgObj)
+         For Each dwg In mDwgFiles
+            col.Add(dwg)
          Next
          For Each dwgf In mDwgFolds
             For Each d In dwgf.AllDrawings
@@ -316,10 +316,10 @@ Namespace BrimeBex.AutoCAD_Select
                      Return False
                   End If
                Next
-               For Each dwg In mDwgFolds
-                  Dim path As String = dwg.Path.ToLower
+               For Each fold In mDwgFolds
+                  Dim path As String = fold.Path.ToLower
                   If path.StartsWith(fpath & IO.Path.DirectorySeparatorChar) Then
-                     msg = ("Folder has subfolder already exists in TreeView: " & dwg.Path)
+                     msg = ("Folder has subfolder already exists in TreeView: " & fold.Path)
                      Return False
                   End If
                Next
@@ -327,18 +327,18 @@ Namespace BrimeBex.AutoCAD_Select
          End If
 
          ' Subfolders are included unless NoSubFolder is set.
-         Dim route As New DrawingFolder(FolderPath, Nothing, selectOpts.ObjectTypeName, "", Not selectOpts.NoSubFolder, filter:=filter)
-         Dim drf As New AutoCadUi.DrawingTreeBuilder(route, mTrView, Me, False, selectOpts.NoEmptyFolder)
-         mDwgFolds.Add(route)
-         mBuilders.Add(drf)
+         Dim rootFolder As New DrawingFolder(FolderPath, Nothing, selectOpts.ObjectTypeName, "", Not selectOpts.NoSubFolder, filter:=filter)
+         Dim builder As New AutoCadUi.DrawingTreeBuilder(rootFolder, mTrView, Me, False, selectOpts.NoEmptyFolder)
+         mDwgFolds.Add(rootFolder)
+         mBuilders.Add(builder)
          ' mFileOutList keeps the roots in the order they were added. ToString writes them in that
          ' order.
-         mFileOutList.Add(route)
+         mFileOutList.Add(rootFolder)
          ' The ByRef cancel flag is passed through, so a cancel while opening reaches the caller.
-         If Not selectOpts.OpenDrawingLater Then route.OpenAndFindObjects(cancelOpenAndFindObjects)
+         If Not selectOpts.OpenDrawingLater Then rootFolder.OpenAndFindObjects(cancelOpenAndFindObjects)
          ' Collapse expects GetNodeFromObject to find the node that was just added.
          If Not Expand Then
-            Commons.GetNodeFromObject(route, mTrView.Nodes).Collapse()
+            Commons.GetNodeFromObject(rootFolder, mTrView.Nodes).Collapse()
          End If
          Return True
       End Function
@@ -395,8 +395,8 @@ Namespace BrimeBex.AutoCAD_Select
 
          mDwgFiles.Add(newdwg)
          mFileOutList.Add(newdwg)
-         Dim drf As New AutoCadUi.DrawingTreeBuilder(newdwg, mTrView, Me, False, Expand)
-         mBuilders.Add(drf)
+         Dim builder As New AutoCadUi.DrawingTreeBuilder(newdwg, mTrView, Me, False, Expand)
+         mBuilders.Add(builder)
          If Not selectOpts.OpenDrawingLater Then newdwg.OpenAndFindObjects()
          If Not Expand Then
             Commons.GetNodeFromObject(newdwg, mTrView.Nodes).Collapse()
@@ -486,10 +486,10 @@ Namespace BrimeBex.AutoCAD_Select
                   ' Jumping out of the Using block still disposes the progress bar. Drawings added
                   ' before the cancel stay in the tree. The result is True whenever the dialog was
                   ' confirmed, even if files were refused; their messages are not shown.
-                  If ProgBar.CancelClicked Then GoTo OverwrittenConfirmation
+                  If ProgBar.CancelClicked Then GoTo DoneAdding
                Next
             End Using
-OverwrittenConfirmation:
+DoneAdding:
             Return True
          End If
          Return False
@@ -512,10 +512,10 @@ OverwrittenConfirmation:
                   If Not ShowSheetSet(path, msg) Then MessageBoxX.Show(msg)
                   count += 1
                   pBar.Running("Drawing: " & IO.Path.GetFileName(path), count / dsts.Length * 100)
-                  If pBar.CancelClicked Then GoTo OverwrittenConfirmation
+                  If pBar.CancelClicked Then GoTo DoneAdding
                Next
             End Using
-OverwrittenConfirmation:
+DoneAdding:
             MessageBoxX.Release()
             Return True
          End If
@@ -541,10 +541,10 @@ OverwrittenConfirmation:
                   End Try
                   count += 1
                   pBar.Running("DSD File: " & IO.Path.GetFileName(path), count / dsds.Length * 100)
-                  If pBar.CancelClicked Then GoTo OverwrittenConfirmation
+                  If pBar.CancelClicked Then GoTo DoneAdding
                Next
             End Using
-OverwrittenConfirmation:
+DoneAdding:
             Return True
          End If
          Return False
@@ -610,10 +610,10 @@ OverwrittenConfirmation:
          ' there is no division by zero.
          Dim total As Integer = Me.mDwgFiles.Count + Me.mDwgFolds.Count * 2
          Using pBar
-            For Each dwg In Me.mDwgFolds
-               dwg.OpenAndFindObjects(cancel)
+            For Each fold In Me.mDwgFolds
+               fold.OpenAndFindObjects(cancel)
                count += 2
-               pBar.Running("Load drawings in folder: " & dwg.Name, count / total * 100)
+               pBar.Running("Load drawings in folder: " & fold.Name, count / total * 100)
                ' A cancel from a folder's own loading also stops the whole load. The file loop
                ' checks only the progress bar's cancel button.
                If pBar.CancelClicked Or cancel Then
@@ -675,14 +675,14 @@ OverwrittenConfirmation:
          For Each obj In mFileOutList
             Dim dwgf As DrawingFolder = TryCast(obj, DrawingFolder)
             Dim dwg As DrawingFile = TryCast(obj, DrawingFile)
-            Dim svsh As AutoCAD_SheetSet.SheetSet = TryCast(obj, AutoCAD_SheetSet.SheetSet)
+            Dim sheetSet As AutoCAD_SheetSet.SheetSet = TryCast(obj, AutoCAD_SheetSet.SheetSet)
             Dim dsd As AutoCAD_SheetSet.dsdSet = TryCast(obj, AutoCAD_SheetSet.dsdSet)
             If dwgf IsNot Nothing Then
                data &= "1|" & dwgf.Path & vbCrLf
             ElseIf dwg IsNot Nothing Then
                data &= "2|" & dwg.Path & vbCrLf
-            ElseIf svsh IsNot Nothing Then
-               data &= "3|" & svsh.Path & vbCrLf
+            ElseIf sheetSet IsNot Nothing Then
+               data &= "3|" & sheetSet.Path & vbCrLf
             ElseIf dsd IsNot Nothing Then
                data &= "4|" & dsd.Path & vbCrLf
             End If
@@ -696,11 +696,9 @@ OverwrittenConfirmation:
             If nod IsNot Nothing AndAlso nod.Checked Then
                Dim dwgobj As DrawingObject = TryCast(obj, DrawingObject)
                If dwgobj IsNot Nothing Then
-                  Dim fpath As DrawingFile = dwgobj.Parent
-                  data &= "6|" & fpath.Path & vbCrLf
+                  data &= "6|" & dwgobj.Parent.Path & vbCrLf
                End If
-               Dim txt As String = SheetFullPath(obj)
-               data &= "5|" & txt & vbCrLf
+               data &= "5|" & CheckKey(obj) & vbCrLf
             End If
          Next
          Return data
@@ -711,7 +709,7 @@ OverwrittenConfirmation:
       ''' for a sheet, "C:\a.dwg|Door" for a drawing object, or the plain path for a root. Anything
       ''' else gives an empty string.
       ''' </summary>
-      Private Function SheetFullPath(ByVal obj As Object) As Object
+      Private Function CheckKey(ByVal obj As Object) As String
          Dim sheet As AutoCAD_SheetSet.Sheet = TryCast(obj, AutoCAD_SheetSet.Sheet)
          Dim dwgobj As DrawingObject = TryCast(obj, DrawingObject)
          Dim dsd As AutoCAD_SheetSet.dsdSheet = TryCast(obj, AutoCAD_SheetSet.dsdSheet)
@@ -724,15 +722,15 @@ OverwrittenConfirmation:
          ElseIf dsd IsNot Nothing Then
             fpath = dsd.Parent.Path & "|" & dsd.Name
          Else
-            Dim svsh As AutoCAD_SheetSet.SheetSet = TryCast(obj, AutoCAD_SheetSet.SheetSet)
+            Dim sheetSet As AutoCAD_SheetSet.SheetSet = TryCast(obj, AutoCAD_SheetSet.SheetSet)
             Dim subset As AutoCAD_SheetSet.SubSet = TryCast(obj, AutoCAD_SheetSet.SubSet)
             Dim dwgf As DrawingFolder = TryCast(obj, DrawingFolder)
             Dim dsdset As AutoCAD_SheetSet.dsdSet = TryCast(obj, AutoCAD_SheetSet.dsdSet)
             Dim dwg As DrawingFile = TryCast(obj, DrawingFile)
             If dwg IsNot Nothing Then
                fpath = dwg.Path
-            ElseIf svsh IsNot Nothing Then
-               fpath = svsh.Path
+            ElseIf sheetSet IsNot Nothing Then
+               fpath = sheetSet.Path
             ElseIf subset IsNot Nothing Then
                fpath = subset.Owner.Path & "|" & subset.Title
             ElseIf dwgf IsNot Nothing Then
@@ -807,14 +805,14 @@ OverwrittenConfirmation:
             Next
             ' Checks are applied only after every line has been processed, so all roots and
             ' reopened drawings exist first. Matching is case-insensitive.
-            Dim sm As Collection = Me.AllItems(True)
-            For Each dwgObjSet In sm
-               Dim fpath As String = SheetFullPath(dwgObjSet)
+            Dim items As Collection = Me.AllItems(True)
+            For Each item In items
+               Dim fpath As String = CheckKey(item)
                fpath = fpath.ToLower
                Dim found As Boolean = False
                For Each s In checkItem
                   If fpath = s Then
-                     Dim nod As TreeNode = GetNodeFromObject(dwgObjSet)
+                     Dim nod As TreeNode = GetNodeFromObject(item)
                      nod.Checked = True
                      Do While nod.Parent IsNot Nothing
                         nod.Parent.Expand()
