@@ -50,10 +50,10 @@ Public Class DrawingFile
     Public ReadOnly Property Parent_Root() As DrawingFolder
         Get
             If _DwgParent Is Nothing Then Return Nothing
-            Dim x As DrawingFolder = _DwgParent
+            Dim folder As DrawingFolder = _DwgParent
             While True
-                If x.Parent Is Nothing Then Return x
-                x = x.Parent
+                If folder.Parent Is Nothing Then Return folder
+                folder = folder.Parent
             End While
         End Get
     End Property
@@ -136,7 +136,7 @@ Public Class DrawingFile
     End Sub
 
     Private Sub UpdateHiddenObjects()
-        Dim tName As String = ObjectNameWildCard
+        Dim wildCard As String = ObjectNameWildCard
 
         ' Hidden objects are first moved back, so the filter always runs on the full set. Objects
         ' hidden through HideObject become visible again.
@@ -144,18 +144,18 @@ Public Class DrawingFile
         _DwgObjectsHidden.Clear()
 
         ' An empty wildcard or "*" shows everything.
-        If tName <> "" And tName <> "*" Then
-            Dim tList As New List(Of DrawingObject)
+        If wildCard <> "" And wildCard <> "*" Then
+            Dim hidden As New List(Of DrawingObject)
             For Each d As DrawingObject In _dwgObjects
                 ' Both sides are upper-cased because Like compares case-sensitively under the
                 ' default Option Compare Binary. For example, "A*" keeps "abc" and hides "XY".
-                If d.Name.ToUpper Like tName = False Then tList.Add(d)
+                If d.Name.ToUpper Like wildCard = False Then hidden.Add(d)
             Next
-            For Each d As DrawingObject In tList
+            For Each d As DrawingObject In hidden
 
                 _dwgObjects.Remove(d)
             Next
-            _DwgObjectsHidden = tList
+            _DwgObjectsHidden = hidden
         End If
     End Sub
     Private Sub New()
@@ -202,10 +202,9 @@ Public Class DrawingFile
         ' Cache key is the upper-cased type name, a bar, then the path, for example "LAYER|" &
         ' Path. A cached result is reused for any file with the same type and path, whatever its
         ' wildcard or parent.
-        Dim SavedDwgName As String = ObjectTypeName & "|" & Path
-        If SavedDrawingFiles.ContainsKey(SavedDwgName) Then
-            Dim sDwg As DrawingFile = SavedDrawingFiles(SavedDwgName)
-            Me.CopyObjectsFrom(sDwg)
+        Dim cacheKey As String = ObjectTypeName & "|" & Path
+        If SavedDrawingFiles.ContainsKey(cacheKey) Then
+            Me.CopyObjectsFrom(SavedDrawingFiles(cacheKey))
             Exit Sub
         End If
 
@@ -220,8 +219,6 @@ Public Class DrawingFile
                     Dim _trans As Transaction = Commons1.NewTrans(_Db)
                     Dim newdwg As New AcadDrawing(_Db, _trans)
                     Try
-                        Dim tmpObj As DrawingObject
-
                         Select Case ObjectTypeName
                             Case "LAYOUT"
                                 Dim _LayoutDbDct As DBDictionary = _trans.GetObject(_Db.LayoutDictionaryId, OpenMode.ForRead)
@@ -229,8 +226,7 @@ Public Class DrawingFile
                                     Dim cLo As Layout = _trans.GetObject(itm.Value, OpenMode.ForRead)
                                     ' LAYOUT skips the Model tab, while ALLLAYOUTS keeps it.
                                     If cLo.ModelType = False Then
-                                        tmpObj = New DrawingObject(cLo.LayoutName, Me, cLo.TabOrder)
-                                        _dwgObjects.Add(tmpObj)
+                                        _dwgObjects.Add(New DrawingObject(cLo.LayoutName, Me, cLo.TabOrder))
                                     End If
                                 Next
                                 SortLayouts()
@@ -238,8 +234,7 @@ Public Class DrawingFile
                                 Dim _LayoutDbDct As DBDictionary = _trans.GetObject(_Db.LayoutDictionaryId, OpenMode.ForRead)
                                 For Each itm As Autodesk.AutoCAD.DatabaseServices.DBDictionaryEntry In _LayoutDbDct
                                     Dim cLo As Layout = _trans.GetObject(itm.Value, OpenMode.ForRead)
-                                    tmpObj = New DrawingObject(cLo.LayoutName, Me, cLo.TabOrder)
-                                    _dwgObjects.Add(tmpObj)
+                                    _dwgObjects.Add(New DrawingObject(cLo.LayoutName, Me, cLo.TabOrder))
                                 Next
                                 SortLayouts()
                             Case "BLOCK", "XREF"
@@ -251,12 +246,10 @@ Public Class DrawingFile
                                     ' is not NotAnXref.
                                     If ISxref = False AndAlso bTr.XrefStatus = XrefStatus.NotAnXref Then
                                         If bTr.IsLayout = False AndAlso bTr.IsFromExternalReference = False AndAlso bTr.IsAnonymous = False Then
-                                            tmpObj = New DrawingObject(bTr.Name, Me, 0)
-                                            _dwgObjects.Add(tmpObj)
+                                            _dwgObjects.Add(New DrawingObject(bTr.Name, Me, 0))
                                         End If
                                     ElseIf ISxref = True And bTr.XrefStatus <> XrefStatus.NotAnXref Then
-                                        tmpObj = New DrawingObject(bTr.Name, Me, 0)
-                                        _dwgObjects.Add(tmpObj)
+                                        _dwgObjects.Add(New DrawingObject(bTr.Name, Me, 0))
                                     End If
                                 Next
                             Case "LAYER"
@@ -264,8 +257,7 @@ Public Class DrawingFile
                                     Dim lTr As LayerTableRecord = _trans.GetObject(cLtrId, OpenMode.ForRead)
                                     ' Skips xref-dependent layers, whose names contain "|".
                                     If lTr.Name.Contains("|") = False Then
-                                        tmpObj = New DrawingObject(lTr.Name, Me, 0)
-                                        _dwgObjects.Add(tmpObj)
+                                        _dwgObjects.Add(New DrawingObject(lTr.Name, Me, 0))
                                     End If
                                 Next
                             Case "PAGESETUP"
@@ -292,7 +284,7 @@ Public Class DrawingFile
                 ' file.
                 Dim newdrawing As DrawingFile = New DrawingFile(Path, Nothing, ObjectTypeName, "", True)
                 newdrawing.CopyObjectsFrom(Me)
-                SavedDrawingFiles.Add(SavedDwgName, newdrawing)
+                SavedDrawingFiles.Add(cacheKey, newdrawing)
             ' Plug-in handlers fill or replace the list through ByRef. These results are neither
             ' cached nor filtered by the wildcard here.
             Case Else
@@ -303,22 +295,22 @@ Public Class DrawingFile
         End Select
     End Sub
 
-    Friend Sub CopyObjectsFrom(ByVal c As DrawingFile)
+    Friend Sub CopyObjectsFrom(ByVal source As DrawingFile)
         _DoneOpen = True
         _dwgObjects = New List(Of DrawingObject)
         _DwgObjectsHidden = New List(Of DrawingObject)
         ' Visible and hidden objects of the source are merged, so this file's own wildcard decides
         ' what is hidden.
-        If c.DrawingObjects IsNot Nothing Then
-            For Each d In c.DrawingObjects
+        If source.DrawingObjects IsNot Nothing Then
+            For Each d In source.DrawingObjects
                 _dwgObjects.Add(d)
             Next
-            For Each d In c.GetHiddenDrawingObjects()
+            For Each d In source.GetHiddenDrawingObjects()
                 _dwgObjects.Add(d)
             Next
         End If
         UpdateHiddenObjects()
-        _DwgError = c.ErrorMessage
+        _DwgError = source.ErrorMessage
     End Sub
 
 
