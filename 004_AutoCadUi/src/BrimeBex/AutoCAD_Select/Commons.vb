@@ -57,7 +57,6 @@ Public Class Commons
         Dim nrb As New ResultBuffer
         nrb.Add(New TypedValue(LispDataType.ListBegin))
         For Each sel As Object In selected
-            Dim sub_rb As New ResultBuffer
             ' Each selected item holds the drawing path at index 0 and its layout names at index
             ' 1.
             Dim dwgfilepath As String = CType(sel(0), String)
@@ -166,10 +165,10 @@ Public Class Commons
             Return New TypedValue(LispDataType.Text, res)
         End If
     End Function
-    Public Shared Function GetAssociatedSheetSetPath(ByVal data As Database, Optional ByVal setnewpath As String = Nothing) As String
+    Public Shared Function GetAssociatedSheetSetPath(ByVal db As Database, Optional ByVal setnewpath As String = Nothing) As String
         ' An empty string means the drawing has no sheet set data at all, while Nothing (below)
         ' means the data exists but holds no file name entry.
-        If data.NamedObjectsDictionaryId = ObjectId.Null Then
+        If db.NamedObjectsDictionaryId = ObjectId.Null Then
             Return ""
         End If
 
@@ -177,8 +176,8 @@ Public Class Commons
         Dim AcSheetSetDataId As ObjectId
         Dim ssFileNameId As ObjectId
         Dim namedDict As DBDictionary
-        Using tr As Transaction = data.TransactionManager.StartTransaction
-            namedDict = tr.GetObject(data.NamedObjectsDictionaryId, OpenMode.ForRead)
+        Using tr As Transaction = db.TransactionManager.StartTransaction
+            namedDict = tr.GetObject(db.NamedObjectsDictionaryId, OpenMode.ForRead)
             Try
                 ' GetAt throws when the key is missing; the empty catch leaves the id as
                 ' ObjectId.Null, which the next check turns into a return.
@@ -236,35 +235,35 @@ Public Class Commons
     Public Shared Sub FindLayout(ByVal sheet As Sheet, ByVal mdwg As AcadDrawing)
         Dim t As Transaction = mdwg.Transaction
         Dim LayoutId As ObjectId
-        Dim besoug As Autodesk.AutoCAD.DatabaseServices.Layout = Nothing
-        ' A layout that does not match is reset to Nothing, so after the loop besoug is set only
+        Dim foundLayout As Autodesk.AutoCAD.DatabaseServices.Layout = Nothing
+        ' A layout that does not match is reset to Nothing, so after the loop foundLayout is set only
         ' on a handle match.
         For Each kvp As DictionaryEntry In mdwg.Layouts(OpenMode.ForRead)
             LayoutId = CType(kvp.Value, ObjectId)
-            besoug = t.GetObject(LayoutId, OpenMode.ForRead)
-            If besoug.Handle.ToString = sheet.LayoutHandle Then
+            foundLayout = t.GetObject(LayoutId, OpenMode.ForRead)
+            If foundLayout.Handle.ToString = sheet.LayoutHandle Then
                 Exit For
             Else
-                besoug = Nothing
+                foundLayout = Nothing
             End If
         Next
         ' A sheet with no matching layout gets an empty name rather than Nothing.
-        If besoug Is Nothing Then
+        If foundLayout Is Nothing Then
             sheet.FoundLayoutName = ""
         Else
-            sheet.FoundLayoutName = besoug.LayoutName
+            sheet.FoundLayoutName = foundLayout.LayoutName
         End If
     End Sub
     Public Shared Sub FindLayouts(ByVal sheetset As SheetSet)
         AutoCAD_SheetSet.SheetSet.Activate("<ACTIVATION_KEY>", "")
         Commons1.Activate("<ACTIVATION_KEY>")
 
-        Dim NowProcesseds As New List(Of Sheet)
+        Dim processedSheets As New List(Of Sheet)
         For Each subset As SubSet In sheetset.Root.SubSets
             For Each sheet As Sheet In subset.Sheets
                 ' The list stops a drawing file from being opened again once its sheets have been
                 ' handled.
-                If Not NowProcesseds.Contains(sheet) Then
+                If Not processedSheets.Contains(sheet) Then
                     Dim openedByIt As Document = Nothing
                     Dim tdb As Database = Commons1.OpenDwgAsHiddenDatabase(sheet.FilePath, openedByIt)
                     Dim twg As Transaction = tdb.TransactionManager.StartTransaction
@@ -274,7 +273,7 @@ Public Class Commons
                         For Each sset As SubSet In sheetset.Root.SubSets
                             For Each tsheet As Sheet In subset.Sheets
                                 If sheet.FilePath = tsheet.FilePath Then
-                                    NowProcesseds.Add(sheet)
+                                    processedSheets.Add(sheet)
                                     FindLayout(tsheet, adwg)
                                 End If
                             Next
