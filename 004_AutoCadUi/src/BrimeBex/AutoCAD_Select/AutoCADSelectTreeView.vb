@@ -278,15 +278,15 @@ Namespace BrimeBex.AutoCAD_Select
          ' folder is always refused. A subfolder of an existing root is refused only when
          ' NoDuplication is on.
          For Each df In mDwgFolds
-            Dim test_dwf As DrawingFolder = TryCast(df.Has(FolderPath), DrawingFolder)
-            If test_dwf IsNot Nothing Then
-               If test_dwf Is df Then
-                  Dim nn As TreeNode = Commons.GetNodeFromObject(test_dwf, mTrView.Nodes)
+            Dim existing As DrawingFolder = TryCast(df.Has(FolderPath), DrawingFolder)
+            If existing IsNot Nothing Then
+               If existing Is df Then
+                  Dim nn As TreeNode = Commons.GetNodeFromObject(existing, mTrView.Nodes)
                   Me.mTrView.SelectedNode = nn
                   msg = ("Folder already exists in TreeView.")
                   Return False
                ElseIf selectOpts.NoDuplication Then
-                  Dim nn As TreeNode = Commons.GetNodeFromObject(test_dwf, mTrView.Nodes)
+                  Dim nn As TreeNode = Commons.GetNodeFromObject(existing, mTrView.Nodes)
                   Me.mTrView.SelectedNode = nn
                   msg = ("Folder already exists in TreeView.")
                   Return False
@@ -380,10 +380,10 @@ Namespace BrimeBex.AutoCAD_Select
          Next
          If selectOpts.NoDuplication Then
             For Each df In mDwgFolds
-               Dim test_dwf As Object = df.Has(dwgPath.ToLower)
-               If test_dwf IsNot Nothing Then
-                  If test_dwf IsNot Nothing Then
-                     Dim nn As TreeNode = Commons.GetNodeFromObject(test_dwf, mTrView.Nodes)
+               Dim existing As Object = df.Has(dwgPath.ToLower)
+               If existing IsNot Nothing Then
+                  If existing IsNot Nothing Then
+                     Dim nn As TreeNode = Commons.GetNodeFromObject(existing, mTrView.Nodes)
                      Me.mTrView.SelectedNode = nn
                      msg = ("Folder already exists in TreeView: " & IO.Path.GetFileName(dwgPath))
                      Return False
