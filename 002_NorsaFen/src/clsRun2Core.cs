@@ -166,7 +166,7 @@ namespace NorsaFen
             if (Plot.IsPlotToFile(ps))
             {
                 string fileName = string.IsNullOrEmpty(sheet.outputfilename) ? name : sheet.outputfilename;
-                if (!md_Commands0.CheckValidFileName(fileName) || fileName.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0)
+                if (!md_Commands.CheckValidFileName(fileName) || fileName.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0)
                     return "Error: invalid file name: " + fileName;
                 string folder = string.IsNullOrEmpty(sheet.outputfolder) ? Path.GetDirectoryName(dwg.Database.Filename) : sheet.outputfolder;
                 if (!string.IsNullOrEmpty(sheet.subfolders))

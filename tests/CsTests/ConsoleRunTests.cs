@@ -56,7 +56,7 @@ namespace CsTests
             job.Save2File(jobFile);
             clsRun2Core.inputjsonfilepath = jobFile;   // rooted: PublishDST uses it as it is
 
-            md_Commands0.PublishDST();
+            md_Commands.PublishDST();
 
             List<plotSheet> results = clsRun2Core.FromFile(jobFile).sheets;
             string pdf1 = Path.Combine(dir, "out", "A-101.pdf"), pdf2 = Path.Combine(dir, "out", "Sub", "Dir", "A-102.pdf");

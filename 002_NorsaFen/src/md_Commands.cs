@@ -13,7 +13,7 @@ using EncodedStrings;
 namespace NorsaFen
 
 {
-    public class md_Commands0
+    public class md_Commands
     {
        /// <summary>
        /// CommandFlags.Session runs the command in the application context rather than in one
