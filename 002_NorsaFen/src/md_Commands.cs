@@ -25,7 +25,7 @@ namespace NorsaFen
 
             // The setting holds a file name or a path relative to the add-in folder; Path.Combine
             // returns it unchanged if it is already rooted.
-            string jsonfile = Conversions.ToString(clsRun2Core.inputjsonfilepath);
+            string jsonfile = clsRun2Core.inputjsonfilepath;
             // The same resolved path is used both to load and to save, so results are written back
             // into the file they were read from.
             jsonfile = System.IO.Path.Combine(clsRun2Core.GetAppFolderPath(), jsonfile);
@@ -68,45 +68,41 @@ namespace NorsaFen
                 // SetProjectError and ClearProjectError keep the VB Err object in step with the
                 // caught exception. The error is cleared once the message is written.
                 ProjectData.SetProjectError(ex);
-                ArgumentException ex2 = ex;
                 if (BrimeBex.Commons1.ThisEditor() != null)
                 {
-                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex2.Message);
+                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex.Message);
                 }
 
                 ProjectData.ClearProjectError();
             }
-                catch (PathTooLongException ex3)
+                catch (PathTooLongException ex)
             {
-                ProjectData.SetProjectError(ex3);
-                PathTooLongException ex4 = ex3;
+                ProjectData.SetProjectError(ex);
                 if (BrimeBex.Commons1.ThisEditor() != null)
                 {
-                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex4.Message);
+                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex.Message);
                 }
 
                 ProjectData.ClearProjectError();
             }
-            catch (NotSupportedException ex5)
+            catch (NotSupportedException ex)
             {
-                ProjectData.SetProjectError(ex5);
+                ProjectData.SetProjectError(ex);
 
-                NotSupportedException ex6 = ex5;
                 if (BrimeBex.Commons1.ThisEditor() != null)
                 {
-                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex6.Message);
+                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex.Message);
                 }
 
                 ProjectData.ClearProjectError();
             }
-            catch (Exception ex7)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex7);
+                ProjectData.SetProjectError(ex);
 
-                Exception ex8 = ex7;
                 if (BrimeBex.Commons1.ThisEditor() != null)
                 {
-                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex8.Message);
+                    BrimeBex.Commons1.ThisEditor().WriteMessage(StringTable.StringAt36() + ex.Message);
                 }
                 ProjectData.ClearProjectError();
             }
