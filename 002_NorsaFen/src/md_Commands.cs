@@ -32,11 +32,11 @@ namespace NorsaFen
             // Activate the required libraries
             PrepareDlls();
             // Load the config from json
-            clsRun2Core mc = clsRun2Core.FromFile(jsonfile);
+            clsRun2Core job = clsRun2Core.FromFile(jsonfile);
             // Run the batch creation
-            mc.Run();
+            job.Run();
             // Save anything back to the json file
-            mc.Save2File(jsonfile);
+            job.Save2File(jsonfile);
         }
         /// <summary>
         /// Activation must happen before FromFile and Run, since both may call into these helper
