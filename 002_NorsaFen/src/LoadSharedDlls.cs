@@ -50,13 +50,13 @@ private static bool isAttached;
         public static void Attach(AppDomain domain = null, Assembly exeAssembly = null)
         {
             // Set the values to the executing assembly if required
-            if ((object)domain == null)
+            if (domain == null)
             {
                 // Defaults let callers attach with no arguments to the current domain and this
                 // assembly.
                 domain = AppDomain.CurrentDomain;
             }
-            if ((object)exeAssembly == null)
+            if (exeAssembly == null)
             {
                 // Called again later, this replaces the assembly whose references are read, but
                 // the event is never hooked twice.
@@ -200,7 +200,6 @@ private static bool isAttached;
                     {
                         ProjectData.SetProjectError(ex);
                         // Ignore any errors - default is used
-                        Exception ex2 = ex;
                         ProjectData.ClearProjectError();
                     }
                 }
@@ -259,7 +258,7 @@ private static bool isAttached;
                 {
                     // Returning null lets the runtime keep searching through other handlers, or
                     // else fail the load.
-                    result = (Assembly)null;
+                    result = null;
                 }
 
 
