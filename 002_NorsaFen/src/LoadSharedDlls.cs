@@ -95,7 +95,7 @@ private static bool isAttached;
         private static Assembly OnAssemblyResolve(object sender, ResolveEventArgs args)
         {
             // Declared outside the try so the finally block can dispose it.
-            List<string>.Enumerator s = default;
+            List<string>.Enumerator extraFolders = default;
 
             // Get our referenced assemblies
             AssemblyName[] referenced_assemblies = executingAssembly.GetReferencedAssemblies();
@@ -231,10 +231,10 @@ private static bool isAttached;
                     {
                         // With an empty list the loop does not run and DLLFilePath keeps its last
                         // candidate.
-                        s = NorsaFen.LoadSharedDlls.ExtraFolders.GetEnumerator();
-                        while (s.MoveNext())
+                        extraFolders = NorsaFen.LoadSharedDlls.ExtraFolders.GetEnumerator();
+                        while (extraFolders.MoveNext())
                         {
-                        string ExtraFolder = s.Current;
+                        string ExtraFolder = extraFolders.Current;
                             // Assume DLL Name
                             DLLFilePath = Path.Combine(ExtraFolder, DLLName + StringTable.StringAt42());
                             if (File.Exists(DLLFilePath))
@@ -245,7 +245,7 @@ private static bool isAttached;
                     {
                         // List<T>.Enumerator is a struct, and disposing it here keeps the
                         // try/finally shape of a foreach.
-                        s.Dispose();
+                        extraFolders.Dispose();
                     }
                 }
                 // At last - the dll path was found
