@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports Autodesk.AutoCAD.Runtime
 Imports BrxApp = Autodesk.AutoCAD.ApplicationServices.Application
 
@@ -98,14 +97,6 @@ Public Class md_Commands
         End Try
         Return Not fi Is Nothing
     End Function
-End Class
-Public Class LoadSharedDlls
-
-    Public Shared ExtraFolders As New List(Of String)
-
-    Public Shared Sub Patch(ByVal domain As AppDomain, ByVal exe_assembly As Assembly)
-        AddInBridge.AssemblyLoader.RegisterResolver(domain, exe_assembly)
-    End Sub
 End Class
 
 End Namespace
