@@ -174,7 +174,7 @@ Public Class PublishRunTests
         Dim lisp As String = Path.Combine(temp, "before plot.lsp")
         File.WriteAllText(lisp, "(princ)" & vbLf)
         PrepareWindow({Path.Combine(temp, "A.dwg"), Path.Combine(temp, "B.dwg")}, {"A", "B"})
-        GetType(frmDSTPublish).GetField("_lastPublishedFile", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, lisp)
+        GetType(frmDSTPublish).GetField("_lispFilePath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, lisp)
 
         frm.PublishButton.PerformClick()
         Assert.False(frm.Visible)
@@ -201,7 +201,7 @@ Public Class PublishRunTests
         Dim lisp As String = Path.Combine(temp, "close.lsp")
         File.WriteAllText(lisp, "(princ)" & vbLf)
         PrepareWindow({Path.Combine(temp, "A.dwg")}, {"A"})
-        GetType(frmDSTPublish).GetField("_lastPublishedFile", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, lisp)
+        GetType(frmDSTPublish).GetField("_lispFilePath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, lisp)
 
         frm.PublishButton.PerformClick()
         Dim line As String = Autodesk.AutoCAD.Internal.CommandQueue.Dequeue()

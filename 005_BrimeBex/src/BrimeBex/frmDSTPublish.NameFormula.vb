@@ -480,12 +480,12 @@ Partial Public Class frmDSTPublish
 
         ' Setting this lets the next search text change reload. RefreshView clears it again at the
         ' end.
-        _isInitialLoad = True
+        _reloadPending = True
         _drawingObjectCount = 0
 
         If TxTitleBlockName.Text <> EmptyString Then LbDesc.Text = PDFSettingsSourceChanged
 
-        TreeviewAcadSelect.ReloadAllDrawings(_defaultFolder, Me)
+        TreeviewAcadSelect.ReloadAllDrawings(_loadingTitle, Me)
 
         ' Passing True skips a second reload in title block mode, since the drawings were just
         ' reloaded above. In sheet mode the items are always loaded.
@@ -494,7 +494,7 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Sub MarkChanged(sender As Object, e As EventArgs) Handles TxTitleBlockName.TextChanged
-        _isInitialLoad = True
+        _reloadPending = True
     End Sub
 
     Private Sub OnSearchTextChanged(sender As Object, e As EventArgs)
@@ -502,7 +502,7 @@ Partial Public Class frmDSTPublish
 
         If _isPublishing Then Exit Sub
         ' Search text changes reload only after a source change or MarkChanged, not on every edit.
-        If _isInitialLoad Then
+        If _reloadPending Then
             TxTitleBlockName.Text = TxTitleBlockName.Text.Trim()
             RefreshView(False)
             UpdateTreeNodeText(PreviewFilenameCheckBox, Nothing)
@@ -515,7 +515,7 @@ Partial Public Class frmDSTPublish
                 _drawingObjectCount = 0
                 If TxTitleBlockName.Text <> EmptyString Then LbDesc.Text = PDFSettingsFromSSName
 
-                TreeviewAcadSelect.ReloadAllDrawings(_defaultFolder, Me)
+                TreeviewAcadSelect.ReloadAllDrawings(_loadingTitle, Me)
             End If
         Else
             _drawingObjectCount = 0
@@ -523,7 +523,7 @@ Partial Public Class frmDSTPublish
             LoadAllItemsWithProgress()
         End If
         OnTreeNodeSelected(DstTreeView, Nothing)
-        _isInitialLoad = False
+        _reloadPending = False
     End Sub
 
     Private Sub HandleEnterKey(sender As Object, e As KeyPressEventArgs) Handles TxTitleBlockName.KeyPress
@@ -594,7 +594,7 @@ Partial Public Class frmDSTPublish
         Dim allobjects As Collection = TreeviewAcadSelect.AllItems(False)
 
         Toolbox.MessageBoxX.Lock(False)
-        Toolbox.MessageBoxX.StartProgressionBarX(_defaultFolder, EmptyString, allobjects.Count, -1, -1, Me)
+        Toolbox.MessageBoxX.StartProgressionBarX(_loadingTitle, EmptyString, allobjects.Count, -1, -1, Me)
 
         For Each dwgObject In allobjects
             Try

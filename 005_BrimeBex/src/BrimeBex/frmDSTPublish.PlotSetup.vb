@@ -301,7 +301,7 @@ Partial Public Class frmDSTPublish
             OutputFolderComboBox.Items.Insert(3, folderPath)   'insert value
             OutputFolderComboBox.Text = folderPath
         End If
-        _toolTip2.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
+        _folderToolTip.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
 
         _isPublishing = previousValue
 
@@ -321,7 +321,7 @@ Partial Public Class frmDSTPublish
             End Try
         ElseIf treeviewAcadSelect.CountDrawings() <> 0 Then
             DstTreeView.SuspendLayout()
-            _currentFilePath = FormulaTextBox.Text.ToUpper()
+            _previewedFormula = FormulaTextBox.Text.ToUpper()
             nodeList = AllNodes(DstTreeView)
             count = 0
             For Each node As TreeNode In nodeList

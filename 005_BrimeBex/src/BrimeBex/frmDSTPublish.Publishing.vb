@@ -231,11 +231,11 @@ Partial Public Class frmDSTPublish
     ''' 100 ms at the 500 ms tick, so the refresh waits for the 1000 ms tick.
     ''' </summary>
     Private Sub CheckRefreshDelay()
-        If _progressTimer IsNot Nothing AndAlso (Now - _lastChangeTime).TotalMilliseconds >= 333 Then
-            RemoveHandler _progressTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
-            _progressTimer.Stop()
-            _progressTimer.Dispose()
-            _progressTimer = Nothing
+        If _previewTimer IsNot Nothing AndAlso (Now - _lastChangeTime).TotalMilliseconds >= 333 Then
+            RemoveHandler _previewTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
+            _previewTimer.Stop()
+            _previewTimer.Dispose()
+            _previewTimer = Nothing
             UpdateTreeNodeText(Nothing, Nothing)
         End If
     End Sub
@@ -244,16 +244,16 @@ Partial Public Class frmDSTPublish
         If PreviewFilenameCheckBox.Checked Then
             ' The comparison is against the upper-cased text, so a change of letter case alone
             ' does not restart the refresh.
-            If _currentFilePath <> FormulaTextBox.Text.ToUpper Then
+            If _previewedFormula <> FormulaTextBox.Text.ToUpper Then
                 _lastChangeTime = Now
                 ' Only one timer runs at a time. Further keystrokes just move _lastChangeTime
                 ' forward, which postpones the refresh.
-                If _progressTimer Is Nothing OrElse Not _progressTimer.Enabled Then
+                If _previewTimer Is Nothing OrElse Not _previewTimer.Enabled Then
                     ' Elapsed is raised on the window's thread, which owns the field and the tree.
-                    _progressTimer = New System.Timers.Timer With {.SynchronizingObject = Me}
-                    AddHandler _progressTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
-                    _progressTimer.Start()
-                    _progressTimer.Interval = 500
+                    _previewTimer = New System.Timers.Timer With {.SynchronizingObject = Me}
+                    AddHandler _previewTimer.Elapsed, Sub(timerSender As Object, args As System.Timers.ElapsedEventArgs) CheckRefreshDelay()
+                    _previewTimer.Start()
+                    _previewTimer.Interval = 500
                 End If
             End If
         End If
@@ -296,7 +296,7 @@ Partial Public Class frmDSTPublish
         If DwgForPageSetupComboBox.SelectedIndex < 0 Then DwgForPageSetupComboBox.SelectedIndex = 0
         If OutputFolderComboBox.SelectedIndex < 0 Then OutputFolderComboBox.SelectedIndex = 0
 
-        _toolTip2.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
+        _folderToolTip.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
         LoadSelectedDatabase()
 
         ' Each pair of radio options is derived from its partner so exactly one of the pair is
@@ -509,16 +509,16 @@ Partial Public Class frmDSTPublish
     Private Sub OnBrowseLispClick(sender As Object, e As EventArgs) Handles CmdLoadLisp.Click
         ' This toggles the file. With none chosen it opens a picker, and with one chosen it clears
         ' it.
-        If _lastPublishedFile = Resources.LabelStrings.EmptyValue Then
+        If _lispFilePath = Resources.LabelStrings.EmptyValue Then
             Dim dialog As New System.Windows.Forms.OpenFileDialog
             dialog.Filter = Resources.LabelStrings.LispFileFilter
             dialog.RestoreDirectory = True
             dialog.Title = Resources.LabelStrings.LispDialogTitle
             If dialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                _lastPublishedFile = dialog.FileName
+                _lispFilePath = dialog.FileName
             End If
         Else
-            _lastPublishedFile = Resources.LabelStrings.EmptyValue
+            _lispFilePath = Resources.LabelStrings.EmptyValue
         End If
 
         UpdateLispLabel()
@@ -527,8 +527,8 @@ Partial Public Class frmDSTPublish
     Private Sub UpdateLispLabel()
         Dim lispName = Resources.LabelStrings.NoneName
 
-        If _lastPublishedFile <> Resources.LabelStrings.EmptyValue Then
-            lispName = IO.Path.GetFileName(_lastPublishedFile)
+        If _lispFilePath <> Resources.LabelStrings.EmptyValue Then
+            lispName = IO.Path.GetFileName(_lispFilePath)
             CmdLoadLisp.Image = Global.AddInBridge.Images.C
         Else
             CmdLoadLisp.Image = Global.AddInBridge.Images.b
@@ -550,7 +550,7 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Sub OnOutputFolderChanged(sender As Object, e As EventArgs) Handles OutputFolderComboBox.SelectedIndexChanged
-        _toolTip2.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
+        _folderToolTip.SetToolTip(OutputFolderComboBox, OutputFolderComboBox.Text)
     End Sub
 
     Private Sub InitializeDocument()
@@ -578,7 +578,7 @@ Partial Public Class frmDSTPublish
             RestoreState(_documentContext.ActiveDocument)
 
             If Not ChPlotTitleBlock.Checked Then
-                _isInitialLoad = True
+                _reloadPending = True
                 OnSearchTextChanged(TxTitleBlockName, Nothing)
             End If
         End If
@@ -655,7 +655,7 @@ Partial Public Class frmDSTPublish
                 .TitleBlockName = TxTitleBlockName.Text
                 .FilenameFormula = FormulaTextBox.Text
                 .treeviewFileList = TreeviewAcadSelect.ToString
-                .lispfilepath = _lastPublishedFile
+                .lispfilepath = _lispFilePath
                 doc.Modified = True
             End With
         End If
@@ -707,7 +707,7 @@ Partial Public Class frmDSTPublish
             ChPlotTitleBlock.Checked = .PlotTitleBlocks
             TxTitleBlockName.Text = .TitleBlockName
             FormulaTextBox.Text = .FilenameFormula
-            _lastPublishedFile = .lispfilepath
+            _lispFilePath = .lispfilepath
             UpdateLispLabel()
             _isPublishing = True
             TreeviewAcadSelect.Clear()

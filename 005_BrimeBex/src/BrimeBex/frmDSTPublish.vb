@@ -20,7 +20,7 @@ Partial Public Class frmDSTPublish
     ''' </summary>
     Private WithEvents AcadSelectTreeView As AutoCADSelectTreeView 'Treeview
     Private _isPublishing As Boolean
-    Private _toolTip2 As New System.Windows.Forms.ToolTip
+    Private _folderToolTip As New System.Windows.Forms.ToolTip
 
 #Region "Printing variables"
 
@@ -33,7 +33,7 @@ Partial Public Class frmDSTPublish
 
 #End Region ' Printing variables
 
-    Private _currentFilePath As String
+    Private _previewedFormula As String
     Private _handlingTreeSelect As Boolean
     ''' <summary>
     ''' Shared across all instances, so every open publish window writes through the same log
@@ -44,9 +44,9 @@ Partial Public Class frmDSTPublish
     Private _drawingPath As String
 
     Private _selectedPlotSettings As PlotSettings
-    Private _progressTimer As Timers.Timer
+    Private _previewTimer As Timers.Timer
     Private _lastChangeTime As Date
-    Private _lastPublishedFile As String
+    Private _lispFilePath As String
 #End Region
 
 
@@ -82,14 +82,14 @@ Partial Public Class frmDSTPublish
     ''' depends on this order.
     ''' </summary>
     Private _dateFormats() As String = {Global.Resources.LabelStrings.DateFormat1(), Global.Resources.LabelStrings.DateFormat2(), Global.Resources.LabelStrings.DateFormat3(), Global.Resources.LabelStrings.DateFormat4(), Global.Resources.LabelStrings.DateFormat5(), Global.Resources.LabelStrings.DateFormat6(), Global.Resources.LabelStrings.DateFormat7(), Global.Resources.LabelStrings.DateFormat8(), Global.Resources.LabelStrings.DateFormat9(), Global.Resources.LabelStrings.DateFormat10()}
-    Private _isInitialLoad As Boolean
+    Private _reloadPending As Boolean
     Private _drawingObjectCount As Integer
 
     ''' <summary>
     ''' Read from resources once, when the instance is built. A value changed after that is not
     ''' picked up until a new form is created.
     ''' </summary>
-    Private _defaultFolder As String = Global.Resources.LabelStrings.DefaultFolder()
+    Private _loadingTitle As String = Global.Resources.LabelStrings.DefaultFolder()
 
 #End Region
 
