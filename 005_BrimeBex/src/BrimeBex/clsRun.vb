@@ -15,15 +15,15 @@ Public Class clsRun
     Public orderitems As Generic.List(Of Object)
     Public mLogs As LogTexts
     Private group_map As Dictionary(Of String, Generic.List(Of String))
-    Private ff As AcadDrawing
+    Private currentDrawing As AcadDrawing
     Private errCount As Integer
     Private oLog As LogText
-    Private orrLog As LogText
+    Private runLog As LogText
     Public [async] As Boolean = False 'when run from Bricscad, Bricscad user control contains Datagridview which doesn't respond until the end of plot (when progressbar shows 100% (total/total)). The DG view is refreshed when the Run_P is run --> become no response --> bad for GUI user experience. Set this variable to TRUE to start run in async mode (use commands to run in order to release GUI) 
     Public currentIndex As Integer
     Public doneloadlisp As Boolean
     Public async_done As Boolean
-    Private subPsList As Generic.List(Of Object)
+    Private drawingItems As Generic.List(Of Object)
     Private onlyUI As Boolean = False
     Private acdoc As Autodesk.AutoCAD.ApplicationServices.Document
     Public Sub RunStarts()
@@ -39,7 +39,7 @@ Public Class clsRun
 
     Public Sub RunEnds()
         If acdoc IsNot Nothing Then
-            ' acdoc holds the last drawing kept open in async mode (see Run2).
+            ' acdoc holds the last drawing kept open in async mode (see PlotDrawing).
             acdoc.CloseAndDiscard()
         End If
         ReSetVars()
@@ -56,13 +56,13 @@ Public Class clsRun
                 End If
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            orrLog.AddContent("ERROR: " & ex.Message, False)
+            runLog.AddContent("ERROR: " & ex.Message, False)
         End Try
     End Sub
 
     Public Sub Run()
         mLogs = New Toolbox.LogTexts(My.Resources.MSG7, My.Resources.MSG6)
-        orrLog = mLogs.Add(My.Resources.MSG10, "", False)
+        runLog = mLogs.Add(My.Resources.MSG10, "", False)
         If Parent.lispfilepath <> "" AndAlso File.Exists(Parent.lispfilepath) Then
             ' Backslash is the escape character inside a LISP string literal, so the path is
             ' passed to (load) with forward slashes.
@@ -75,12 +75,12 @@ Public Class clsRun
             md_Commands.async_clsRun = Me
             RunDwgNext()
         Else 'not async
-            Run0()
+            RunSync()
         End If
         
     End Sub
 
-    Public Sub Run0()
+    Public Sub RunSync()
         RunStarts()
         Try
             currentIndex = 0
@@ -95,7 +95,7 @@ Public Class clsRun
                 currentIndex += 1
             Next
         Catch ex As System.Exception
-            orrLog.AddContent("ERROR: " & ex.Message, False)
+            runLog.AddContent("ERROR: " & ex.Message, False)
         End Try
         RunEnds()
     End Sub
@@ -116,11 +116,11 @@ Public Class clsRun
             MessageBoxX.NextStepForward(1, dwg.Key)
             If Not doneloadlisp Then 'begin new file to run, load file only, not start plot yet!
                 errCount = 0 'reset error log
-                orrLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
+                runLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
 
                 oLog = mLogs.Add(System.IO.Path.GetFileName(dwg.Key), "", False)
-                Run1(dwg)
-                ' Run1 has changed the active document, so the load goes to the drawing just
+                OpenDrawingFile(dwg)
+                ' OpenDrawingFile has changed the active document, so the load goes to the drawing just
                 ' opened.
                 adoc = ThisDocument()
                 ' Each drawing takes two passes in async mode. This pass opens the drawing and
@@ -131,15 +131,14 @@ Public Class clsRun
                 doneloadlisp = True
             Else
                 Try
-                    If errCount = 0 Then Run2(dwg)
+                    If errCount = 0 Then PlotDrawing(dwg)
                     oLog.AddSectionBreak()
                 Catch ex As System.Exception
                     oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
                     oLog.AddSectionBreak()
                 End Try
                 If errCount > 0 Then
-                    Dim m = errCount.ToString & My.Resources.MSG5
-                    oLog.Status = m
+                    oLog.Status = errCount.ToString & My.Resources.MSG5
                 Else
                     oLog.Status = "Done"
                 End If
@@ -178,22 +177,21 @@ Public Class clsRun
         Else 'sync run
             MessageBoxX.NextStepForward(1, dwg.Key)
             errCount = 0 'reset error log
-            orrLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
+            runLog.AddContent(My.Resources.MSG2 & dwg.Key, False)
 
             oLog = mLogs.Add(System.IO.Path.GetFileName(dwg.Key), "", False)
             Try
-                Run1(dwg)
-                ' Run1 counts an error when the drawing did not open; the active document is
+                OpenDrawingFile(dwg)
+                ' OpenDrawingFile counts an error when the drawing did not open; the active document is
                 ' then another one, which is neither plotted nor closed.
-                If errCount = 0 Then Run2(dwg)
+                If errCount = 0 Then PlotDrawing(dwg)
                 oLog.AddSectionBreak()
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 oLog.AddContent(My.Resources.MSG4 & ex.Message, False)
                 oLog.AddSectionBreak()
             End Try
             If errCount > 0 Then
-                Dim m = errCount.ToString & My.Resources.MSG5
-                oLog.Status = m
+                oLog.Status = errCount.ToString & My.Resources.MSG5
             Else
                 oLog.Status = "Done"
             End If
@@ -208,9 +206,9 @@ Public Class clsRun
     ''' <summary>
     ''' Open drawing file
     ''' </summary>
-    Private Sub Run1(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
+    Private Sub OpenDrawingFile(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
         Dim filename As String = dwg.Key.ToUpper
-        subPsList = dwg.Value
+        drawingItems = dwg.Value
         onlyUI = False
         Dim adoc As Autodesk.AutoCAD.ApplicationServices.Document
         Try
@@ -223,19 +221,19 @@ Public Class clsRun
         Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = adoc
     End Sub
 
-    Private Sub Run2(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
+    Private Sub PlotDrawing(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
         Dim acad_doc = ThisDocument()
         ' The document must be locked to change it from outside a command context.
         Using acad_doc.LockDocument()
             Dim tr = NewTrans(Nothing)
-            ff = New AcadDrawing(ThisDatabase, tr)
+            currentDrawing = New AcadDrawing(ThisDatabase, tr)
             Using tr
                 ' A failing item is counted and logged without stopping the rest; the transaction
                 ' is committed once after all items.
-                For Each subPs In subPsList
+                For Each item In drawingItems
                     Try
                         oLog.AddSectionBreak()
-                        If Not RunPlot(subPs) Then
+                        If Not RunPlot(item) Then
                             errCount += 1
                         End If
                     Catch ex As System.Exception
@@ -258,16 +256,16 @@ Public Class clsRun
         End If
     End Sub
 
-    Private Function RunPlot(obj As Object) As Boolean
+    Private Function RunPlot(item As Object) As Boolean
         'collect name, handle, bound
         Dim layoutName As String
-        Dim newPsName = "" : layoutName = frmDSTPublish.pGetLayoutName(obj, newPsName, ff)
+        Dim titleBlockName = "" : layoutName = frmDSTPublish.pGetLayoutName(item, titleBlockName, currentDrawing)
         Dim layout As Layout
-        Dim sheet = TryCast(obj, AutoCAD_SheetSet.Sheet)
-        Dim dsdSheet = TryCast(obj, AutoCAD_SheetSet.dsdSheet)
-        Dim aSelectObj = TryCast(obj, AutoCAD_Select.DrawingObject)
+        Dim sheet = TryCast(item, AutoCAD_SheetSet.Sheet)
+        Dim dsdSheet = TryCast(item, AutoCAD_SheetSet.dsdSheet)
+        Dim aSelectObj = TryCast(item, AutoCAD_Select.DrawingObject)
         ' A missing layout is logged and returns False, so it counts as an error for this drawing.
-        If ff.Layouts(OpenMode.ForRead).Contains(layoutName) = False Then
+        If currentDrawing.Layouts(OpenMode.ForRead).Contains(layoutName) = False Then
             oLog.AddContent(My.Resources.MSG18 & layoutName, False)
             Return False
         End If
@@ -276,10 +274,10 @@ Public Class clsRun
             LayoutManager.Current.CurrentLayout = layoutName
         Catch ex As System.Exception 'no problem
         End Try
-        layout = ff.CurLayout(OpenMode.ForRead)
-        oLog.AddContent("In drawing file: " & ff.Database.Filename, False)
-        If newPsName <> "" Then
-            oLog.AddContent("Run plot with page setup: " & newPsName, False)
+        layout = currentDrawing.CurLayout(OpenMode.ForRead)
+        oLog.AddContent("In drawing file: " & currentDrawing.Database.Filename, False)
+        If titleBlockName <> "" Then
+            oLog.AddContent("Run plot with page setup: " & titleBlockName, False)
         Else
             oLog.AddContent("Run plot with page setup: " & layout.LayoutName, False)
         End If
@@ -293,7 +291,7 @@ Public Class clsRun
             If layout.PlotSettingsName = "" Then
                 newPs.CopyFrom(layout)
             Else
-                Dim ps = Plot.GetPlotSettings(ff.Database, True, True, ff.Transaction)
+                Dim ps = Plot.GetPlotSettings(currentDrawing.Database, True, True, currentDrawing.Transaction)
                 For Each nps As PlotSettings In ps
                     If nps.PlotSettingsName = layout.PlotSettingsName Then
                         newPs.CopyFrom(nps)
@@ -308,7 +306,7 @@ Public Class clsRun
             ' A separate copy is used when the model type differs or a block is plotted by window.
             ' PlotBlockReference rewrites the window, plot type and scale, which would otherwise
             ' change selectedPs for every later item.
-            If selectedPs.ModelType <> layout.ModelType Or newPsName <> "" Then
+            If selectedPs.ModelType <> layout.ModelType Or titleBlockName <> "" Then
                 newPs = Plot.ClonePlotsetting(selectedPs, layout, False, True)
             Else
                 newPs = selectedPs
@@ -341,7 +339,7 @@ Public Class clsRun
                 ' The sentinel text must match the option value exactly; AddToGroupMap compares
                 ' the same literal.
                 If ofol = "Same As Drawing" Then
-                    ofol = Path.GetDirectoryName(ff.Document.Name)
+                    ofol = Path.GetDirectoryName(currentDrawing.Document.Name)
                 ElseIf Parent.createSubSetFolder Then
                     If sheet IsNot Nothing Then
                         ofol = Path.Combine(ofol, sheet.SubSetPath(True))
@@ -378,13 +376,13 @@ Public Class clsRun
             End If
             Dim sourcefiles As New Generic.List(Of String)
 
-            If newPsName <> "" Then
-                ' A page setup name here means a title block is plotted by window, which comes
+            If titleBlockName <> "" Then
+                ' A title block name here means the title block is plotted by window, which comes
                 ' from a selected drawing object.
                 Dim bref = TryCast(aSelectObj.XTagObject, BrefData)
-                Result = PlotBlockReference(bref, newPs, savename, ff, sourcefiles)
+                Result = PlotBlockReference(bref, newPs, savename, currentDrawing, sourcefiles)
             Else
-                Result = Plot.RunPlot(newPs, savename, ff.Transaction, sourcefiles, False, 1)
+                Result = Plot.RunPlot(newPs, savename, currentDrawing.Transaction, sourcefiles, False, 1)
             End If
             oLog.AddContent("", False)
             For Each s In sourcefiles
