@@ -12,46 +12,45 @@ Partial Public Class frmDSTPublish
     ''' each end of the layout name. With a six-character layout name, the middle four characters
     ''' are compared.
     ''' </summary>
-    Private Function LoadMatchingBrefs(ByVal dstpath As String, ByVal subSetName As String) As List(Of BrefData)
+    Private Function LoadMatchingBrefs(ByVal drawingPath As String, ByVal layoutName As String) As List(Of BrefData)
         If Me.IsDisposed Then Return Nothing
-        Dim mList As New List(Of BrefData)
-        If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Return mList
+        Dim matches As New List(Of BrefData)
+        If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Return matches
 
-        Dim docBdef As DwgData = DwgData.LoadDrawing(
-            dstpath, {TxTitleBlockName.Text}, True, False, False, Nothing, Nothing)
+        Dim drawingData As DwgData = DwgData.LoadDrawing(
+            drawingPath, {TxTitleBlockName.Text}, True, False, False, Nothing, Nothing)
 
-        ' The subset name is uppercased once here, so the layout comparison below is
+        ' The layout name is uppercased once here, so the layout comparison below is
         ' case-insensitive.
-        subSetName = subSetName.ToUpper
+        layoutName = layoutName.ToUpper
 
-        If Not docBdef.errorOpen Then
-            For Each b As BdefData In docBdef
-                If b.matched Then
-                    For Each br As BrefData In b
-                        If br.layout.StartsWith(Resources.LabelStrings.LayoutPrefix) AndAlso
-                      br.layout.EndsWith(Resources.LabelStrings.LayoutSuffix) AndAlso
-                      br.layout.Substring(1, br.layout.Length - 2).ToUpper = subSetName Then
-                            mList.Add(br)
+        If Not drawingData.errorOpen Then
+            For Each blockDef As BdefData In drawingData
+                If blockDef.matched Then
+                    For Each blockRef As BrefData In blockDef
+                        If blockRef.layout.StartsWith(Resources.LabelStrings.LayoutPrefix) AndAlso
+                      blockRef.layout.EndsWith(Resources.LabelStrings.LayoutSuffix) AndAlso
+                      blockRef.layout.Substring(1, blockRef.layout.Length - 2).ToUpper = layoutName Then
+                            matches.Add(blockRef)
                         End If
                     Next
                 End If
             Next
         End If
 
-        Return mList
+        Return matches
     End Function
 
     Private Sub ProcessSheetSet(ByVal ss As AutoCAD_SheetSet.SheetSet)
         If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Exit Sub
         ' Items that are not sheets are skipped. XTagObject is cleared before reloading, so an
         ' exception leaves Nothing rather than the previous list.
-        For Each item As Object In CType(ss.AllItems, Dictionary(Of String, Object)).Values
-            Dim res As AutoCAD_SheetSet.Sheet = TryCast(item, AutoCAD_SheetSet.Sheet)
-            If res Is Nothing Then Continue For
-            res.XTagObject = Nothing
-            Dim xList As List(Of BrefData) = LoadMatchingBrefs(res.FilePath, res.LayoutName)
-            res.XTagObject = xList
-            TreeviewAcadSelect.GetNodeFromObject(res)
+        For Each item As Object In ss.AllItems.Values
+            Dim sheet As AutoCAD_SheetSet.Sheet = TryCast(item, AutoCAD_SheetSet.Sheet)
+            If sheet Is Nothing Then Continue For
+            sheet.XTagObject = Nothing
+            sheet.XTagObject = LoadMatchingBrefs(sheet.FilePath, sheet.LayoutName)
+            TreeviewAcadSelect.GetNodeFromObject(sheet)
 
         Next
         UpdateCountLabel()
@@ -59,36 +58,33 @@ Partial Public Class frmDSTPublish
 
     Private Sub ProcessDsdSet(ByVal dsdSet As AutoCAD_SheetSet.dsdSet)
         ' The count label is refreshed after each drawing's sheets, not once at the end.
-        For Each resl As List(Of AutoCAD_SheetSet.dsdSheet) In dsdSet.Drawings.Values
-            For Each res As AutoCAD_SheetSet.dsdSheet In resl
-                res.XTagObject = Nothing
-                Dim xList As List(Of BrefData) = LoadMatchingBrefs(res.Path, res.Name)
-                res.XTagObject = xList
-                TreeviewAcadSelect.GetNodeFromObject(res)
+        For Each sheets As List(Of AutoCAD_SheetSet.dsdSheet) In dsdSet.Drawings.Values
+            For Each sheet As AutoCAD_SheetSet.dsdSheet In sheets
+                sheet.XTagObject = Nothing
+                sheet.XTagObject = LoadMatchingBrefs(sheet.Path, sheet.Name)
+                TreeviewAcadSelect.GetNodeFromObject(sheet)
             Next
             UpdateCountLabel()
         Next
     End Sub
-    Private Sub ProcessDrawingObject(ByVal res As AutoCAD_Select.DrawingObject, ByVal mNode As TreeNode)
+    Private Sub ProcessDrawingObject(ByVal drawingItem As AutoCAD_Select.DrawingObject, ByVal mNode As TreeNode)
         ' Title blocks are reloaded only for the configured object type. Other objects keep
         ' whatever XTagObject they already had.
         If TreeviewAcadSelect.selectOpts.ObjectTypeName = Resources.LabelStrings.SelectObjectTypeName() Then
-            With res
+            With drawingItem
                 .XTagObject = Nothing
-                Dim xList As List(Of BrefData) = LoadMatchingBrefs(
+                .XTagObject = LoadMatchingBrefs(
                     .Parent.Path, .Name)
-                .XTagObject = xList
             End With
         End If
-        mNode.Text = res.Name
-        ' hasXref stays False unless preview is on, so nodes turn red only in preview mode.
-        Dim hasXref As Boolean
+        mNode.Text = drawingItem.Name
+        ' hasError stays False unless preview is on, so nodes turn red only in preview mode.
+        Dim hasError As Boolean
         If PreviewFilenameCheckBox.Checked Then
-            Dim sText As String = ResolveDrawingObjectName(res, FormulaTextBox.Text, hasXref)
-            mNode.Text = sText
+            mNode.Text = ResolveDrawingObjectName(drawingItem, FormulaTextBox.Text, hasError)
         End If
 
-        If hasXref Then
+        If hasError Then
             mNode.ForeColor = Color.Red
         Else
             mNode.ForeColor = Color.Black
@@ -149,7 +145,7 @@ Partial Public Class frmDSTPublish
         End If
     End Sub
 
-    Private Sub OnBrowseFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddFolderMenuItem.Click
+    Private Sub OnAddFolderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddFolderMenuItem.Click
         Dim dlgTitles As String() = {Resources.LabelStrings.FolderDialogTitle, Resources.LabelStrings.FolderDialogDescription}
 
         Dim mPath As String = Resources.LabelStrings.Blank
@@ -182,29 +178,29 @@ Partial Public Class frmDSTPublish
         _drawingObjectCount = 0
         LbDesc.Text = Resources.LabelStrings.Blank
         If TxTitleBlockName.Text = Resources.LabelStrings.Blank Then Exit Sub
-        For Each e As Object In TreeviewAcadSelect.AllItems(False)
+        For Each item As Object In TreeviewAcadSelect.AllItems(False)
             Try
-                Dim o As DrawingObject = TryCast(e, DrawingObject)
+                Dim drawingItem As DrawingObject = TryCast(item, DrawingObject)
                 If ChPlotTitleBlock.Checked Then
-                    If Not o Is Nothing AndAlso Not o.XTagObject Is Nothing Then
+                    If Not drawingItem Is Nothing AndAlso Not drawingItem.XTagObject Is Nothing Then
                         _drawingObjectCount += 1
                     End If
                 Else
-                    Dim g As List(Of BrefData) = Nothing
-                    If Not o Is Nothing Then
-                        g = CType(o.XTagObject, List(Of BrefData))
+                    Dim brefList As List(Of BrefData) = Nothing
+                    If Not drawingItem Is Nothing Then
+                        brefList = CType(drawingItem.XTagObject, List(Of BrefData))
                     Else
-                        Dim s As AutoCAD_SheetSet.Sheet = TryCast(e, AutoCAD_SheetSet.Sheet)
-                        If Not s Is Nothing Then
-                            g = CType(s.XTagObject, List(Of BrefData))
+                        Dim sheet As AutoCAD_SheetSet.Sheet = TryCast(item, AutoCAD_SheetSet.Sheet)
+                        If Not sheet Is Nothing Then
+                            brefList = CType(sheet.XTagObject, List(Of BrefData))
                         Else
-                            Dim ds As AutoCAD_SheetSet.dsdSheet = TryCast(e, AutoCAD_SheetSet.dsdSheet)
-                            If Not ds Is Nothing Then
-                                g = CType(ds.XTagObject, List(Of BrefData))
+                            Dim dsdSheetItem As AutoCAD_SheetSet.dsdSheet = TryCast(item, AutoCAD_SheetSet.dsdSheet)
+                            If Not dsdSheetItem Is Nothing Then
+                                brefList = CType(dsdSheetItem.XTagObject, List(Of BrefData))
                             End If
                         End If
                     End If
-                    If Not g Is Nothing Then
+                    If Not brefList Is Nothing Then
                         _drawingObjectCount += 1
                     End If
                 End If
@@ -256,7 +252,7 @@ Partial Public Class frmDSTPublish
     ''' owning sheet set file, and a DSD sheet list uses its first sheet. An unmatched Tag leaves
     ''' the path blank, which leads to the not-found message.
     ''' </summary>
-    Private Sub OnOpenFolderClick2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenDrawingFolderMenuItem.Click
+    Private Sub OnOpenDrawingFolderClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenDrawingFolderMenuItem.Click
         Dim dwgdirectory = Resources.LabelStrings.Blank
         Dim selectedNode As TreeNode = DstTreeView.SelectedNode
         If Not selectedNode Is Nothing Then
@@ -385,10 +381,10 @@ Partial Public Class frmDSTPublish
                     AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.FileNotFound & dwgsheetname)
                     Exit Sub
                 End If
-                Dim x As AcadDocument = AutoCAD_API.GetOrOpenDocument(dwgsheetname, False, False, False, Resources.LabelStrings.Blank)
+                Dim doc As AcadDocument = AutoCAD_API.GetOrOpenDocument(dwgsheetname, False, False, False, Resources.LabelStrings.Blank)
 
                 ' Makes the opened or reused drawing the active document.
-                AcadApplication.DocumentManager.MdiActiveDocument = x
+                AcadApplication.DocumentManager.MdiActiveDocument = doc
 
             Catch ex As System.Exception
                 AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.OpenDrawingError & ex.Message)
