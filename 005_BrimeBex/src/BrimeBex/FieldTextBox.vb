@@ -74,8 +74,8 @@ Public Class FieldTextBox
     ''' <param name="setFocus">The callers pass True: the box gets the focus afterwards, to type on.</param>
     Public Sub InsertFieldToTextBox(ByVal fieldName As String, ByVal setFocus As Boolean)
         If String.IsNullOrEmpty(fieldName) Then Exit Sub
-        Dim open As String = CStr(BracketOpeningField)
-        Dim close As String = CStr(BracketClosingField)
+        Dim open As String = BracketOpeningField
+        Dim close As String = BracketClosingField
 
         If _textBox.SelectionLength = 0 Then
             Dim text As String = _textBox.Text
@@ -108,8 +108,8 @@ Public Class FieldTextBox
         Dim rtb As RichTextBox = _textBox
         If _colouring OrElse _disposed Then Exit Sub
 
-        Dim open As String = CStr(BracketOpeningField)
-        Dim close As String = CStr(BracketClosingField)
+        Dim open As String = BracketOpeningField
+        Dim close As String = BracketClosingField
         Dim text As String = rtb.Text
         Dim selStart As Integer = rtb.SelectionStart
         Dim selLength As Integer = rtb.SelectionLength

@@ -124,7 +124,7 @@ Partial Public Class frmDSTPublish
         Dim savedSettings As New List(Of KeyValuePair(Of String, String))
 
         Dim dwgObject = TryCast(selectedObject, AutoCAD_SheetSet.Sheet)
-        Dim dwgObjectSmaller = TryCast(selectedObject, DrawingObject)
+        Dim drawingItem = TryCast(selectedObject, DrawingObject)
         Dim dsdSheetItem = TryCast(selectedObject, dsdSheet)
         If dwgObject IsNot Nothing Then
             Dim ssSubset = dwgObject.Parent
@@ -167,21 +167,21 @@ Partial Public Class frmDSTPublish
             For Each customProperty In ssheet.SheetSetCustomProps.Values
                 savedSettings.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
             Next
-        ElseIf dwgObjectSmaller IsNot Nothing Then
-            Dim drwfilename = IO.Path.GetFileName(IO.Path.GetDirectoryName(dwgObjectSmaller.Parent.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwPathField, dwgObjectSmaller.Parent.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(dwgObjectSmaller.Parent.Path)))
+        ElseIf drawingItem IsNot Nothing Then
+            Dim drwfilename = IO.Path.GetFileName(IO.Path.GetDirectoryName(drawingItem.Parent.Path))
+            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwPathField, drawingItem.Parent.Path))
+            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(drawingItem.Parent.Path)))
             savedSettings.Add(New KeyValuePair(Of String, String)(DwgFolderNameField, drwfilename))
 
             Dim dummy As String = EmptyString
-            Dim layoutName = pGetLayoutName(dwgObjectSmaller, dummy)
+            Dim layoutName = pGetLayoutName(drawingItem, dummy)
 
-            'from dwgObjectSmaller
+            'from drawingItem
             savedSettings.Add(New KeyValuePair(Of String, String)(LayoutNameField, layoutName))
 
-            Dim thisBrefData = TryCast(dwgObjectSmaller.XTagObject, List(Of BrefData))
+            Dim thisBrefData = TryCast(drawingItem.XTagObject, List(Of BrefData))
             If thisBrefData Is Nothing Then
-                Dim singleBrefData = TryCast(dwgObjectSmaller.XTagObject, BrefData)
+                Dim singleBrefData = TryCast(drawingItem.XTagObject, BrefData)
                 If singleBrefData IsNot Nothing Then
                     thisBrefData = New List(Of BrefData)
                     thisBrefData.Add(singleBrefData)
@@ -228,17 +228,17 @@ Partial Public Class frmDSTPublish
 
     Shared Function pGetLayoutName(sheet As Object, ByRef titleblockname As String, Optional mDwg As AcadDrawing = Nothing) As String
         Dim layoutName As String = EmptyString
-        Dim obj = TryCast(sheet, AutoCAD_SheetSet.Sheet)
+        Dim sheetItem = TryCast(sheet, AutoCAD_SheetSet.Sheet)
         Dim dsdSheetItem = TryCast(sheet, dsdSheet)
         Dim drwObject = TryCast(sheet, DrawingObject)
-        If obj IsNot Nothing Then
+        If sheetItem IsNot Nothing Then
             ' With an open drawing the layout is looked up there first. The stored LayoutName is
             ' the fallback when the lookup finds nothing.
             If mDwg Is Nothing = False Then
-                AutoCAD_Select.Commons.FindLayout(obj, mDwg)
-                layoutName = obj.FoundLayoutName
+                AutoCAD_Select.Commons.FindLayout(sheetItem, mDwg)
+                layoutName = sheetItem.FoundLayoutName
             End If
-            If layoutName = EmptyString Then layoutName = obj.LayoutName
+            If layoutName = EmptyString Then layoutName = sheetItem.LayoutName
         ElseIf dsdSheetItem IsNot Nothing Then
             layoutName = dsdSheetItem.Name
         ElseIf drwObject IsNot Nothing Then
@@ -271,7 +271,7 @@ Partial Public Class frmDSTPublish
         Return strLyt
     End Function
 
-    Private Function CapitalizeWords(ByVal strLyt As String) As Object
+    Private Function UpperCaseFieldNames(ByVal strLyt As String) As Object
         Dim strNewLyt As String
         Dim chrC As Char
         Dim blnUC As Boolean
@@ -325,7 +325,7 @@ Partial Public Class frmDSTPublish
     Private Function ApplyPropertiesToTemplate(ByVal sheetObject As Object, ByVal strLyt As String, ByRef blnError As Boolean) As String
         ' Field names inside brackets are upper-cased first, so a template field matches whatever
         ' case the user typed. Example: "a{name}b" becomes "a{NAME}b".
-        strLyt = CStr(CapitalizeWords(strLyt))
+        strLyt = CStr(UpperCaseFieldNames(strLyt))
         Dim saveItems = CollectProperties(sheetObject)
 
         For Each saveItem In saveItems
@@ -402,8 +402,7 @@ Partial Public Class frmDSTPublish
         If TxProperties.Cursor <> Cursors.Hand Then Exit Sub
         Dim item = GetItemAtCursor()
         If item Is Nothing Then Exit Sub
-        Dim selecteditem As String = item.Text
-        _fieldTextBox.InsertFieldToTextBox(selecteditem, True)
+        _fieldTextBox.InsertFieldToTextBox(item.Text, True)
     End Sub
 
     Private Sub ShowContextMenu(sender As Object, e As EventArgs) Handles OpenButton.Click

@@ -332,26 +332,22 @@ Partial Public Class frmDSTPublish
                 ' The text is reset to the plain name first, so turning preview off restores the
                 ' original names. Nodes whose name formula reports an error are shown in red.
                 node.ForeColor = Color.Black
-                Dim newName As String
                 If sheetItem IsNot Nothing Then
                     node.Text = sheetItem.Title
                     If PreviewFilenameCheckBox.Checked Then
-                        newName = ResolveSheetName(sheetItem, FormulaTextBox.Text, hasError)
-                        node.Text = newName
+                        node.Text = ResolveSheetName(sheetItem, FormulaTextBox.Text, hasError)
                     End If
                     count += 1
                 ElseIf drawingItem IsNot Nothing Then
                     node.Text = drawingItem.Name
                     If PreviewFilenameCheckBox.Checked Then
-                        newName = ResolveDrawingObjectName(drawingItem, FormulaTextBox.Text, hasError)
-                        node.Text = newName
+                        node.Text = ResolveDrawingObjectName(drawingItem, FormulaTextBox.Text, hasError)
                     End If
                     count += 1
                 ElseIf dsdItem IsNot Nothing Then
                     node.Text = dsdItem.Name
                     If PreviewFilenameCheckBox.Checked Then
-                        newName = ResolveDsdSheetName(dsdItem, FormulaTextBox.Text, hasError)
-                        node.Text = newName
+                        node.Text = ResolveDsdSheetName(dsdItem, FormulaTextBox.Text, hasError)
                     End If
                     count += 1
                 End If
@@ -388,16 +384,16 @@ Partial Public Class frmDSTPublish
     Private Sub OnTreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DstTreeView.AfterSelect
         _handlingTreeSelect = True
 
-        Dim obj As Object
-        Dim tv As TreeNode = DstTreeView.SelectedNode
-        If tv Is Nothing Then
+        Dim item As Object
+        Dim node As TreeNode = DstTreeView.SelectedNode
+        If node Is Nothing Then
             txProperties.Items.Clear()
             Exit Sub
         Else
-            obj = AutoCAD_Select.Commons.GetItemFromNode(tv)
+            item = AutoCAD_Select.Commons.GetItemFromNode(node)
             txProperties.Items.Clear()
             ' A selected node with no item behind it closes the form after the message.
-            If obj Is Nothing Then
+            If item Is Nothing Then
                 If Commons1.ThisDatabase() Is Nothing Then
                     AutoCAD_Select.Commons.MessageBoxShow(Resources.LabelStrings.MsgPleaseOpenCurrentDrawing())
                 Else
@@ -407,7 +403,7 @@ Partial Public Class frmDSTPublish
                 _handlingTreeSelect = False
                 Exit Sub
             Else
-                PopulateList(obj)
+                PopulateList(item)
             End If
         End If
 

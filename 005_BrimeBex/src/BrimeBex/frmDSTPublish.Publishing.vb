@@ -122,7 +122,7 @@ Partial Public Class frmDSTPublish
         End If
 
         If ChPublishInBackground.Checked Then
-            Dim jobFilePath = IO.Path.Combine(clsRun2Core.GetAppFolderPath(), CStr(clsRun2Core.inputjson_all_filepath))
+            Dim jobFilePath = IO.Path.Combine(clsRun2Core.GetAppFolderPath(), clsRun2Core.inputjson_all_filepath)
             ' A leftover job file means an earlier background job still holds the slot. Publishing
             ' is refused and the app folder is opened so the file can be inspected.
             If IO.File.Exists(jobFilePath) Then
@@ -200,7 +200,7 @@ Partial Public Class frmDSTPublish
 
             '2- run external application
             Dim appPath As String
-            appPath = IO.Path.Combine(My.Application.Info.DirectoryPath, CStr(clsRun2Core.externalappname))
+            appPath = IO.Path.Combine(My.Application.Info.DirectoryPath, clsRun2Core.externalappname)
             If IO.File.Exists(appPath) Then
                 Try
                     Process.Start(New ProcessStartInfo(appPath, Resources.LabelStrings.EmptyValue) With {.UseShellExecute = False, .WindowStyle = ProcessWindowStyle.Normal})
