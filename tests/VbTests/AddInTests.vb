@@ -83,8 +83,8 @@ Public Class AddInTests
 
     <Fact>
     Public Sub DialogShooterTogglesAndPrintsTheState()
-        BrimeBex.AutoCAD_API.LogOfPublishDST()
-        BrimeBex.AutoCAD_API.LogOfPublishDST()
+        BrimeBex.AutoCAD_API.ToggleDialogShooter()
+        BrimeBex.AutoCAD_API.ToggleDialogShooter()
 
         Assert.Equal(vbLf & "Show dialogs while drawings open: True" & vbLf & "Show dialogs while drawings open: False", out.ToString())
     End Sub

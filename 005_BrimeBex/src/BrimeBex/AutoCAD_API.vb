@@ -1,6 +1,5 @@
 Imports FENROTOR_API
 Imports Autodesk.AutoCAD.Runtime
-Imports comn1 = BrimeBex.Commons1
 
 Namespace BrimeBex
 
@@ -9,12 +8,12 @@ Public Class AutoCAD_API
     ''' Shared across all callers; while True, GetOrOpenDocument creates no watcher, so dialogs
     ''' during opening are not handled by it.
     ''' </summary>
-    Private Shared showPdsDst As Boolean = False
+    Private Shared showDialogs As Boolean = False
 
     <LispFunction("l+FENROTORBatchPublish_DialogShooter")>
-    Public Shared Sub LogOfPublishDST()
-        showPdsDst = Not (showPdsDst)
-        comn1.ThisEditor.WriteMessage(Resources.LabelStrings.DialogShooterLabel & showPdsDst.ToString)
+    Public Shared Sub ToggleDialogShooter()
+        showDialogs = Not (showDialogs)
+        Commons1.ThisEditor.WriteMessage(Resources.LabelStrings.DialogShooterLabel & showDialogs.ToString)
     End Sub
 
     Friend Shared Function GetOrOpenDocument(ByVal dwgPath As String,
@@ -39,14 +38,14 @@ Public Class AutoCAD_API
         If docToReturn Is Nothing Then
             If createTempTitle Then
 
-                If Not showPdsDst Then cadWatcher = New AppMsgWatcher()
+                If Not showDialogs Then cadWatcher = New AppMsgWatcher()
                 Dim waitInfo As String = Resources.LabelStrings.WaitInfo
                 Try
-                    If Not showPdsDst Then cadWatcher.ConnectToCADApp(waitInfo,
+                    If Not showDialogs Then cadWatcher.ConnectToCADApp(waitInfo,
                                              New String() {Resources.LabelStrings.WatchedDialogTitle},
                                              Nothing, Nothing,
                                              tempFolder, Nothing)
-                    docToReturn = comn1.OpenDrawing(dwgPath, isReadOnly)
+                    docToReturn = Commons1.OpenDrawing(dwgPath, isReadOnly)
                 Catch ex As Exception
                     ' Errors from StopControl are swallowed so the open error is what reaches the
                     ' caller.
@@ -64,7 +63,7 @@ Public Class AutoCAD_API
                     End Try
                 End Try
             Else
-                docToReturn = comn1.OpenDrawing(dwgPath, isReadOnly)
+                docToReturn = Commons1.OpenDrawing(dwgPath, isReadOnly)
             End If
         End If
         Return docToReturn
