@@ -55,14 +55,14 @@ Module AssemblyLoader
                 If IO.File.Exists(cfgPath) Then
                     Try
                         Using fs As New IO.FileStream(cfgPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-                            Using sw As New IO.StreamReader(fs)
+                            Using reader As New IO.StreamReader(fs)
                                 Dim aCfgtPath As New List(Of String)
                                 Dim CurLine As String
-                                While Not sw.EndOfStream
+                                While Not reader.EndOfStream
                                     ' Lines are lowercased before token replacement, so the tokens
                                     ' match only in lowercase; the substituted folders keep their
                                     ' own case.
-                                    CurLine = sw.ReadLine.Trim
+                                    CurLine = reader.ReadLine.Trim
                                     CurLine = CurLine.ToLower
                                     CurLine = CurLine.Replace(Resources.LabelStrings.ProgramDataToken, ProgramData)
                                     CurLine = CurLine.Replace(Resources.LabelStrings.ProgramFilesToken, ProgramFiles)

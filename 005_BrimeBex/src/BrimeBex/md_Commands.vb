@@ -86,12 +86,12 @@ Public Class md_Commands
         Dim fi As FileInfo = Nothing
         Try
             fi = New FileInfo(filepath)
-        Catch ArgumentException As System.ArgumentException
-            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & ArgumentException.Message)
-        Catch PathTooLongException As System.IO.PathTooLongException
-            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & PathTooLongException.Message)
-        Catch NotSupportedException As System.NotSupportedException
-            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & NotSupportedException.Message)
+        Catch ex As System.ArgumentException
+            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & ex.Message)
+        Catch ex As System.IO.PathTooLongException
+            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & ex.Message)
+        Catch ex As System.NotSupportedException
+            If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & ex.Message)
         Catch ex As System.Exception
             If Not Commons1.ThisEditor() Is Nothing Then Commons1.ThisEditor().WriteMessage(Resources.LabelStrings.InvalidFileName() & ex.Message)
         End Try
