@@ -128,7 +128,7 @@ Partial Public Class frmDSTPublish
         Dim dsdSheetItem = TryCast(selectedObject, dsdSheet)
         If dwgObject IsNot Nothing Then
             Dim ssSubset = dwgObject.Parent
-            Dim ssheet = dwgObject.Owner
+            Dim sheetSet = dwgObject.Owner
             ' A parent with no parent of its own is the sheet set itself. A sheet directly under
             ' the set therefore gets an empty subset name.
             If ssSubset.Parent Is Nothing Then ssSubset = Nothing
@@ -142,10 +142,10 @@ Partial Public Class frmDSTPublish
             ' Empty keys act as blank separator rows in the list.
             savedSettings.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
 
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNumberField, ssheet.ProjectNumber))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNameField, ssheet.ProjectName))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectPhaseField, ssheet.ProjectPhase))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectMilestoneField, ssheet.ProjectMilestone))
+            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNumberField, sheetSet.ProjectNumber))
+            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNameField, sheetSet.ProjectName))
+            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectPhaseField, sheetSet.ProjectPhase))
+            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectMilestoneField, sheetSet.ProjectMilestone))
             savedSettings.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
 
             savedSettings.Add(New KeyValuePair(Of String, String)(modFenrotorDwgSheet.SheetTitleField, dwgObject.Title))
@@ -164,7 +164,7 @@ Partial Public Class frmDSTPublish
                 savedSettings.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
             Next
             savedSettings.Add(New KeyValuePair(Of String, String)(SheetSetCustomPropsHeaderField, Nothing))
-            For Each customProperty In ssheet.SheetSetCustomProps.Values
+            For Each customProperty In sheetSet.SheetSetCustomProps.Values
                 savedSettings.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
             Next
         ElseIf drawingItem IsNot Nothing Then

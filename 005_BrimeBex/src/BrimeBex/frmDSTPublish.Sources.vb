@@ -95,14 +95,14 @@ Partial Public Class frmDSTPublish
         TreeviewAcadSelect.SetPrimeNodesBold()
     End Sub
     Private Sub OnBrowseSheetSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddSheetSetMenuItem.Click
-        Dim s() As String = Nothing
-        If Not TreeviewAcadSelect.BrowseSheetSet(True, s) Then Exit Sub
+        Dim paths() As String = Nothing
+        If Not TreeviewAcadSelect.BrowseSheetSet(True, paths) Then Exit Sub
         OnDrawingsLoaded()
         BoldPrimeNodes()
         For Each ss As AutoCAD_SheetSet.SheetSet In TreeviewAcadSelect.SheetSets
-            ' Only the first browsed path s(0) is compared, ignoring case. A non-blank output
+            ' Only the first browsed path paths(0) is compared, ignoring case. A non-blank output
             ' folder on the matching sheet set becomes the target folder.
-            If ss.Path.ToUpper = s(0).ToUpper Then
+            If ss.Path.ToUpper = paths(0).ToUpper Then
                 If Not ss.OutputFolderPath = Resources.LabelStrings.Blank Then
                     SetFolderPath(ss.OutputFolderPath)
                 End If
@@ -135,10 +135,10 @@ Partial Public Class frmDSTPublish
         OnDrawingsLoaded()
     End Sub
     Private Sub OnBrowseDrawingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddDwgsMenuItem.Click
-        Dim s() As String = Nothing
+        Dim paths() As String = Nothing
 
         Dim strActiveFmt As String = Resources.LabelStrings.DrawingFileFormat
-        Dim blnPickdwgs As Boolean = TreeviewAcadSelect.BrowseDrawings(True, s, strActiveFmt)
+        Dim blnPickdwgs As Boolean = TreeviewAcadSelect.BrowseDrawings(True, paths, strActiveFmt)
 
         If blnPickdwgs Then
             OnDrawingsLoaded()
@@ -156,8 +156,8 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Sub OnBrowseDsdSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddDsdMenuItem.Click
-        Dim s() As String = Nothing
-        If Not TreeviewAcadSelect.BrowseDsdSet(True, s) Then Exit Sub
+        Dim paths() As String = Nothing
+        If Not TreeviewAcadSelect.BrowseDsdSet(True, paths) Then Exit Sub
         OnDrawingsLoaded()
         BoldPrimeNodes()
     End Sub
@@ -277,14 +277,14 @@ Partial Public Class frmDSTPublish
                             If Not mShet Is Nothing Then
                                 dwgdirectory = System.IO.Path.GetDirectoryName(mShet.FoundFilePath(True))
                             Else
-                                Dim fi As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
-                                If Not fi Is Nothing Then
-                                    dwgdirectory = System.IO.Path.GetDirectoryName(fi.Path)
+                                Dim drawingFile As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
+                                If Not drawingFile Is Nothing Then
+                                    dwgdirectory = System.IO.Path.GetDirectoryName(drawingFile.Path)
                                 Else
-                                    Dim ob As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
-                                    If Not ob Is Nothing Then
-                                        fi = ob.Parent
-                                        dwgdirectory = System.IO.Path.GetDirectoryName(fi.Path)
+                                    Dim drawingObject As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
+                                    If Not drawingObject Is Nothing Then
+                                        drawingFile = drawingObject.Parent
+                                        dwgdirectory = System.IO.Path.GetDirectoryName(drawingFile.Path)
                                     Else
                                         Dim cdsheet As AutoCAD_SheetSet.dsdSheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSheet)
                                         If Not cdsheet Is Nothing Then
@@ -354,14 +354,14 @@ Partial Public Class frmDSTPublish
                 If Not thissheetssheet Is Nothing Then
                     dwgsheetname = thissheetssheet.FoundFilePath(True)
                 Else
-                    Dim fi As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
-                    If Not fi Is Nothing Then
-                        dwgsheetname = fi.Path
+                    Dim drawingFile As AutoCAD_Select.DrawingFile = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingFile)
+                    If Not drawingFile Is Nothing Then
+                        dwgsheetname = drawingFile.Path
                     Else
-                        Dim ob As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
-                        If Not ob Is Nothing Then
-                            fi = ob.Parent
-                            dwgsheetname = fi.Path
+                        Dim drawingObject As AutoCAD_Select.DrawingObject = TryCast(selectedNode.Tag, AutoCAD_Select.DrawingObject)
+                        If Not drawingObject Is Nothing Then
+                            drawingFile = drawingObject.Parent
+                            dwgsheetname = drawingFile.Path
                         Else
                             Dim cdsheet As AutoCAD_SheetSet.dsdSheet = TryCast(selectedNode.Tag, AutoCAD_SheetSet.dsdSheet)
                             If Not cdsheet Is Nothing Then
