@@ -18,7 +18,7 @@ Public Class AutoCAD_API
 
     Friend Shared Function GetOrOpenDocument(ByVal dwgPath As String,
                                        ByVal isReadOnly As Boolean,
-                                       Optional ByRef returnValue As Boolean = False,
+                                       Optional ByRef wasOpen As Boolean = False,
                                        Optional ByVal createTempTitle As Boolean = False,
                                        Optional ByVal tempFolder As String = "") As Autodesk.AutoCAD.ApplicationServices.Document
         Dim docToReturn As Autodesk.AutoCAD.ApplicationServices.Document = Nothing
@@ -31,7 +31,7 @@ Public Class AutoCAD_API
                 docToReturn = doc
                 ' Only ever set to True; a caller's variable keeps its prior value when the
                 ' drawing has to be opened.
-                returnValue = True
+                wasOpen = True
                 Exit For
             End If
         Next

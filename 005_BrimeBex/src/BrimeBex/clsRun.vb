@@ -24,7 +24,7 @@ Public Class clsRun
     Public doneloadlisp As Boolean
     Public async_done As Boolean
     Private drawingItems As Generic.List(Of Object)
-    Private onlyUI As Boolean = False
+    Private wasOpen As Boolean = False
     Private acdoc As Autodesk.AutoCAD.ApplicationServices.Document
     Public Sub RunStarts()
         ' Hides the echo of the (load ...) and "-async" strings that are sent to the command line.
@@ -209,10 +209,10 @@ Public Class clsRun
     Private Sub OpenDrawingFile(dwg As Generic.KeyValuePair(Of String, Generic.List(Of Object)))
         Dim filename As String = dwg.Key.ToUpper
         drawingItems = dwg.Value
-        onlyUI = False
+        wasOpen = False
         Dim adoc As Autodesk.AutoCAD.ApplicationServices.Document
         Try
-            adoc = AutoCAD_API.GetOrOpenDocument(filename, True, onlyUI, True, "")
+            adoc = AutoCAD_API.GetOrOpenDocument(filename, True, wasOpen, True, "")
         Catch ex As System.Exception
             oLog.AddContent(My.Resources.MSG8 & ex.Message, False)
             errCount += 1
@@ -244,7 +244,7 @@ Public Class clsRun
                 tr.Commit()
             End Using
         End Using
-        If Not onlyUI Then
+        If Not wasOpen Then
             ' In async mode the next step is sent to the command line of the active document.
             ' Closing the only open drawing would leave nothing to send it to, so that drawing is
             ' kept in acdoc and closed in RunEnds.
