@@ -9,21 +9,21 @@ Namespace AddInBridge
 Friend Module Images
 
     ''' <summary>Form icon of the publish window.</summary>
-    Public ReadOnly Property E As Icon
+    Public ReadOnly Property PublishFormIcon As Icon
         Get
             Return BlankIcon(16)
         End Get
     End Property
 
     ''' <summary>Lisp button while a lisp file is chosen.</summary>
-    Public ReadOnly Property C As Bitmap
+    Public ReadOnly Property LispChosenImage As Bitmap
         Get
             Return New Bitmap(24, 24)
         End Get
     End Property
 
     ''' <summary>Lisp button while no lisp file is chosen.</summary>
-    Public ReadOnly Property b As Bitmap
+    Public ReadOnly Property NoLispImage As Bitmap
         Get
             Return New Bitmap(24, 24)
         End Get

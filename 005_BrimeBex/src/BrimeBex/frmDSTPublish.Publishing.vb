@@ -461,7 +461,7 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Sub SetFormIcon(sender As Object, e As EventArgs) Handles Me.Shown
-        Icon = Global.AddInBridge.Images.E
+        Icon = Global.AddInBridge.Images.PublishFormIcon
     End Sub
 
     Private Sub OnRestoreFromMinimized(sender As Object, e As EventArgs) Handles Me.Resize
@@ -492,7 +492,7 @@ Partial Public Class frmDSTPublish
         GrMergePDF.Enabled = MergePdfCheckBox.Checked
     End Sub
 
-    Private Sub OnSubSetFolderChanged(sender As Object, e As EventArgs) Handles Me.Disposed
+    Private Sub OnWindowDisposed(sender As Object, e As EventArgs) Handles Me.Disposed
     End Sub
 
     Private Sub OnTreeNodeMouseClick(sender As Object, e As EventArgs) Handles DstTreeView.NodeMouseClick
@@ -529,9 +529,9 @@ Partial Public Class frmDSTPublish
 
         If _lispFilePath <> Resources.LabelStrings.EmptyValue Then
             lispName = IO.Path.GetFileName(_lispFilePath)
-            CmdLoadLisp.Image = Global.AddInBridge.Images.C
+            CmdLoadLisp.Image = Global.AddInBridge.Images.LispChosenImage
         Else
-            CmdLoadLisp.Image = Global.AddInBridge.Images.b
+            CmdLoadLisp.Image = Global.AddInBridge.Images.NoLispImage
         End If
 
         CmdLoadLisp.Text = Resources.LabelStrings.LispLabelPrefix & lispName
@@ -757,11 +757,11 @@ Partial Public Class frmDSTPublish
 
     End Sub
 
-    Private Sub OnFormValidating(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub OnWindowClosing(sender As Object, e As CancelEventArgs) Handles Me.Closing
 
     End Sub
 
-    Private Sub OnFormShown(sender As Object, e As EventArgs) Handles Me.Closed
+    Private Sub OnWindowClosed(sender As Object, e As EventArgs) Handles Me.Closed
 
     End Sub
     Public Property NoAcadDocMode As Boolean

@@ -109,7 +109,7 @@ Partial Public Class frmDSTPublish
             End If
         Next
     End Sub
-    Private Sub OnActivateDocumentClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddCurrentMenuItem.Click, AddAllCurrentDwgsMenuItem.Click
+    Private Sub OnAddOpenDrawingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddCurrentMenuItem.Click, AddAllCurrentDwgsMenuItem.Click
         If sender Is AddCurrentMenuItem Then
             Dim doc As AcadDocument = Commons1.ThisDocument()
             If doc Is Nothing Then

@@ -89,7 +89,7 @@ Partial Public Class frmDSTPublish
     ''' Read from resources once, when the instance is built. A value changed after that is not
     ''' picked up until a new form is created.
     ''' </summary>
-    Private _loadingTitle As String = Global.Resources.LabelStrings.DefaultFolder()
+    Private _loadingTitle As String = Global.Resources.LabelStrings.LoadingDrawingsTitle()
 
 #End Region
 

@@ -177,7 +177,7 @@ Public Module LabelStrings
     Public ReadOnly Property TextPublishMiddle As String = " sheet(s) in "
     Public ReadOnly Property TextPublishSuffix As String = " drawing(s)"
     ' Title of the progress bar shown while drawings are (re)loaded.
-    Public ReadOnly Property DefaultFolder As String = "Loading drawings"
+    Public ReadOnly Property LoadingDrawingsTitle As String = "Loading drawings"
 #End Region
 
 #Region "Control texts"
