@@ -86,7 +86,7 @@ namespace BrimeBex
         }
     }
 
-    /// <summary>Form settings kept as text, file extension, and the drawing's sheet set path.</summary>
+    /// <summary>Form settings kept as text, and a file extension.</summary>
     public static class Commons2
     {
         public const string DwfExtension = ".dwf";
