@@ -68,9 +68,9 @@ Partial Public Class frmDSTPublish
         End Try
     End Sub
 
-    Private Function IsSpecialKey(savedSettingsName As String) As Boolean
-        If (savedSettingsName = EmptyString OrElse
-            (savedSettingsName.StartsWith(BracketOpeningField) AndAlso savedSettingsName.EndsWith(BracketClosingField))
+    Private Function IsSpecialKey(fieldName As String) As Boolean
+        If (fieldName = EmptyString OrElse
+            (fieldName.StartsWith(BracketOpeningField) AndAlso fieldName.EndsWith(BracketClosingField))
              ) Then
             Return True
         End If
@@ -107,12 +107,12 @@ Partial Public Class frmDSTPublish
         If _isPublishing Then Exit Sub
 
         TxProperties.FullRowSelect = True
-        Dim savedSettings As New List(Of KeyValuePair(Of String, String))
-        savedSettings = CollectProperties(selectedObject)
+        Dim properties As New List(Of KeyValuePair(Of String, String))
+        properties = CollectProperties(selectedObject)
 
         TxProperties.Items.Clear()
 
-        For Each item In savedSettings
+        For Each item In properties
             AddListRow(item.Key, item.Value)
         Next
         If _fieldTextBox Is Nothing = False Then
@@ -121,63 +121,63 @@ Partial Public Class frmDSTPublish
     End Sub
 
     Private Function CollectProperties(selectedObject As Object) As List(Of KeyValuePair(Of String, String))
-        Dim savedSettings As New List(Of KeyValuePair(Of String, String))
+        Dim properties As New List(Of KeyValuePair(Of String, String))
 
-        Dim dwgObject = TryCast(selectedObject, AutoCAD_SheetSet.Sheet)
+        Dim sheet = TryCast(selectedObject, AutoCAD_SheetSet.Sheet)
         Dim drawingItem = TryCast(selectedObject, DrawingObject)
         Dim dsdSheetItem = TryCast(selectedObject, dsdSheet)
-        If dwgObject IsNot Nothing Then
-            Dim ssSubset = dwgObject.Parent
-            Dim sheetSet = dwgObject.Owner
+        If sheet IsNot Nothing Then
+            Dim ssSubset = sheet.Parent
+            Dim sheetSet = sheet.Owner
             ' A parent with no parent of its own is the sheet set itself. A sheet directly under
             ' the set therefore gets an empty subset name.
             If ssSubset.Parent Is Nothing Then ssSubset = Nothing
 
-            'from dwgObject
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwNameField, dwgObject.Owner.Name))
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetSetNameField, IIf(ssSubset Is Nothing, EmptyString, dwgObject.Parent.Name)))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwPathField, dwgObject.FoundFilePath(True)))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(dwgObject.FoundFilePath(True))))
-            savedSettings.Add(New KeyValuePair(Of String, String)(LayoutNameField, dwgObject.LayoutName))
+            'from sheet
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwNameField, sheet.Owner.Name))
+            properties.Add(New KeyValuePair(Of String, String)(SheetSetNameField, IIf(ssSubset Is Nothing, EmptyString, sheet.Parent.Name)))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwPathField, sheet.FoundFilePath(True)))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(sheet.FoundFilePath(True))))
+            properties.Add(New KeyValuePair(Of String, String)(LayoutNameField, sheet.LayoutName))
             ' Empty keys act as blank separator rows in the list.
-            savedSettings.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
+            properties.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
 
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNumberField, sheetSet.ProjectNumber))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNameField, sheetSet.ProjectName))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectPhaseField, sheetSet.ProjectPhase))
-            savedSettings.Add(New KeyValuePair(Of String, String)(Commons1.ProjectMilestoneField, sheetSet.ProjectMilestone))
-            savedSettings.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
+            properties.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNumberField, sheetSet.ProjectNumber))
+            properties.Add(New KeyValuePair(Of String, String)(Commons1.ProjectNameField, sheetSet.ProjectName))
+            properties.Add(New KeyValuePair(Of String, String)(Commons1.ProjectPhaseField, sheetSet.ProjectPhase))
+            properties.Add(New KeyValuePair(Of String, String)(Commons1.ProjectMilestoneField, sheetSet.ProjectMilestone))
+            properties.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
 
-            savedSettings.Add(New KeyValuePair(Of String, String)(modFenrotorDwgSheet.SheetTitleField, dwgObject.Title))
-            savedSettings.Add(New KeyValuePair(Of String, String)(modFenrotorDwgSheet.SheetNumberField, dwgObject.Number))
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetDescriptionField, dwgObject.Description))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurrentRevisionField, dwgObject.Revision))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurrentRevisionDateField, dwgObject.RevisionDate))
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetPurposeField, dwgObject.Purpose))
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetCategoryField, dwgObject.Category))
+            properties.Add(New KeyValuePair(Of String, String)(modFenrotorDwgSheet.SheetTitleField, sheet.Title))
+            properties.Add(New KeyValuePair(Of String, String)(modFenrotorDwgSheet.SheetNumberField, sheet.Number))
+            properties.Add(New KeyValuePair(Of String, String)(SheetDescriptionField, sheet.Description))
+            properties.Add(New KeyValuePair(Of String, String)(CurrentRevisionField, sheet.Revision))
+            properties.Add(New KeyValuePair(Of String, String)(CurrentRevisionDateField, sheet.RevisionDate))
+            properties.Add(New KeyValuePair(Of String, String)(SheetPurposeField, sheet.Purpose))
+            properties.Add(New KeyValuePair(Of String, String)(SheetCategoryField, sheet.Category))
 
-            Dim thisBrefData = TryCast(dwgObject.XTagObject, List(Of BrefData))
-            AddAttributeProperties(thisBrefData, savedSettings)
+            Dim thisBrefData = TryCast(sheet.XTagObject, List(Of BrefData))
+            AddAttributeProperties(thisBrefData, properties)
 
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetCustomPropsHeaderField, Nothing)) 'separate it from other fields
-            For Each customProperty In dwgObject.SheetCustomProps.Values
-                savedSettings.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
+            properties.Add(New KeyValuePair(Of String, String)(SheetCustomPropsHeaderField, Nothing)) 'separate it from other fields
+            For Each customProperty In sheet.SheetCustomProps.Values
+                properties.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
             Next
-            savedSettings.Add(New KeyValuePair(Of String, String)(SheetSetCustomPropsHeaderField, Nothing))
+            properties.Add(New KeyValuePair(Of String, String)(SheetSetCustomPropsHeaderField, Nothing))
             For Each customProperty In sheetSet.SheetSetCustomProps.Values
-                savedSettings.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
+                properties.Add(New KeyValuePair(Of String, String)(customProperty.propName, customProperty.propValue))
             Next
         ElseIf drawingItem IsNot Nothing Then
             Dim drwfilename = IO.Path.GetFileName(IO.Path.GetDirectoryName(drawingItem.Parent.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwPathField, drawingItem.Parent.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(drawingItem.Parent.Path)))
-            savedSettings.Add(New KeyValuePair(Of String, String)(DwgFolderNameField, drwfilename))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwPathField, drawingItem.Parent.Path))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(drawingItem.Parent.Path)))
+            properties.Add(New KeyValuePair(Of String, String)(DwgFolderNameField, drwfilename))
 
             Dim dummy As String = EmptyString
             Dim layoutName = pGetLayoutName(drawingItem, dummy)
 
             'from drawingItem
-            savedSettings.Add(New KeyValuePair(Of String, String)(LayoutNameField, layoutName))
+            properties.Add(New KeyValuePair(Of String, String)(LayoutNameField, layoutName))
 
             Dim thisBrefData = TryCast(drawingItem.XTagObject, List(Of BrefData))
             If thisBrefData Is Nothing Then
@@ -187,42 +187,42 @@ Partial Public Class frmDSTPublish
                     thisBrefData.Add(singleBrefData)
                 End If
             End If
-            AddAttributeProperties(thisBrefData, savedSettings)
+            AddAttributeProperties(thisBrefData, properties)
         ElseIf dsdSheetItem IsNot Nothing Then
             Dim drwfilename = IO.Path.GetFileName(IO.Path.GetDirectoryName(dsdSheetItem.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwPathField, dsdSheetItem.Path))
-            savedSettings.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(dsdSheetItem.Path)))
-            savedSettings.Add(New KeyValuePair(Of String, String)(DwgFolderNameField, drwfilename))
-            savedSettings.Add(New KeyValuePair(Of String, String)(LayoutNameField, dsdSheetItem.Name))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwPathField, dsdSheetItem.Path))
+            properties.Add(New KeyValuePair(Of String, String)(CurDrwFileNameField, IO.Path.GetFileNameWithoutExtension(dsdSheetItem.Path)))
+            properties.Add(New KeyValuePair(Of String, String)(DwgFolderNameField, drwfilename))
+            properties.Add(New KeyValuePair(Of String, String)(LayoutNameField, dsdSheetItem.Name))
 
             Dim thisBrefData = TryCast(dsdSheetItem.XTagObject, List(Of BrefData))
-            AddAttributeProperties(thisBrefData, savedSettings)
+            AddAttributeProperties(thisBrefData, properties)
         End If
 
-        savedSettings.Add(New KeyValuePair(Of String, String)(LibraryItemsField, Nothing))
+        properties.Add(New KeyValuePair(Of String, String)(LibraryItemsField, Nothing))
 
         ' Date fields use today's date on every call, so names built on different days differ.
         Dim curDate As Date = Date.Today
         For Each fileDate In _dateFormats
-            savedSettings.Add(New KeyValuePair(Of String, String)(fileDate, curDate.ToString(fileDate)))
+            properties.Add(New KeyValuePair(Of String, String)(fileDate, curDate.ToString(fileDate)))
         Next
 
-        Return savedSettings
+        Return properties
     End Function
 
     Private Sub AddAttributeProperties(thisBrefData As List(Of BrefData),
-                                          savedSettings As List(Of KeyValuePair(Of String, String)))
+                                          properties As List(Of KeyValuePair(Of String, String)))
         If thisBrefData Is Nothing OrElse thisBrefData.Count = 0 Then Exit Sub
         ' Only the first block reference supplies attributes; any others are ignored.
         Dim bdef As BrefData = thisBrefData(0)
-        savedSettings.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
-        savedSettings.Add(New KeyValuePair(Of String, String)(AttributesHeaderField, Nothing)) 'separate it from other fields
+        properties.Add(New KeyValuePair(Of String, String)(EmptyString, Nothing))
+        properties.Add(New KeyValuePair(Of String, String)(AttributesHeaderField, Nothing)) 'separate it from other fields
         For Each onetag As AttData In bdef
             'skip the position/dyn prop
             If onetag.IsPositionOrDynProp Then Continue For
 
             'add FieldName / value
-            savedSettings.Add(New KeyValuePair(Of String, String)(onetag.TagFull, onetag.Value))
+            properties.Add(New KeyValuePair(Of String, String)(onetag.TagFull, onetag.Value))
         Next
     End Sub
 
