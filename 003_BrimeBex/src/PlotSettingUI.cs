@@ -559,8 +559,8 @@ namespace BrimeBex
             }
             
             PlotSettingsValidator psv= PlotSettingsValidator.Current;
-            string oriplotter = ps.PlotConfigurationName;
-            string oripagename = ps.CanonicalMediaName;
+            string plotterName = ps.PlotConfigurationName;
+            string mediaName = ps.CanonicalMediaName;
             PlotPaperUnit ori_Units = ps.PlotPaperUnits;
             Autodesk.AutoCAD.Geometry.Point2d oripapersize = ps.PlotPaperSize;
             
@@ -575,23 +575,23 @@ namespace BrimeBex
             {
                 if (cbPlotters.SelectedIndex > 0)
                 {
-                    oriplotter = cbPlotters.SelectedItem.ToString();
+                    plotterName = cbPlotters.SelectedItem.ToString();
                     // Combo entries may have had ".pc3" dropped, so the suffix is added back.
-                    if (drop_pc3_in_plottername && !plotternames.Contains(oriplotter))
+                    if (drop_pc3_in_plottername && !plotternames.Contains(plotterName))
                     {
-                        oriplotter = oriplotter + ".pc3";
+                        plotterName = plotterName + ".pc3";
                     }
                     // When only the plotter is overridden, the closest media on the new device is
                     // passed along with it so the original paper survives the device change.
                     if (cbPaperSizes.SelectedIndex <= 0)
                     {
-                        oripagename = Plot.FindSimilarPapersizes(ps, oriplotter);
-                        psv.SetPlotConfigurationName(ps, oriplotter, oripagename);
+                        mediaName = Plot.FindSimilarPapersizes(ps, plotterName);
+                        psv.SetPlotConfigurationName(ps, plotterName, mediaName);
                     }
                     else
                     {
-                        psv.SetPlotConfigurationName(ps, oriplotter, null);
-                        oripagename = ps.CanonicalMediaName;
+                        psv.SetPlotConfigurationName(ps, plotterName, null);
+                        mediaName = ps.CanonicalMediaName;
                     }
                 }
                 if (cbCtbs.SelectedIndex > 0)
@@ -606,9 +606,9 @@ namespace BrimeBex
                 }
                 if (cbPaperSizes.SelectedIndex > 0)
                 {
-                    oripagename = cbPaperSizes.SelectedItem.ToString();
-                    oripagename = Plot.GetPapersizeMediaName(oripagename, ps);
-                    psv.SetCanonicalMediaName(ps, oripagename);
+                    mediaName = cbPaperSizes.SelectedItem.ToString();
+                    mediaName = Plot.GetPapersizeMediaName(mediaName, ps);
+                    psv.SetCanonicalMediaName(ps, mediaName);
                 }
 
                 // Undo dubious Plotter behaviour
